@@ -148,7 +148,7 @@ Namespace Crypto
     Implements ICrypto
 
     Public Function Decrypt(ByVal InputBuffer As String, ByRef OutputString As String) As Boolean Implements ICrypto.Decrypt
-      Dim ascii As Text.ASCIIEncoding = New Text.ASCIIEncoding()
+      Dim ascii As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
       Dim ByteArray() As Byte
       ByteArray = Convert.FromBase64String(InputBuffer)
       Dim i As Integer
@@ -162,7 +162,7 @@ Namespace Crypto
     End Function
 
     Public Function Encrypt(ByVal InputBuffer As String, ByRef OutputString As String) As Boolean Implements ICrypto.Encrypt
-      Dim ascii As Text.ASCIIEncoding = New Text.ASCIIEncoding()
+      Dim ascii As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
       Dim ByteArray() As Byte
       Dim i As Integer
       Dim larg As Integer

@@ -307,9 +307,9 @@ Namespace Database
         End Property
 
         ''' <summary>
-        ''' The default property gives the column definition, not its value. Use Value for data.
+        ''' The column definition. The default property is Value, the column's data.
         ''' </summary>
-        Default Public ReadOnly Property Columna(ByVal index As Integer) As CFileColumn
+        Public ReadOnly Property Columna(ByVal index As Integer) As CFileColumn
             Get
                 Return m_Columnas(index)
             End Get
@@ -324,7 +324,7 @@ Namespace Database
             End Get
         End Property
 
-        Public Property Value(ByVal index As Integer) As Object
+        Default Public Property Value(ByVal index As Integer) As Object
             Get
                 ' Reads the column's slice straight from the row text. The text must be at least
                 ' Posicion + Ancho characters long, or Substring throws

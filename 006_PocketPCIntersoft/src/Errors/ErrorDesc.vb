@@ -37,7 +37,7 @@ Public MustInherit Class IErrorDesc
     ''' the derived class implements.
     ''' </summary>
     Public Overridable Sub Publish(ByVal InnerException As Exception, _
-                                   ByVal AdditionalInfo As String)
+                                   ByVal AdditionalInfo As Object)
         Me.m_InnerException = InnerException
         m_AdditionalInfo = New Collections.Specialized.NameValueCollection(CType(m_AdditionalInfoInitialCapacity, Integer))
         m_AdditionalInfo.Add("FuncDesc", AdditionalInfo)

@@ -27,7 +27,7 @@ Public Class FileListener
 
             ' Seeking to the end keeps earlier content. OpenOrCreate alone starts writing at the
             ' beginning.
-            fs.Seek(0, IO.SeekOrigin.End)
+            fs.Seek(0, System.IO.SeekOrigin.End)
             fs.Write(NewTextArray, 0, message.Length)
         Catch ex As Exception
             ' Failures are shown to the user, not rethrown.

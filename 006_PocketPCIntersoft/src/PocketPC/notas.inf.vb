@@ -61,10 +61,10 @@ Public Class CInformeNotas
             Me.m_dbCabecera.BuscarPorID(IdNota, Me.m_drCabecera, True)
 
             Me.m_dbLinea = New Database.Tablas.Temporales.CNotaLineaData(CLng(IdNota))
-            Me.m_dbLinea.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            Me.m_dbLinea.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
             Me.m_dbLotes = New Database.Tablas.Temporales.CNotaLoteLineaData(CLng(IdNota))
-            Me.m_dbLotes.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            Me.m_dbLotes.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
 
             'BUSCAMOS EL CLIENTE QUE PUEDE SER QUE NO ESTÉ RELLENO 

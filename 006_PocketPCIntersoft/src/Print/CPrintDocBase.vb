@@ -13,7 +13,7 @@ Namespace Print
         Protected m_FilePath As String
         Protected m_iNumLineasPorPagina As Integer, m_iNumLineasSaltoPagina As Integer
         Protected m_iNumLineasHastaPie As Integer
-        Protected m_encod As Text.Encoding
+        Protected m_encod As System.Text.Encoding
         Protected m_bSaltarPagina As Boolean
 
         Protected MustOverride Function CabeceraInforme() As String
@@ -42,7 +42,7 @@ Namespace Print
         ''' break happens only when the full page length would be passed. NumLineasHastaPie 0 turns
         ''' off placing the last footer at a fixed line.
         ''' </summary>
-        Public Sub New(ByVal FilePath As String, ByVal objEncoding As Text.Encoding, ByVal NumLineasPorPagina As Integer, Optional ByVal NumLineasHastaPie As Integer = 0, Optional ByVal NumLineasSaltoPagina As Integer = 0)
+        Public Sub New(ByVal FilePath As String, ByVal objEncoding As System.Text.Encoding, ByVal NumLineasPorPagina As Integer, Optional ByVal NumLineasHastaPie As Integer = 0, Optional ByVal NumLineasSaltoPagina As Integer = 0)
             m_FilePath = FilePath
             m_iNumLineasPorPagina = NumLineasPorPagina
             m_iNumLineasHastaPie = NumLineasHastaPie
@@ -62,11 +62,11 @@ Namespace Print
         Public Overridable Function Generar() As IErrorDesc
             Dim ErrorDesc As New CErrorDesc
             Const strProc As String = "CPrintDocBase::Generar"
-            Dim objStream As IO.FileStream = Nothing
+            Dim objStream As System.IO.FileStream = Nothing
 
             Try
                 ' FileMode.Create replaces any file already at this path.
-                objStream = New IO.FileStream(m_FilePath, IO.FileMode.Create, IO.FileAccess.Write)
+                objStream = New System.IO.FileStream(m_FilePath, System.IO.FileMode.Create, System.IO.FileAccess.Write)
 
                 Dim iNumLin As Integer
                 Dim bFinal As Boolean

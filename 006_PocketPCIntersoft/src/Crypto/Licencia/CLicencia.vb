@@ -91,8 +91,8 @@ Public Class CLicencia
             FechaLimite = objEngine.FechaLimite
             strSerie = objEngine.NumSerie
 
-            PocketPC.Intersoft.CGlobalData.NumeroSerie = strSerie
-            PocketPC.Intersoft.CGlobalData.EncriptarExportacion = objEngine.EncriptarFicheros
+            Crypto.Licencia.CGlobalData.NumeroSerie = strSerie
+            Crypto.Licencia.CGlobalData.EncriptarExportacion = objEngine.EncriptarFicheros
         Catch ex As Exception
             objErr.Publish(ex, Nothing)
         End Try

@@ -188,7 +188,7 @@ Public Class CDatosConfigData
         Try
             cDatos = New CDatosConfigData(Ambito)
 
-            cError = cDatos.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = cDatos.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then Return cError
 
             cDatos.ObjetoBusquedaDicotomica.Valor = Clave
@@ -254,7 +254,7 @@ Public Class CDatosConfigData
             'Comprobar la existencia de ficheros
             cDatos = New CDatosConfigData(Ambito)
 
-            cError = cDatos.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = cDatos.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then Return cError
 
             cDatos.ObjetoBusquedaDicotomica.Valor = Clave
@@ -726,7 +726,7 @@ Public Class CDatosConfigData
             'Comprobar la existencia de ficheros
             datosRuta = New Importacion.CRutaData
 
-            cError = datosRuta.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = datosRuta.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then Return cError
 
 
@@ -748,7 +748,7 @@ Public Class CDatosConfigData
             Dim ValorFin As Integer
 
             cRutaTmp = New Temporales.CRutaTempData
-            cError = cRutaTmp.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            cError = cRutaTmp.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If cError.IsError Then Return cError
 
             cRutaTmp.ObjetoBusquedaDicotomica.Valor = strCodRutaUsada

@@ -173,7 +173,7 @@ Public Class CNotaCabeceraData
     Try
 
       If bAbrirFichero Then
-        Err = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+        Err = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
         If Err.IsError Then
           Return Err
         End If
@@ -225,7 +225,7 @@ Public Class CNotaCabeceraData
     Try
 
       If bAbrirFichero Then
-        Err = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+        Err = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
         If Err.IsError Then
           Return Err
         End If
@@ -256,7 +256,7 @@ Public Class CNotaCabeceraData
     Try
 
       If bAbrirFichero Then
-        Err = AbrirFichero(True, IO.FileMode.OpenOrCreate)
+        Err = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
         If Err.IsError Then
           Return Err
         End If
@@ -285,7 +285,7 @@ Public Class CNotaCabeceraData
               IDN = drT(0)
               ' A header is kept only if the line table for its note ID holds at least one record.
               nta = new CNotaLineaData(IDN )
-              Err = nta.AbrirFichero(True,IO.FileMode.OpenOrCreate)
+              Err = nta.AbrirFichero(True,System.IO.FileMode.OpenOrCreate)
               ' On failure this returns at once. drs keeps the rows added so far, and Finally
               ' disposes the open line table.
               If Err.IsError Then
@@ -312,7 +312,7 @@ Public Class CNotaCabeceraData
           If Not dr Is Nothing Then
               IDN = dr(0)
               nta = new CNotaLineaData(IDN )
-              Err = nta.AbrirFichero(True,IO.FileMode.OpenOrCreate)
+              Err = nta.AbrirFichero(True,System.IO.FileMode.OpenOrCreate)
               ' On failure this returns at once with the rows gathered so far. Finally disposes
               ' nta.
               If Err.IsError Then

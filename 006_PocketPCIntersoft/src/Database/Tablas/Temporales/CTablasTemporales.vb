@@ -39,6 +39,8 @@ Public Class CRutaTempData : Inherits CFileTable
         c_CODIGO = 0
         c_POS_INICIO
         c_POS_FIN
+        eClienIni = c_POS_INICIO
+        eClienFin = c_POS_FIN
     End Enum
 
     Protected m_BusquedaCodigo As CBusquedaCampo

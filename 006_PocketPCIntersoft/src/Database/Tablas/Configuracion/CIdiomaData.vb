@@ -8,7 +8,7 @@ Imports PocketPC.Intersoft.Database.IndexFicheros
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.TiposBase
 
-Namespace Intersoft.Database.Tablas.Configuracion
+Namespace Database.Tablas.Configuracion
 
     ''' <summary>
     ''' Language table stored as the fixed-width file LNG.CFG in the application directory. Each
@@ -123,7 +123,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
             Try
                 ' Errors and exceptions both pass through the Finally, so the file is always
                 ' closed on return.
-                objError = CType(AbrirFichero(True, IO.FileMode.OpenOrCreate), CErrorDesc)
+                objError = CType(AbrirFichero(True, System.IO.FileMode.OpenOrCreate), CErrorDesc)
                 If (objError.IsError()) Then Return objError
 
                 objError = CType(CrearFileRow(dr), CErrorDesc)
