@@ -15,6 +15,8 @@ Public MustInherit Class CarpetaPrograma
         System.IO.Directory.CreateDirectory(Carpeta)
         CConfigDir.AppPath = Carpeta
         CEmpresaData.Empresa = Nothing
+        ' The language table is kept open in a Shared field: start it again in this folder.
+        GetType(CIdiomaData).GetField("g_objIdioma", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -74,7 +74,7 @@ Partial Public Class frmBase
         m_bExitForm = True
 
         'Fuerza la ocultación del teclado al cerrar el form
-        InputPanel.SipShowIM(InputPanel.SIPStatus.SIPF_OFF)
+        Intersoft.CEWinAPI.InputPanel.SipShowIM(Intersoft.CEWinAPI.InputPanel.SIPStatus.SIPF_OFF)
 
         Return result
     End Function

@@ -2,6 +2,7 @@ Imports PocketPC.Intersoft.Database
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Database.Tablas.Configuracion
 Imports PocketPC.Intersoft.Database.Tablas.Temporales
+Imports PocketPC.Intersoft.Database.Tablas.Importacion
 Imports PocketPC.Intersoft.Globales
 Imports PocketPC.Intersoft.Preventa.Tablas
 Imports PocketPC.Intersoft.Preventa.Tablas.Temporales
@@ -61,7 +62,7 @@ Partial Public Class frmCierre
             m_bSoloStock = bSoloStock
             StockData = New CStockData
             ' OpenOrCreate creates a missing stock file, so a missing file counts as empty.
-            StockData.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            StockData.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
             Dim bStockBorrado As Boolean
             If StockData.NumRegs = 0 Then
@@ -294,7 +295,7 @@ Partial Public Class frmCierre
 
         Try
             StockData = New CStockData
-            StockData.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            StockData.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
             Me.ProgressBar1.Visible = True
             Me.ProgressBar1.Minimum = 0

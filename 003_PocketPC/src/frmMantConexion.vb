@@ -320,7 +320,7 @@ Partial Public Class frmMantConexion
 
 #Region "BaseDeDatos"
     Private Sub GrabarLinea()
-        Dim bc As New Busqueda.CBusquedaCampo(Me.db.Columnas.Item(0))
+        Dim bc As New Busqueda.CBusquedaCampo(Me.db.Columnas(0))
 
         ' Without a code nothing is saved, and the form stays in edit mode.
         If txtCodigo.Text.Trim().Length = 0 Then

@@ -175,7 +175,7 @@ Public Class frmTXFiles
                         End If
                     End If
                 Next
-                objItem = New Intersoft.Controls.CListViewItem(m_lvwTXFile.Item(m_lvwTXFile.FileNameOrigen), m_lvwTXFile)
+                objItem = New Intersoft.Controls.CListViewItem(m_lvwTXFile.NombreAmigable(m_lvwTXFile.FileNameOrigen), m_lvwTXFile)
                 Select Case m_lvwTipo
                     Case eTipoIcono.eUnknown
                         If m_lvwTXFile.Direcion = eTXDirection.e_Importacion Then
@@ -1082,13 +1082,13 @@ Public Class frmTXFiles
                             objZipHtml.DescomprimirFicheros()
                             objZipHtml.Dispose()
                             objZipHtml = Nothing
-                            IO.File.Delete(objFile.DestinoPath)
+                            System.IO.File.Delete(objFile.DestinoPath)
                         Else
                             objZip = New CDescompresionZIP(Me, objFile.Dir, objFile.FileNameDestino, m_objFiles, False)
                             objZip.DescomprimirFicheros()
                             objZip.Dispose()
                             objZip = Nothing
-                            IO.File.Delete(objFile.DestinoPath)
+                            System.IO.File.Delete(objFile.DestinoPath)
                         End If
 
                     ElseIf CConfigExtension.IsIndex(objFile.FileNameDestino) Then

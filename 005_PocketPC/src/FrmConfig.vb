@@ -4,6 +4,15 @@ Option Strict Off
 ''' client; values are read when opened and written only on Aceptar.
 ''' </summary>
 Public Class frmConfig
+    ''' <summary>The five hardware buttons, numbered as CDatosConfigData.GetTeclaActiva counts them.</summary>
+    Public Enum InTeclas
+        eBoton1 = 1
+        eBoton2 = 2
+        eBoton3 = 3
+        eBoton4 = 4
+        eBoton5 = 5
+    End Enum
+
     Public Sub New()
         MyBase.New()
 

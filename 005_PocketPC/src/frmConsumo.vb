@@ -164,7 +164,7 @@ Public Class frmConsumo
             Me.cmbGrupos.Items.Add(Item)
 
             Using GrupoConsumoData As New Database.Tablas.Importacion.CGrupoConsumoData
-                err = GrupoConsumoData.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+                err = GrupoConsumoData.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If err.IsError Then Return err
 
                 Dim i As Integer

@@ -142,7 +142,7 @@ Partial Public Class frmContadores
             Dim dr As CFileRow
             Dim item As CListItem
 
-            ErrDesc = Tabla.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            ErrDesc = Tabla.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If ErrDesc.IsError Then Return ErrDesc
 
             Dim Id As String

@@ -48,7 +48,7 @@ Public Class frmGasto
     ''' read so far.
     ''' </summary>
     Public Function Inicializar() As Boolean
-        Dim m_Error As New CErrorDesc
+        Dim m_Error As IErrorDesc = New CErrorDesc
         Dim m_Tabla As Intersoft.Database.Tablas.Configuracion.CTipoGastoData
         Dim rowGasto As Intersoft.Database.CFileRow
         Dim cod_gasto As String
@@ -103,7 +103,7 @@ Public Class frmGasto
     End Sub
 
     Private Sub GrabarLinea()
-        Dim m_Error As New CErrorDesc
+        Dim m_Error As IErrorDesc = New CErrorDesc
         Dim importe As Decimal
         Dim cod_gasto As String
         Dim m_Item As CListItem

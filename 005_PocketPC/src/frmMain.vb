@@ -103,8 +103,11 @@ Public Class frmMain
             ' app needs a valid licence. When the check fails without an error, the command is
             ' dropped with no message.
             objError = frmAskLicencia.ComprobarLicencia(m_frmWait, True, Correcto)
-            If objError.MsgBoxError Then Exit Sub
-            If Not Correcto Then Exit Sub
+            ' The wait form is closed on these exits too, so the menu shows again.
+            If objError.MsgBoxError Or Not Correcto Then
+                m_frmWait.CerrarForm(DialogResult.Cancel)
+                Exit Sub
+            End If
 
             Select Case Cmd
 
@@ -254,6 +257,7 @@ Public Class frmMain
                 Case "cmdSalir"
                     ' Leaves the Sub at once, so the wait form is not closed through CerrarForm.
                     ' The Finally block still resets the cursor.
+                    Me.CerrarForm() ' ends the main form's wait loop, so Main returns
                     System.Windows.Forms.Application.Exit()
                     Exit Sub
 

@@ -753,34 +753,34 @@ Public Class frmMantRuta
             Using TablaCliente As New CClienteData
                 Select Case field
                     Case FieldList.c_FL_CODIGO
-                        Columna = TablaCliente.Columnas.Item(0)
+                        Columna = TablaCliente.Columnas(0)
                         m_objBusqCliente = New CBusquedaCampo(Columna)
                         ' The code field is searched by bisection, so the typed text is first put
                         ' into the column's stored format. The other fields use a sequential
                         ' contains search. Only the first match comes back in drCliente.
                         m_objBusqCliente.Valor = Columna.StringToFormat(txtBuscarPor.Text, True)
                     Case FieldList.c_FL_NOMBRE
-                        Columna = TablaCliente.Columnas.Item(1)
+                        Columna = TablaCliente.Columnas(1)
                         m_objBusqClienteLike = New CBusquedaCampoLike(Columna, CBusquedaCampoLike.TipoBusqueda.Contiene)
                         m_objBusqClienteLike.Valor = txtBuscarPor.Text
                     Case FieldList.c_FL_RAZON_SOCIAL
-                        Columna = TablaCliente.Columnas.Item(2)
+                        Columna = TablaCliente.Columnas(2)
                         m_objBusqClienteLike = New CBusquedaCampoLike(Columna, CBusquedaCampoLike.TipoBusqueda.Contiene)
                         m_objBusqClienteLike.Valor = txtBuscarPor.Text
                     Case FieldList.c_FL_DIRECCION
-                        Columna = TablaCliente.Columnas.Item(3)
+                        Columna = TablaCliente.Columnas(3)
                         m_objBusqClienteLike = New CBusquedaCampoLike(Columna, CBusquedaCampoLike.TipoBusqueda.Contiene)
                         m_objBusqClienteLike.Valor = txtBuscarPor.Text
                     Case FieldList.c_FL_POBLACION
-                        Columna = TablaCliente.Columnas.Item(4)
+                        Columna = TablaCliente.Columnas(4)
                         m_objBusqClienteLike = New CBusquedaCampoLike(Columna, CBusquedaCampoLike.TipoBusqueda.Contiene)
                         m_objBusqClienteLike.Valor = txtBuscarPor.Text
                     Case FieldList.c_FL_CIF
-                        Columna = TablaCliente.Columnas.Item(5)
+                        Columna = TablaCliente.Columnas(5)
                         m_objBusqClienteLike = New CBusquedaCampoLike(Columna, CBusquedaCampoLike.TipoBusqueda.Contiene)
                         m_objBusqClienteLike.Valor = txtBuscarPor.Text
                     Case FieldList.c_FL_CONTACTO
-                        Columna = TablaCliente.Columnas.Item(7)
+                        Columna = TablaCliente.Columnas(7)
                         m_objBusqClienteLike = New CBusquedaCampoLike(Columna, CBusquedaCampoLike.TipoBusqueda.Contiene)
                         m_objBusqClienteLike.Valor = txtBuscarPor.Text
                 End Select
@@ -1220,7 +1220,7 @@ Public Class frmMantRuta
                 'Comprobar que no sea nulo
                 If objItemRuta Is Nothing Then Return Err
                 Dim objbusqRuta As PocketPC.Intersoft.Database.Busqueda.CBusquedaCampo
-                objbusqRuta = New PocketPC.Intersoft.Database.Busqueda.CBusquedaCampo(TablaRutasTemp.Columnas.Item(0))
+                objbusqRuta = New PocketPC.Intersoft.Database.Busqueda.CBusquedaCampo(TablaRutasTemp.Columnas(0))
                 objbusqRuta.Valor = objItemRuta.m_Nombre
 
                 ' A route found only in lstRuta, such as one added with the new-route button and

@@ -7,7 +7,7 @@ Imports PocketPC.Intersoft.CEWinAPI.Comm
 ''' and, on c_ES_OK, SerialParams, TamanoBloque and TiempoBloque.
 ''' </summary>
 Public Class frmMantSerialPort
-  Inherits Intersoft.Controls.frmBase
+  Inherits frmBase
 
   Public Enum eExitSeleccion As Integer
     c_ES_CANCEL = 0

@@ -6,6 +6,8 @@ Imports PocketPC.Intersoft.Tools.PocketPC
 Imports PocketPC.Intersoft.IO
 Imports PocketPC.Intersoft.IO.CRs232
 Imports PocketPC.Intersoft.Database.Tablas
+Imports PocketPC.Intersoft.Tools.PocketPC.PocketPCElements
+Imports System.IO
 Public Class frmSelImpresora
 
     Public Sub New()
@@ -151,7 +153,7 @@ Public Class frmSelImpresora
         Me.CerrarForm(DialogResult.OK)
     End Sub
 
-    Private Sub m_lvwImpresora_OnFilaSeleccionada(ByVal Row As Database.CFileRow) Handles m_lvwImpresora.OnFilaSeleccionada
+    Private Sub m_lvwImpresora_OnFilaSeleccionada(ByVal Row As Intersoft.Database.CFileRow) Handles m_lvwImpresora.OnFilaSeleccionada
         Dim strPuerto As String = CType(Row.Value(2), String).Trim
         ' Only ports starting with COM, IRDA, BSP or TCPR have a settings dialog; for any other
         ' port Configurar stays disabled.

@@ -100,7 +100,7 @@ Public Class frmVerNotasCarga
             dbCabecera = New Database.Tablas.Exportacion.CCargaCabeceraData()
 
             ' OpenOrCreate means a missing file is created empty instead of failing.
-            error_desc = dbCabecera.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            error_desc = dbCabecera.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If error_desc.IsError() Then
                 error_desc.MsgBoxError()
                 Return error_desc
@@ -171,7 +171,7 @@ Public Class frmVerNotasCarga
 
             drColeccion = New Database.CFileRows
 
-            dbCargaLinea.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            dbCargaLinea.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             error_desc = dbCargaLinea.BusquedaSecuencial(bus, dr, True)
             If error_desc.IsError Then
                 Return error_desc
@@ -371,7 +371,7 @@ Public Class frmVerNotasCarga
                           & Buffer.ToString() & TipoNota _
                           & "." & Config.CConfigExtension.GetExtension(Config.CConfigExtension.eCodExtension.c_DIR_INFORME)
 
-            Return IO.File.Exists(NombreFichero)
+            Return System.IO.File.Exists(NombreFichero)
         Catch ex As Exception
             ' Any failure while building the path is reported as a missing file.
             Return False
@@ -427,7 +427,7 @@ Public Class frmVerNotasCarga
             'DE TRATAR
 
             dbTemporal = New Database.Tablas.Temporales.CCargaLineaData(Database.Tablas.Temporales.CCargaLineaData.eTipoCarga.c_Carga)
-            dbTemporal.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            dbTemporal.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
 
 
             ' Any record in the temporary load file counts as an open load, so nothing is added to
@@ -440,7 +440,7 @@ Public Class frmVerNotasCarga
             '-----------------------------------------------------------------
             'TRATAMOS LAS LINEAS DE LA CARGA 
             dbCargaLinea = New Database.Tablas.Exportacion.CCargaLineaData()
-            dbCargaLinea.AbrirFichero(True, IO.FileMode.OpenOrCreate)
+            dbCargaLinea.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             ' An empty export file returns no error, so the caller still closes the form.
             If dbCargaLinea.NumRegs = 0 Then Return error_desc
 

@@ -479,4 +479,26 @@ Namespace CEWinAPI
 
     End Class
 
+    Public Class MemoryManagement
+
+        ''' <summary>
+        ''' LocalAlloc flags: LPTR is fixed memory filled with zeros.
+        ''' </summary>
+        Public Const LMEM_FIXED As Integer = &H0
+        Public Const LMEM_ZEROINIT As Integer = &H40
+        Public Const LPTR As Integer = LMEM_FIXED Or LMEM_ZEROINIT
+
+        <DllImport("coredll.dll", SetLastError:=True)> _
+        Public Shared Function LocalAlloc(ByVal uFlags As Integer, ByVal uBytes As Integer) As IntPtr
+        End Function
+
+        ''' <summary>
+        ''' cb bytes of zeroed local memory, or IntPtr.Zero when the allocation fails.
+        ''' </summary>
+        Public Shared Function AllocHLocal(ByVal cb As Integer) As IntPtr
+            Return LocalAlloc(LPTR, cb)
+        End Function
+
+    End Class
+
 End Namespace

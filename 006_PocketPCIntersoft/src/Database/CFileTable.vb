@@ -399,7 +399,7 @@ Namespace Database
         ''' The record is deleted by dr.Posicion, so the row must carry the position it was read or
         ''' written at in this table.
         ''' </summary>
-        Public Function Borrar(ByVal dr As CFileRow) As IErrorDesc
+        Public Overloads Function Borrar(ByVal dr As CFileRow) As IErrorDesc
             Dim eDesc As New CErrorDesc
             Const NOM_FUNC As String = "CFileTable::Borrar()"
             If eDesc.NotAssert((Not m_Columnas Is Nothing), "(m_Columnas is Nothing) = False", NOM_FUNC) Then

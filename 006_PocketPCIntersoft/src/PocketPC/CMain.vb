@@ -97,20 +97,20 @@ Public Class CMain
     End Function
 
     ''' <summary>
-    ''' objCol holds the path at 0, strings at 1 to 3, and for codes 12 to 20 the note id, query and
-    ''' output file at 4 to 6.
+    ''' objCol is what the host sends (frmVerNotas.ImprimirNota): 0 program path, 1 output file,
+    ''' 2 company code, 3 document code, and for codes 12 to 20 the note ID at 4, the note type at 5
+    ''' and the closed flag (S/N) at 6.
     ''' </summary>
     Public Shared Function GenerarInforme(ByVal objCol() As Object) As Integer
         Dim err As New CErrorDesc
         Dim CodEmpresa, NF, codigo As String
-        Dim EmpresaRuta As String
         Dim informe As CInformeNotas
 
         Try
 
             '--------------------------------------------------------------
-            CodEmpresa = CType(objCol(1), String)
-            NF = CType(objCol(2), String)
+            NF = CType(objCol(1), String)
+            CodEmpresa = CType(objCol(2), String)
             codigo = CType(objCol(3), String)
             '--------------------------------------------------------------
 
@@ -128,10 +128,10 @@ Public Class CMain
                 Case "12", "13", "14", "15", "16", "17", "18", "19", "20"
 
                     Dim IdNota As String = CType(objCol(4), String)
-                    Dim Sql As String = CType(objCol(5), String)
-                    Dim File As String = CType(objCol(6), String)
+                    Dim TipoNota As String = CType(objCol(5), String)
+                    Dim Cerrada As String = CType(objCol(6), String)
 
-                    informe = New CInformeNotas(CodEmpresa, NF, EmpresaRuta, IdNota, Sql, File)
+                    informe = New CInformeNotas(NF, CodEmpresa, IdNota, IdNota, TipoNota, Cerrada)
 
                     err = informe.Generar()
 

@@ -1,7 +1,7 @@
 Imports System.Globalization
 
 Namespace Tools
-Friend Class CConversion
+Public Class CConversion
 
     ''' <summary>
     ''' Esta función siempre realizar Conversiones tomando como base el "Standard" del lenguaje

@@ -1,7 +1,7 @@
 Imports PocketPC.Intersoft.CEWinAPI
 
 Namespace Tools
-Friend Class CDateTime
+Public Class CDateTime
 
     ''' <remarks>En este método siempre se implementa la conversión al Idioma Standard de la aplicación
     ''' </remarks>

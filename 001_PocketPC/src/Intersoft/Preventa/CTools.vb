@@ -2,6 +2,7 @@ Imports PocketPC.Intersoft.Errors
 
 Imports PocketPC.Intersoft.Database
 Imports PocketPC.Intersoft.Database.Tablas.Configuracion
+Imports PocketPC.Intersoft.Database.Tablas.Importacion
 Imports PocketPC.Intersoft.Database.Tablas.Configuracion.CEmpresaData
 
 Namespace Intersoft.Preventa

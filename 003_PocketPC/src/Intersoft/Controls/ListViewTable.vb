@@ -74,7 +74,7 @@ Public Class ListViewTable
             End Get
         End Property
 
-        Public Sub New(ByVal Key As String, ByVal Columna As String, ByVal Ancho As Long, Optional ByVal Seleccionado As Object = "", Optional ByVal Align As System.Windows.Forms.HorizontalAlignment = Windows.Forms.HorizontalAlignment.Left)
+        Public Sub New(ByVal Key As String, ByVal Columna As String, ByVal Ancho As Long, Optional ByVal Seleccionado As Object = "", Optional ByVal Align As System.Windows.Forms.HorizontalAlignment = System.Windows.Forms.HorizontalAlignment.Left)
             m_strKey = Key
             m_strColumna = Columna
             m_lAncho = Ancho
@@ -259,11 +259,11 @@ Public Class ListViewTable
     ''' Items are cast to ListViewItemData, so this only works for lists filled by this class. Index
     ''' is a position in the list view, not in the file.
     ''' </summary>
-    Default Public ReadOnly Property FileRow(ByVal index As Integer) As CFileRow
+    Default Public ReadOnly Property Item(ByVal index As Integer) As CFileRow
         Get
             Dim Row As ListViewItemData
             Row = CType(m_lvwList.Items.Item(index), ListViewItemData)
-            FileRow = Row.FileRow
+            Item = Row.FileRow
         End Get
     End Property
 
@@ -301,11 +301,11 @@ Public Class ListViewTable
 
         'Inserta las columnas en la lista
         For Each Campo In m_colInfoMostrarColumna
-            col = m_lvwList.Columns.Add(Campo.Columna, Campo.Ancho, Windows.Forms.HorizontalAlignment.Left)
+            col = m_lvwList.Columns.Add(Campo.Columna, CInt(Campo.Ancho), System.Windows.Forms.HorizontalAlignment.Left)
             ' Only bound columns take alignment from their data type, with numeric types right
             ' aligned. Unbound columns use the alignment stored with their entry.
             If Campo.IDColumna >= 0 Then
-                Select Case data.Columnas.Columna(Campo.IDColumna).Tipo
+                Select Case data.Columnas(Campo.IDColumna).Tipo
                     Case DbType.Currency, DbType.Decimal, DbType.Double
                         col.TextAlign = HorizontalAlignment.Right
                     Case DbType.Int16, DbType.Int32
@@ -353,12 +353,12 @@ Public Class ListViewTable
                                 Item = New ListViewItemData(drr)
                                 ' Bound values go through the column's own formatting and are
                                 ' trimmed. Text from OnUnboundColumn is used as given.
-                                Texto = data.Columnas.Columna(Campo.IDColumna).FormatToString(drr.Value(Campo.IDColumna))
+                                Texto = data.Columnas(Campo.IDColumna).FormatToString(drr.Value(Campo.IDColumna))
                                 Item.Text = Texto.Trim
                                 bFirstItem = False
                             Else
                                 'Add subitem
-                                Texto = data.Columnas.Columna(Campo.IDColumna).FormatToString(drr.Value(Campo.IDColumna))
+                                Texto = data.Columnas(Campo.IDColumna).FormatToString(drr.Value(Campo.IDColumna))
                                 Item.SubItems.Add(Texto.Trim)
                             End If
                         Else
@@ -406,7 +406,7 @@ Public Class ListViewTable
 
         'Inserta las columnas en la lista
         For Each Campo As InfoMostrarColumna In m_colInfoMostrarColumna
-            col = m_lvwList.Columns.Add(Campo.Columna, Campo.Ancho, Windows.Forms.HorizontalAlignment.Left)
+            col = m_lvwList.Columns.Add(Campo.Columna, CInt(Campo.Ancho), System.Windows.Forms.HorizontalAlignment.Left)
         Next
 
         If m_bMostrarHeaderCol = True Then
@@ -465,7 +465,7 @@ Public Class ListViewTable
     ''' </summary>
     Private Sub ListViewData_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_lvwList.SelectedIndexChanged
         If m_lvwList.SelectedIndices.Count > 0 Then
-            RaiseEvent OnFilaSeleccionada(Me.FileRow(m_lvwList.SelectedIndices.Item(0)))
+            RaiseEvent OnFilaSeleccionada(Me.Item(m_lvwList.SelectedIndices.Item(0)))
         End If
     End Sub
 

@@ -29,25 +29,25 @@ Public Class CRangeIndex
     Protected m_iAncho As Integer
     Protected m_objFileDatos As CFileTable
 
-    Public ReadOnly Property Directorio() As String Implements IFileIndexBase.Directorio
+    Public ReadOnly Property Directorio() As String
         Get
             Return m_DirFichero
         End Get
     End Property
 
-    Public ReadOnly Property ExtensionFichero() As String Implements IFileIndexBase.ExtensionFichero
+    Public ReadOnly Property ExtensionFichero() As String
         Get
             Return m_ExtensionFichero
         End Get
     End Property
 
-    Public ReadOnly Property NombreFichero() As String Implements IFileIndexBase.NombreFichero
+    Public ReadOnly Property NombreFichero() As String
         Get
             Return m_NombreFichero
         End Get
     End Property
 
-    Public ReadOnly Property ObjetoBusquedaDicotomica() As CBusquedaCampo Implements IFileIndexBase.ObjetoBusquedaDicotomica
+    Public ReadOnly Property ObjetoBusquedaDicotomica() As CBusquedaCampo
         Get
             Return m_BusquedaCodigo
         End Get
@@ -131,7 +131,7 @@ Public Class CRangeIndex
 
     End Function
 
-    Public Overloads Function AbrirFichero(Optional ByVal ModoApertura As FileMode = FileMode.Open) As PocketPC.Intersoft.Errors.IErrorDesc Implements IFileIndexBase.AbrirFichero
+    Public Overloads Function AbrirFichero(Optional ByVal ModoApertura As FileMode = FileMode.OpenOrCreate) As PocketPC.Intersoft.Errors.IErrorDesc Implements IFileIndexBase.AbrirFichero
         Dim objError As New CErrorDesc
 
         objError = AbrirFichero(ModoApertura <> 0, FileMode.Open)
@@ -448,7 +448,7 @@ Public Class CRangeIndex
     ''' <summary>
     ''' Closes only the index file. The data file is closed by whichever method opened it.
     ''' </summary>
-    Public Sub Dispose()
+    Public Sub Dispose() Implements IFileIndexBase.Dispose
         CerrarFichero()
     End Sub
 

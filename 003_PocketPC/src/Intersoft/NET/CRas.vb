@@ -991,6 +991,11 @@ Namespace Intersoft.NET
             End Try
         End Function
 
+        ''' <summary>Hangs up the connection this instance dialed, if any.</summary>
+        Public Sub Dispose()
+            If m_hRasConn <> -1 Then Colgar()
+        End Sub
+
         ''' <summary>
         ''' -1 when this instance holds no dialed connection.
         ''' </summary>

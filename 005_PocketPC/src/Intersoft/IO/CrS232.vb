@@ -488,7 +488,7 @@ Public Class CRs232
 
     Public Function CheckLineStatus(ByVal Line As ModemStatusBits) As Boolean
         ' Throws, like ModemStatus, when the port is closed or the status query fails.
-        Return Convert.ToBoolean(CInt(Me.ModemStatus) And CInt(Line))
+        Return System.Convert.ToBoolean(CInt(Me.ModemStatus) And CInt(Line))
     End Function
 
 #End Region

@@ -7,8 +7,10 @@ Namespace CEWinAPI.WindowsUIServices
         ''' <summary>
         ''' The eight UShorts follow the SYSTEMTIME order. Because this is a class,
         ''' SendMessageSystemTime passes a pointer to these fields, so their order and types must
-        ''' not change.
+        ''' not change. The sequential layout is what lets the desktop marshaller (and Mono's) pass
+        ''' a class to native code; the Compact Framework did so without it.
         ''' </summary>
+        <StructLayout(LayoutKind.Sequential)> _
         Public Class SystemTime
             Public Year As UShort
             Public Month As UShort
@@ -191,6 +193,10 @@ Namespace CEWinAPI
         Public Shared Function CreateProcess(ByVal imageName As String, ByVal cmdLine As String, ByVal lpProcessAttributes As IntPtr, ByVal lpThreadAttributes As IntPtr, ByVal boolInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As IntPtr, ByVal lpszCurrentDir As IntPtr, ByVal si As IntPtr, ByVal pi As ProcessInfo) As Integer
         End Function
         ' CreateProcess brings in the ProcessInfo structure
+        ''' <summary>
+        ''' Sequential, as SystemTime above, so that CreateProcess can be handed it and fill it.
+        ''' </summary>
+        <StructLayout(LayoutKind.Sequential)> _
         Public Class ProcessInfo
             Public hProcess As IntPtr
             Public hThread As IntPtr
@@ -223,6 +229,11 @@ Namespace CEWinAPI
 
 #Region "Errores"
     Public Class Errors
+        ''' <summary>
+        ''' dwFlags for FormatMessage: take the text of a system error number.
+        ''' </summary>
+        Public Const FORMAT_MESSAGE_FROM_SYSTEM As Integer = &H1000
+
         <DllImport("Coredll")> _
         Public Shared Function GetLastError() As Integer
         End Function
@@ -284,6 +295,49 @@ Namespace CEWinAPI
         Public Const FILE_ATTRIBUTE_NOT_CONTENT_INDEXED As Integer = 8192
         Public Const FILE_ATTRIBUTE_ROMMODULE As Integer = 8192
         Public Const FILE_SHARE_READ As Long = 1
+
+        ''' <summary>
+        ''' CreateFile arguments as enums: dwDesiredAccess, dwShareMode, dwCreationDisposition
+        ''' and dwFlagsAndAttributes. The values are the Win32 ones of the constants above.
+        ''' </summary>
+        Public Enum FileAccess As Integer
+            GENERIC_READ = &H80000000
+            GENERIC_WRITE = &H40000000
+        End Enum
+
+        Public Enum FileShare As Integer
+            FILE_SHARE_READ = 1
+        End Enum
+
+        Public Enum FILE_SHARE As Integer
+            FILE_SHARE_NONE = 0
+        End Enum
+
+        Public Enum CreationDisposition As Integer
+            CREATE_ALWAYS = 2
+            OPEN_EXISTING = 3
+        End Enum
+
+        Public Enum OPEN_STATE As Integer
+            OPEN_EXISTING = 3
+        End Enum
+
+        ''' <summary>
+        ''' Holds the access right as well as the disposition, as cDateTime.SetFechaFichero uses
+        ''' it for both arguments of CreateFile.
+        ''' </summary>
+        Public Enum ECreationFileDisposition As Integer
+            GENERIC_WRITE = &H40000000
+            OPEN_EXISTING = 3
+        End Enum
+
+        Public Enum FileAttributes As Integer
+            FILE_ATTRIBUTE_NORMAL = 128
+        End Enum
+
+        Public Enum EFileAttributes As Integer
+            FILE_ATTRIBUTE_NORMAL = 128
+        End Enum
 
         'DllImport
         <DllImport("coredll.dll")> _
@@ -529,6 +583,24 @@ Namespace CEWinAPI
         Public Const PURGE_RXCLEAR As Integer = 8
         Public Const PURGE_TXABORT As Integer = 1
         Public Const PURGE_TXCLEAR As Integer = 4
+
+        ''' <summary>
+        ''' The same PurgeComm bits as an enum; add them to clear both queues.
+        ''' </summary>
+        Public Enum PurgeCommFlags As Integer
+            PURGE_TXCLEAR = &H4
+            PURGE_RXCLEAR = &H8
+        End Enum
+
+        ''' <summary>
+        ''' nFunc values for EscapeCommFunction that raise or drop the RTS and DTR lines.
+        ''' </summary>
+        Public Enum EscapeCommFlags As Integer
+            SETRTS = 3
+            CLRRTS = 4
+            SETDTR = 5
+            CLRDTR = 6
+        End Enum
 
         ' DCB Structure: this structure contains the Com Port current configuration.
         ' Almost all fields of this structure should be set for reliable communication

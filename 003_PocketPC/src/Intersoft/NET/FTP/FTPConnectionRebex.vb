@@ -16,14 +16,14 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
 
     Public Event ComandoFinalizado(ByVal CurDir As String) Implements IFTPConnection.ComandoFinalizado
     Public Event ListadoFichero(ByVal FTPObj As FTPFile) Implements IFTPConnection.ListadoFichero
-    Public Event Debug(ByVal Text As String, ByVal level As Integer) Implements IFTPConnection.Debug
+    Public Event Debug(ByVal level As Integer, ByVal Text As String) Implements IFTPConnection.Debug
     Public Event BytesTransferidos(ByVal BytesTrans As Integer, ByVal Total As Integer) Implements IFTPConnection.BytesTransferidos
-    Public Event FTPError(ByVal Err As CErrorDesc) Implements IFTPConnection.FTPError
+    Public Event FTPError(ByVal Err As SocketError) Implements IFTPConnection.FTPError
 
     ''' <summary>
     ''' WithEvents is what connects the TransferProgress handler below to this instance.
     ''' </summary>
-    Protected WithEvents m_objFTPIPRebex As Ftp
+    Protected WithEvents m_objFTPIPRebex As Rebex.Net.Ftp
 
     'Parametros de conexión FTP
     Protected m_strUserName As String
@@ -50,10 +50,10 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
         Me.m_bPassive = bPassive
         Me.m_iRXTimeOut = iRXTimeOut
 
-        m_objFTPIPRebex = New Ftp
+        m_objFTPIPRebex = New Rebex.Net.Ftp
     End Sub
 
-    Public Sub ConnectWithEvent(ByVal UserName As String, ByVal Password As String) Implements IFTPConnection.Connect
+    Public Sub ConnectWithEvent(ByVal UserName As String, ByVal Password As String) Implements IFTPConnection.ConnectWithEvent
         Dim ar As IAsyncResult
         Dim l_Error As PocketPC.Intersoft.Errors.CErrorDesc
 
@@ -75,7 +75,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             Dim cb As System.AsyncCallback = New System.AsyncCallback(AddressOf EndLogin)
             ar = Me.m_objFTPIPRebex.BeginLogin(Me.m_strUserName, Me.m_strPassword, cb, Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "ConnectWithEvent")
             RaiseEvent FTPError(l_Error)
         End Try
@@ -89,19 +89,19 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             ' pass Nothing.
             RaiseEvent ComandoFinalizado(Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "EndLogin")
             RaiseEvent FTPError(l_Error)
         End Try
     End Sub
 
-    Public Sub DisconnectWithEvent() Implements IFTPConnection.Disconnect
+    Public Sub DisconnectWithEvent() Implements IFTPConnection.DisconnectWithEvent
         Dim l_Error As PocketPC.Intersoft.Errors.CErrorDesc
         Try
             Dim cb As System.AsyncCallback = New System.AsyncCallback(AddressOf EndDisconnect)
             Me.m_objFTPIPRebex.BeginDisconnect(cb, Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "DisconnectWithEvent")
             RaiseEvent FTPError(l_Error)
         End Try
@@ -116,13 +116,13 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             Me.m_objFTPIPRebex.Dispose()
             RaiseEvent ComandoFinalizado(Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "EndDisconnect")
             RaiseEvent FTPError(l_Error)
         End Try
     End Sub
 
-    Public Sub UploadFileWithEvent(ByRef localFile As String, ByVal remoteFile As String)
+    Public Sub UploadFileWithEvent(ByRef localFile As String, ByVal remoteFile As String) Implements IFTPConnection.UploadFileWithEvent
         m_strLocalFile = localFile
         m_strRemoteFile = remoteFile
         Dim l_Error As PocketPC.Intersoft.Errors.CErrorDesc
@@ -134,7 +134,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             Dim cb As System.AsyncCallback = New System.AsyncCallback(AddressOf EndUploadFile)
             m_objFTPIPRebex.BeginPutFile(m_strLocalFile, m_strRemoteFile, cb, Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "UploadFileWithEvent")
             RaiseEvent FTPError(l_Error)
         End Try
@@ -146,13 +146,13 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             Me.m_objFTPIPRebex.EndPutFile(ar)
             RaiseEvent ComandoFinalizado(Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "EndUploadFile")
             RaiseEvent FTPError(l_Error)
         End Try
     End Sub
 
-    Public Sub DownloadFileWithEvent(ByVal remoteFile As String, ByVal localFile As String)
+    Public Sub DownloadFileWithEvent(ByVal remoteFile As String, ByVal localFile As String) Implements IFTPConnection.DownloadFileWithEvent
         m_strLocalFile = localFile
         m_strRemoteFile = remoteFile
         Dim l_Error As PocketPC.Intersoft.Errors.CErrorDesc
@@ -164,7 +164,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             Dim cb As System.AsyncCallback = New System.AsyncCallback(AddressOf EndDownloadFile)
             m_objFTPIPRebex.BeginGetFile(m_strRemoteFile, m_strLocalFile, cb, Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "DownloadFileWithEvent")
             RaiseEvent FTPError(l_Error)
         End Try
@@ -176,7 +176,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             Me.m_objFTPIPRebex.EndGetFile(ar)
             RaiseEvent ComandoFinalizado(Nothing)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "EndDownloadFile")
             RaiseEvent FTPError(l_Error)
         End Try
@@ -190,7 +190,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
     End Function
 
 
-    Public Sub GetDirFilesWithEvent(ByRef CurDir As String) Implements IFTPConnection.GetDirFiles
+    Public Sub GetDirFilesWithEvent(ByRef CurDir As String) Implements IFTPConnection.GetDirFilesWithEvent
         Dim l_Error As PocketPC.Intersoft.Errors.CErrorDesc
         Try
             Dim l_FicherosFTPIP As FtpList
@@ -213,19 +213,19 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
             ' Raised once, after every ListadoFichero of the listing.
             RaiseEvent ComandoFinalizado(m_objFTPIPRebex.GetCurrentDirectory)
         Catch FTPExcp As Exception
-            l_Error = New PocketPC.Intersoft.Errors.CErrorDesc
+            l_Error = New SocketError
             l_Error.Publish(FTPExcp, "GetDirFilesWithEvent")
             RaiseEvent FTPError(l_Error)
         End Try
     End Sub
 
-    Public Sub GetCurrentDirWithEvent() Implements IFTPConnection.GetCurrentDir
+    Public Sub GetCurrentDirWithEvent() Implements IFTPConnection.GetCurrentDirWithEvent
         ' There is no Try here or in SetCurrentDirWithEvent, so their failures reach the caller as
         ' exceptions instead of FTPError.
         RaiseEvent ComandoFinalizado(m_objFTPIPRebex.GetCurrentDirectory)
     End Sub
 
-    Public Sub SetCurrentDirWithEvent(ByVal CurDir As String) Implements IFTPConnection.SetCurrentDir
+    Public Sub SetCurrentDirWithEvent(ByVal CurDir As String) Implements IFTPConnection.SetCurrentDirWithEvent
         m_objFTPIPRebex.ChangeDirectory(CurDir)
         RaiseEvent ComandoFinalizado(Nothing)
     End Sub

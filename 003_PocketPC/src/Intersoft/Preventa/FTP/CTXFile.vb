@@ -62,7 +62,7 @@ Namespace Intersoft.Preventa.FTP
         ''' object's own files. FileName must have at least three characters, or Substring throws.
         ''' Photos are recognised first, whatever their prefix.
         ''' </summary>
-        Public ReadOnly Property NombreAmigable(ByVal FileName As String) As String
+        Default Public ReadOnly Property NombreAmigable(ByVal FileName As String) As String
             Get
                 If (CConfigExtension.IsFoto(FileName)) Then
                     Return TRANS("Fotografia")
@@ -350,9 +350,11 @@ Namespace Intersoft.Preventa.FTP
             Return objError
         End Function
 
-        Public Function Item(ByVal Index As Integer) As CTXFile
-            Return CType(InnerList(Index), CTXFile)
-        End Function
+        Default Public ReadOnly Property Item(ByVal Index As Integer) As CTXFile
+            Get
+                Return CType(InnerList(Index), CTXFile)
+            End Get
+        End Property
 
         ''' <summary>
         ''' Matches by value on direction and both names. The directory is not compared.

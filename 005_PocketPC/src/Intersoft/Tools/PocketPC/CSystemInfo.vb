@@ -46,7 +46,7 @@ Public Class CSystemInfo
         ' is empty if the call fails.
         Dim bytePlatform(128) As Byte
         If (SystemParametersInfo(info, bytePlatform.Length, bytePlatform, 0)) Then
-            strPlatform = Text.Encoding.Unicode.GetString(bytePlatform, 0, bytePlatform.Length)
+            strPlatform = System.Text.Encoding.Unicode.GetString(bytePlatform, 0, bytePlatform.Length)
         End If
         Return strPlatform
     End Function
@@ -78,7 +78,7 @@ Public Class CSystemInfo
         Dim dwSizePresetIDBytes As Integer
         Dim dwOffsetPlatformIDBytes As Integer
         Dim dwSizePlatformIDBytes As Integer
-        Dim sbResult As New Text.StringBuilder
+        Dim sbResult As New System.Text.StringBuilder
 
         Dim buffSize As Integer = 256
         ' The array has 257 bytes, but only 256 are offered to KernelIoControl.

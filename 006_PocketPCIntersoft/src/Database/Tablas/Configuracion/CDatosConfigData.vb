@@ -22,6 +22,16 @@ Public Class CDatosConfigData
         eDatosGlobales
         eDatosEmpresa
     End Enum
+    ''' <summary>
+    ''' Values of the global "Compila" setting (Compilacion). 0 and 1 are the two entries of the
+    ''' configuration screen, Pocket PC and Windows CE; the Almetra build lays its forms out under
+    ''' a 20 pixel top band.
+    ''' </summary>
+    Public Enum eCompilacion
+        ciPocketPC = 0
+        ciWindowsCE = 1
+        ciAlmetra = 2
+    End Enum
 
     ''' <summary>
     ''' Zero until GetCompilacion, SetCompilacion or InicializarDatosGlobales runs.
@@ -694,6 +704,254 @@ Public Class CDatosConfigData
 
             strResult = strResult.Substring((NumTecla - 1), 1)
             bActiva = CConversion.FromCharToBool(strResult)
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Screen width the forms are scaled to, global "AnchoPant". The default 240 is the design
+    ''' width, so forms are not scaled. Read on every call; on failure 240 is returned.
+    ''' </summary>
+    Public Shared ReadOnly Property AnchoPantalla() As Integer
+        Get
+            Dim cError As CErrorDesc = New CErrorDesc
+            Dim strFunction As String = "CDatosDonfigData::AnchoPantalla()"
+            Dim strResult As String = Nothing
+
+            Try
+                cError = BuscarValor(AmbitoTabla.eDatosGlobales, "AnchoPant", "240", strResult, True)
+                If cError.IsError Then Return 240
+
+                Return Convert.ToInt32(strResult)
+
+            Catch ex As Exception
+                cError.Publish(ex, strFunction)
+            End Try
+
+            Return 240
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Global "TecladoAut": S shows the input panel when a text box gets the focus. On by
+    ''' default; on failure False is returned.
+    ''' </summary>
+    Public Shared ReadOnly Property TecladoAutomatico() As Boolean
+        Get
+            Dim cError As CErrorDesc = New CErrorDesc
+            Dim strFunction As String = "CDatosDonfigData::TecladoAutomatico()"
+            Dim strResult As String = Nothing
+
+            Try
+                cError = BuscarValor(AmbitoTabla.eDatosGlobales, "TecladoAut", "S", strResult, True)
+                If cError.IsError Then Return False
+
+                Return CConversion.FromCharToBool(strResult.Substring(0, 1))
+
+            Catch ex As Exception
+                cError.Publish(ex, strFunction)
+            End Try
+
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Global "FTPRebex": S makes the transfers use the Rebex FTP client instead of the program's
+    ''' own. Off by default; on failure False is returned.
+    ''' </summary>
+    Shared Function GetFTPRebex() As Boolean
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::GetFTPRebex()"
+        Dim strResult As String = Nothing
+
+        Try
+            cError = BuscarValor(AmbitoTabla.eDatosGlobales, "FTPRebex", "N", strResult, True)
+            If cError.IsError Then Return False
+
+            Return CConversion.FromCharToBool(strResult.Substring(0, 1))
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return False
+
+    End Function
+
+    Shared Function SetFTPRebex(ByVal bRebex As Boolean) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::SetFTPRebex()"
+
+        Try
+            cError = GuardarValor(AmbitoTabla.eDatosGlobales, "FTPRebex", CConversion.FromBoolToChar(bRebex))
+            If cError.IsError Then Return cError
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Global "ServSMTP": the mail server for the registration and for sending notes. Empty
+    ''' until it is stored; at most 20 characters, like every value of this table.
+    ''' </summary>
+    Shared Function GetServidorSMTP(ByRef strServidor As String) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::GetServidorSMTP()"
+
+        Try
+            cError = BuscarValor(AmbitoTabla.eDatosGlobales, "ServSMTP", "", strServidor, True)
+            If cError.IsError Then Return cError
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Global "MailRegist": the address the registration mail is sent to. Empty until it is
+    ''' stored.
+    ''' </summary>
+    Shared Function GetCuentaEmailRegistro(ByRef strCuenta As String) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::GetCuentaEmailRegistro()"
+
+        Try
+            cError = BuscarValor(AmbitoTabla.eDatosGlobales, "MailRegist", "", strCuenta, True)
+            If cError.IsError Then Return cError
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Global "MailNotas": the sender address of the notes sent by mail. Empty until it is
+    ''' stored.
+    ''' </summary>
+    Shared Function GetCuentaEmailEnvioNotas(ByRef strCuenta As String) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::GetCuentaEmailEnvioNotas()"
+
+        Try
+            cError = BuscarValor(AmbitoTabla.eDatosGlobales, "MailNotas", "", strCuenta, True)
+            If cError.IsError Then Return cError
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Global "LastMail": the destination address the notes screen starts with. Empty until it
+    ''' is stored.
+    ''' </summary>
+    Shared Function GetLastMailAddress(ByRef strMail As String) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::GetLastMailAddress()"
+
+        Try
+            cError = BuscarValor(AmbitoTabla.eDatosGlobales, "LastMail", "", strMail, True)
+            If cError.IsError Then Return cError
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Global "Registrado": S once the registration mail has been sent. N by default.
+    ''' </summary>
+    Shared Function GetRegistrado(ByRef bRegistrado As Boolean) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::GetRegistrado()"
+        Dim strResult As String = Nothing
+
+        Try
+            cError = BuscarValor(AmbitoTabla.eDatosGlobales, "Registrado", "N", strResult, True)
+            If cError.IsError Then Return cError
+
+            bRegistrado = CConversion.FromCharToBool(strResult.Substring(0, 1))
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    Shared Function SetRegistrado(ByVal bRegistrado As Boolean) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::SetRegistrado()"
+
+        Try
+            cError = GuardarValor(AmbitoTabla.eDatosGlobales, "Registrado", CConversion.FromBoolToChar(bRegistrado))
+            If cError.IsError Then Return cError
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Global "FecRegistr" (yyyy/MM/dd): the day the registration reminder period started. The
+    ''' first read stores today, so the first use of the program starts it; SetFechaFinRegistro
+    ''' ("remind me later") starts it again.
+    ''' </summary>
+    Shared Function GetFechaInicioRegistro(ByRef Fecha As Date) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::GetFechaInicioRegistro()"
+        Dim strResult As String = Nothing
+
+        Try
+            cError = BuscarValor(AmbitoTabla.eDatosGlobales, "FecRegistr", CFileColumn.FechaToString(Date.Now, 10), strResult, True)
+            If cError.IsError Then Return cError
+
+            Fecha = CFileColumn.StringToFecha(strResult, False)
+
+        Catch ex As Exception
+            cError.Publish(ex, strFunction)
+        End Try
+
+        Return cError
+
+    End Function
+
+    ''' <summary>
+    ''' Ends the current reminder period on Fecha, so the reminder waits again from that day.
+    ''' </summary>
+    Shared Function SetFechaFinRegistro(ByVal Fecha As Date) As IErrorDesc
+        Dim cError As CErrorDesc = New CErrorDesc
+        Dim strFunction As String = "CDatosDonfigData::SetFechaFinRegistro()"
+
+        Try
+            cError = GuardarValor(AmbitoTabla.eDatosGlobales, "FecRegistr", CFileColumn.FechaToString(Fecha, 10))
+            If cError.IsError Then Return cError
 
         Catch ex As Exception
             cError.Publish(ex, strFunction)

@@ -124,6 +124,7 @@ Public Class CEmpresaData
                 ErrRet = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If ErrRet.IsError Then Return ErrRet
             End If
+            dr = Nothing
             m_BusquedaCodigo.Valor = Codigo
             ErrRet = BusquedaDicotomica(m_BusquedaCodigo, dr)
         Catch ex As Exception

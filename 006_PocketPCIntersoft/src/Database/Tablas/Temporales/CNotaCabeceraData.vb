@@ -96,7 +96,7 @@ Public Class CNotaCabeceraData
     ' Fields are packed end to end: each offset is the previous offset plus its width, as in 0 + 8
     ' = 8 and 8 + 10 = 18. The last field ends at 504 + 8 = 512. Changing a width means shifting
     ' every offset after it.
-    m_Columnas(CampoIndex.c_IDNOTA) = New CFileColumn(CampoIndex.c_IDNOTA, 0, 8, DbType.Int64, True, "", CFileColumn.eAlineacion.Derecha)
+    m_Columnas(CampoIndex.c_IDNOTA) = New CFileColumn(CampoIndex.c_IDNOTA, 0, 8, DbType.Int32, True, "0", CFileColumn.eAlineacion.Derecha)
     m_Columnas(CampoIndex.c_CODCLIENTE) = New CFileColumn(CampoIndex.c_CODCLIENTE, 8, 10, DbType.String, True, "", CFileColumn.eAlineacion.Derecha)
     m_Columnas(CampoIndex.c_NOMBRE_COMERCIAL) = New CFileColumn(CampoIndex.c_NOMBRE_COMERCIAL, 18, 30, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)
     m_Columnas(CampoIndex.c_RAZON_SOCIAL) = New CFileColumn(CampoIndex.c_RAZON_SOCIAL, 48, 30, DbType.String, True, "", CFileColumn.eAlineacion.Izquierda)

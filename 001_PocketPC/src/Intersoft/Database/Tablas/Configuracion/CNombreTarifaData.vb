@@ -53,7 +53,7 @@ Public Class CNombreTarifaData
 
         ' Runs on every construction while the file is missing. A failure throws from the
         ' constructor.
-        If Not IO.File.Exists(Ruta()) Then
+        If Not System.IO.File.Exists(Ruta()) Then
             objErr = Inicializado()
             If objErr.IsError() Then Throw New Exception(objErr.ToString())
         End If

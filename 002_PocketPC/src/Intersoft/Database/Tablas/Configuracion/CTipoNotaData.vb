@@ -109,7 +109,21 @@ Namespace Intersoft.Database.Tablas.Configuracion
             c_CALCULOS_PESOS
             c_FIRMA
             c_TARIFA
+            c_UNIDAD_VENTA
+            c_USA_DESCUENTO_1
+            c_USA_DESCUENTO_2
+            c_USA_DESCUENTO_3
+            c_TEXTO_UNIDAD_1
+            c_TEXTO_UNIDAD_2
+            c_TEXTO_UNIDAD_3
         End Enum
+
+        ''' <summary>
+        ''' Column indexes of the code and the description, under the names the counters screen
+        ''' uses.
+        ''' </summary>
+        Public Const iIdTipoNota As Integer = CampoIndex.c_CODIGO
+        Public Const iDescripccion As Integer = CampoIndex.c_DESCRIPCION
 
         '-------   Tipo de lineas que estan permitidas en los documentos --------- 
         Enum eTipoLineaPermitida
@@ -169,261 +183,289 @@ Namespace Intersoft.Database.Tablas.Configuracion
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, False)
             Dim objError As New CErrorDesc
 
-            ' The upper bound must be at least the highest CampoIndex value, which is c_TARIFA =
-            ' 66. Each column starts where the previous one ends: CODIGO at 0, ORDEN at 1,
-            ' DESCRIPCION at 5, COD_CONTADOR at 25, L_PRECIO at 75 and TARIFA at 157, so a record
-            ' spans 158 positions.
-            ReDim m_Columnas(67)
+            ' The upper bound must be at least the highest CampoIndex value, which is
+            ' c_TEXTO_UNIDAD_3 = 73. Each column starts where the previous one ends: CODIGO at 0,
+            ' ORDEN at 1, DESCRIPCION at 5, COD_CONTADOR at 25, L_PRECIO at 75, TARIFA at 157,
+            ' UNIDAD_VENTA at 158 and TEXTO_UNIDAD_3 at 182, so a record spans 192 positions.
+            ReDim m_Columnas(74)
             ' Un carácter --------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_CODIGO) = New CFileColumn( _
                 CampoIndex.c_CODIGO, 0, 1, DbType.String, True, , CFileColumn.eAlineacion.Derecha)
             ' Numerico (4 Enteros) ------------------------------------------------------------------>
             m_Columnas(CampoIndex.c_ORDEN) = New CFileColumn( _
-                CampoIndex.c_ORDEN, m_Columnas(CampoIndex.c_CODIGO).Inicio + m_Columnas(CampoIndex.c_CODIGO).Longitud, 4, DbType.Int32, True)
+                CampoIndex.c_ORDEN, m_Columnas(CampoIndex.c_CODIGO).Posicion + m_Columnas(CampoIndex.c_CODIGO).Ancho, 4, DbType.Int32, True)
             ' 20 Alfabéticos ------------------------------------------------------------------------> 
             m_Columnas(CampoIndex.c_DESCRIPCION) = New CFileColumn( _
-                CampoIndex.c_DESCRIPCION, m_Columnas(CampoIndex.c_ORDEN).Inicio + m_Columnas(CampoIndex.c_ORDEN).Longitud, 20, DbType.String, True)
+                CampoIndex.c_DESCRIPCION, m_Columnas(CampoIndex.c_ORDEN).Posicion + m_Columnas(CampoIndex.c_ORDEN).Ancho, 20, DbType.String, True)
             ' 2 Alfabéticos ------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_COD_CONTADOR) = New CFileColumn( _
-                CampoIndex.c_COD_CONTADOR, m_Columnas(CampoIndex.c_DESCRIPCION).Inicio + m_Columnas(CampoIndex.c_DESCRIPCION).Longitud, 2, DbType.String, True, , CFileColumn.eAlineacion.Derecha)
+                CampoIndex.c_COD_CONTADOR, m_Columnas(CampoIndex.c_DESCRIPCION).Posicion + m_Columnas(CampoIndex.c_DESCRIPCION).Ancho, 2, DbType.String, True, , CFileColumn.eAlineacion.Derecha)
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_Tipo_Linea_Permitida) = New CFileColumn( _
-                CampoIndex.c_Tipo_Linea_Permitida, m_Columnas(CampoIndex.c_COD_CONTADOR).Inicio + m_Columnas(CampoIndex.c_COD_CONTADOR).Longitud, 1, DbType.String, True)
+                CampoIndex.c_Tipo_Linea_Permitida, m_Columnas(CampoIndex.c_COD_CONTADOR).Posicion + m_Columnas(CampoIndex.c_COD_CONTADOR).Ancho, 1, DbType.String, True)
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_InicioPantallaVenta) = New CFileColumn( _
-                CampoIndex.c_InicioPantallaVenta, m_Columnas(CampoIndex.c_Tipo_Linea_Permitida).Inicio + m_Columnas(CampoIndex.c_Tipo_Linea_Permitida).Longitud, 1, DbType.String, True)
+                CampoIndex.c_InicioPantallaVenta, m_Columnas(CampoIndex.c_Tipo_Linea_Permitida).Posicion + m_Columnas(CampoIndex.c_Tipo_Linea_Permitida).Ancho, 1, DbType.String, True)
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_IVA) = New CFileColumn( _
-                CampoIndex.c_IVA, m_Columnas(CampoIndex.c_InicioPantallaVenta).Inicio + m_Columnas(CampoIndex.c_InicioPantallaVenta).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_IVA, m_Columnas(CampoIndex.c_InicioPantallaVenta).Posicion + m_Columnas(CampoIndex.c_InicioPantallaVenta).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_IMP_ESPECIALES) = New CFileColumn( _
-                CampoIndex.c_IMP_ESPECIALES, m_Columnas(CampoIndex.c_IVA).Inicio + m_Columnas(CampoIndex.c_IVA).Longitud, 1, DbType.String, True, "0")
+                CampoIndex.c_IMP_ESPECIALES, m_Columnas(CampoIndex.c_IVA).Posicion + m_Columnas(CampoIndex.c_IVA).Ancho, 1, DbType.String, True, "0")
 
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_IMP_ESPECIALES_DETALLE) = New CFileColumn( _
-                CampoIndex.c_IMP_ESPECIALES_DETALLE, m_Columnas(CampoIndex.c_IMP_ESPECIALES).Inicio + m_Columnas(CampoIndex.c_IMP_ESPECIALES).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_IMP_ESPECIALES_DETALLE, m_Columnas(CampoIndex.c_IMP_ESPECIALES).Posicion + m_Columnas(CampoIndex.c_IMP_ESPECIALES).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_IMP_ESPECIALES_TOTAL) = New CFileColumn( _
-                CampoIndex.c_IMP_ESPECIALES_TOTAL, m_Columnas(CampoIndex.c_IMP_ESPECIALES_DETALLE).Inicio + m_Columnas(CampoIndex.c_IMP_ESPECIALES_DETALLE).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_IMP_ESPECIALES_TOTAL, m_Columnas(CampoIndex.c_IMP_ESPECIALES_DETALLE).Posicion + m_Columnas(CampoIndex.c_IMP_ESPECIALES_DETALLE).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_ENVASES) = New CFileColumn( _
-                CampoIndex.c_ENVASES, m_Columnas(CampoIndex.c_IMP_ESPECIALES_TOTAL).Inicio + m_Columnas(CampoIndex.c_IMP_ESPECIALES_TOTAL).Longitud, 1, DbType.String, True, "N")
+                CampoIndex.c_ENVASES, m_Columnas(CampoIndex.c_IMP_ESPECIALES_TOTAL).Posicion + m_Columnas(CampoIndex.c_IMP_ESPECIALES_TOTAL).Ancho, 1, DbType.String, True, "N")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_OFERTAS) = New CFileColumn( _
-                CampoIndex.c_OFERTAS, m_Columnas(CampoIndex.c_ENVASES).Inicio + m_Columnas(CampoIndex.c_ENVASES).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_OFERTAS, m_Columnas(CampoIndex.c_ENVASES).Posicion + m_Columnas(CampoIndex.c_ENVASES).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_PRECIOS_ESPECIALES) = New CFileColumn( _
-                CampoIndex.c_PRECIOS_ESPECIALES, m_Columnas(CampoIndex.c_OFERTAS).Inicio + m_Columnas(CampoIndex.c_OFERTAS).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_PRECIOS_ESPECIALES, m_Columnas(CampoIndex.c_OFERTAS).Posicion + m_Columnas(CampoIndex.c_OFERTAS).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_STOCK) = New CFileColumn( _
-                CampoIndex.c_STOCK, m_Columnas(CampoIndex.c_PRECIOS_ESPECIALES).Inicio + m_Columnas(CampoIndex.c_PRECIOS_ESPECIALES).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_STOCK, m_Columnas(CampoIndex.c_PRECIOS_ESPECIALES).Posicion + m_Columnas(CampoIndex.c_PRECIOS_ESPECIALES).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_ESTADISTICAS) = New CFileColumn( _
-                CampoIndex.c_ESTADISTICAS, m_Columnas(CampoIndex.c_STOCK).Inicio + m_Columnas(CampoIndex.c_STOCK).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_ESTADISTICAS, m_Columnas(CampoIndex.c_STOCK).Posicion + m_Columnas(CampoIndex.c_STOCK).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_PEDIDOS) = New CFileColumn( _
-                CampoIndex.c_PEDIDOS, m_Columnas(CampoIndex.c_ESTADISTICAS).Inicio + m_Columnas(CampoIndex.c_ESTADISTICAS).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_PEDIDOS, m_Columnas(CampoIndex.c_ESTADISTICAS).Posicion + m_Columnas(CampoIndex.c_ESTADISTICAS).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_HISTORICO) = New CFileColumn( _
-                CampoIndex.c_HISTORICO, m_Columnas(CampoIndex.c_PEDIDOS).Inicio + m_Columnas(CampoIndex.c_PEDIDOS).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_HISTORICO, m_Columnas(CampoIndex.c_PEDIDOS).Posicion + m_Columnas(CampoIndex.c_PEDIDOS).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_CONSUMO) = New CFileColumn( _
-                CampoIndex.c_CONSUMO, m_Columnas(CampoIndex.c_HISTORICO).Inicio + m_Columnas(CampoIndex.c_HISTORICO).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_CONSUMO, m_Columnas(CampoIndex.c_HISTORICO).Posicion + m_Columnas(CampoIndex.c_HISTORICO).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_REGALO) = New CFileColumn( _
-                CampoIndex.c_REGALO, m_Columnas(CampoIndex.c_CONSUMO).Inicio + m_Columnas(CampoIndex.c_CONSUMO).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_REGALO, m_Columnas(CampoIndex.c_CONSUMO).Posicion + m_Columnas(CampoIndex.c_CONSUMO).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_EXCLUSIVIDAD) = New CFileColumn( _
-                CampoIndex.c_EXCLUSIVIDAD, m_Columnas(CampoIndex.c_REGALO).Inicio + m_Columnas(CampoIndex.c_REGALO).Longitud, 1, DbType.String, True, "0")
+                CampoIndex.c_EXCLUSIVIDAD, m_Columnas(CampoIndex.c_REGALO).Posicion + m_Columnas(CampoIndex.c_REGALO).Ancho, 1, DbType.String, True, "0")
             ' 1 Alfabético -------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_VALORACION_NOTA) = New CFileColumn( _
-                CampoIndex.c_VALORACION_NOTA, m_Columnas(CampoIndex.c_EXCLUSIVIDAD).Inicio + m_Columnas(CampoIndex.c_EXCLUSIVIDAD).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_VALORACION_NOTA, m_Columnas(CampoIndex.c_EXCLUSIVIDAD).Posicion + m_Columnas(CampoIndex.c_EXCLUSIVIDAD).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_ALTERNATIVO) = New CFileColumn( _
-               CampoIndex.c_ALTERNATIVO, m_Columnas(CampoIndex.c_VALORACION_NOTA).Inicio + m_Columnas(CampoIndex.c_VALORACION_NOTA).Longitud, 1, DbType.String, True, "S")
+               CampoIndex.c_ALTERNATIVO, m_Columnas(CampoIndex.c_VALORACION_NOTA).Posicion + m_Columnas(CampoIndex.c_VALORACION_NOTA).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_SIN_UNIDADES) = New CFileColumn( _
-                CampoIndex.c_SIN_UNIDADES, m_Columnas(CampoIndex.c_ALTERNATIVO).Inicio + m_Columnas(CampoIndex.c_ALTERNATIVO).Longitud, 1, DbType.String, True, "N")
+                CampoIndex.c_SIN_UNIDADES, m_Columnas(CampoIndex.c_ALTERNATIVO).Posicion + m_Columnas(CampoIndex.c_ALTERNATIVO).Ancho, 1, DbType.String, True, "N")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_REPARTIDOR) = New CFileColumn( _
-                CampoIndex.c_REPARTIDOR, m_Columnas(CampoIndex.c_SIN_UNIDADES).Inicio + m_Columnas(CampoIndex.c_SIN_UNIDADES).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_REPARTIDOR, m_Columnas(CampoIndex.c_SIN_UNIDADES).Posicion + m_Columnas(CampoIndex.c_SIN_UNIDADES).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_SU_PROVEEDOR) = New CFileColumn( _
-                CampoIndex.c_SU_PROVEEDOR, m_Columnas(CampoIndex.c_REPARTIDOR).Inicio + m_Columnas(CampoIndex.c_REPARTIDOR).Longitud, 1, DbType.String, True, "S")
+                CampoIndex.c_SU_PROVEEDOR, m_Columnas(CampoIndex.c_REPARTIDOR).Posicion + m_Columnas(CampoIndex.c_REPARTIDOR).Ancho, 1, DbType.String, True, "S")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_SU_PEDIDO) = New CFileColumn( _
-               CampoIndex.c_SU_PEDIDO, m_Columnas(CampoIndex.c_SU_PROVEEDOR).Inicio + m_Columnas(CampoIndex.c_SU_PROVEEDOR).Longitud, 1, DbType.String, True, "S")
+               CampoIndex.c_SU_PEDIDO, m_Columnas(CampoIndex.c_SU_PROVEEDOR).Posicion + m_Columnas(CampoIndex.c_SU_PROVEEDOR).Ancho, 1, DbType.String, True, "S")
             ' Numerico (2 Enteros) ------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_FECHA_ENTREGA) = New CFileColumn( _
-               CampoIndex.c_FECHA_ENTREGA, m_Columnas(CampoIndex.c_SU_PEDIDO).Inicio + m_Columnas(CampoIndex.c_SU_PEDIDO).Longitud, 2, DbType.Int32, True, "1")
+               CampoIndex.c_FECHA_ENTREGA, m_Columnas(CampoIndex.c_SU_PEDIDO).Posicion + m_Columnas(CampoIndex.c_SU_PEDIDO).Ancho, 2, DbType.Int32, True, "1")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_ASK_IMPRIMIR_FORMA_PAGO) = New CFileColumn( _
-               CampoIndex.c_ASK_IMPRIMIR_FORMA_PAGO, m_Columnas(CampoIndex.c_FECHA_ENTREGA).Inicio + m_Columnas(CampoIndex.c_FECHA_ENTREGA).Longitud, 1, DbType.String, True, "2")
+               CampoIndex.c_ASK_IMPRIMIR_FORMA_PAGO, m_Columnas(CampoIndex.c_FECHA_ENTREGA).Posicion + m_Columnas(CampoIndex.c_FECHA_ENTREGA).Ancho, 1, DbType.String, True, "2")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_C_FORMA_PAGO) = New CFileColumn( _
-               CampoIndex.c_C_FORMA_PAGO, m_Columnas(CampoIndex.c_ASK_IMPRIMIR_FORMA_PAGO).Inicio + m_Columnas(CampoIndex.c_ASK_IMPRIMIR_FORMA_PAGO).Longitud, 1, DbType.String, True, "0")
+               CampoIndex.c_C_FORMA_PAGO, m_Columnas(CampoIndex.c_ASK_IMPRIMIR_FORMA_PAGO).Posicion + m_Columnas(CampoIndex.c_ASK_IMPRIMIR_FORMA_PAGO).Ancho, 1, DbType.String, True, "0")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_FORMA_PAGO_1) = New CFileColumn( _
-               CampoIndex.c_FORMA_PAGO_1, m_Columnas(CampoIndex.c_C_FORMA_PAGO).Inicio + m_Columnas(CampoIndex.c_C_FORMA_PAGO).Longitud, 1, DbType.String, True, "1")
+               CampoIndex.c_FORMA_PAGO_1, m_Columnas(CampoIndex.c_C_FORMA_PAGO).Posicion + m_Columnas(CampoIndex.c_C_FORMA_PAGO).Ancho, 1, DbType.String, True, "1")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_FORMA_PAGO_2) = New CFileColumn( _
-               CampoIndex.c_FORMA_PAGO_2, m_Columnas(CampoIndex.c_FORMA_PAGO_1).Inicio + m_Columnas(CampoIndex.c_FORMA_PAGO_1).Longitud, 1, DbType.String, True, "2")
+               CampoIndex.c_FORMA_PAGO_2, m_Columnas(CampoIndex.c_FORMA_PAGO_1).Posicion + m_Columnas(CampoIndex.c_FORMA_PAGO_1).Ancho, 1, DbType.String, True, "2")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_FORMA_PAGO_3) = New CFileColumn( _
-              CampoIndex.c_FORMA_PAGO_3, m_Columnas(CampoIndex.c_FORMA_PAGO_2).Inicio + m_Columnas(CampoIndex.c_FORMA_PAGO_2).Longitud, 1, DbType.String, True, "3")
+              CampoIndex.c_FORMA_PAGO_3, m_Columnas(CampoIndex.c_FORMA_PAGO_2).Posicion + m_Columnas(CampoIndex.c_FORMA_PAGO_2).Ancho, 1, DbType.String, True, "3")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_FORMA_PAGO_4) = New CFileColumn( _
-              CampoIndex.c_FORMA_PAGO_4, m_Columnas(CampoIndex.c_FORMA_PAGO_3).Inicio + m_Columnas(CampoIndex.c_FORMA_PAGO_3).Longitud, 1, DbType.String, True, "4")
+              CampoIndex.c_FORMA_PAGO_4, m_Columnas(CampoIndex.c_FORMA_PAGO_3).Posicion + m_Columnas(CampoIndex.c_FORMA_PAGO_3).Ancho, 1, DbType.String, True, "4")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_FORMA_PAGO_5) = New CFileColumn( _
-              CampoIndex.c_FORMA_PAGO_5, m_Columnas(CampoIndex.c_FORMA_PAGO_4).Inicio + m_Columnas(CampoIndex.c_FORMA_PAGO_4).Longitud, 1, DbType.String, True, "")
+              CampoIndex.c_FORMA_PAGO_5, m_Columnas(CampoIndex.c_FORMA_PAGO_4).Posicion + m_Columnas(CampoIndex.c_FORMA_PAGO_4).Ancho, 1, DbType.String, True, "")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_FORMA_PAGO_6) = New CFileColumn( _
-              CampoIndex.c_FORMA_PAGO_6, m_Columnas(CampoIndex.c_FORMA_PAGO_5).Inicio + m_Columnas(CampoIndex.c_FORMA_PAGO_5).Longitud, 1, DbType.String, True, "")
+              CampoIndex.c_FORMA_PAGO_6, m_Columnas(CampoIndex.c_FORMA_PAGO_5).Posicion + m_Columnas(CampoIndex.c_FORMA_PAGO_5).Ancho, 1, DbType.String, True, "")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MOD_FIN_DESC_1) = New CFileColumn( _
-              CampoIndex.c_MOD_FIN_DESC_1, m_Columnas(CampoIndex.c_FORMA_PAGO_6).Inicio + m_Columnas(CampoIndex.c_FORMA_PAGO_6).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_MOD_FIN_DESC_1, m_Columnas(CampoIndex.c_FORMA_PAGO_6).Posicion + m_Columnas(CampoIndex.c_FORMA_PAGO_6).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MOD_FIN_DESC_2) = New CFileColumn( _
-              CampoIndex.c_MOD_FIN_DESC_2, m_Columnas(CampoIndex.c_MOD_FIN_DESC_1).Inicio + m_Columnas(CampoIndex.c_MOD_FIN_DESC_1).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_MOD_FIN_DESC_2, m_Columnas(CampoIndex.c_MOD_FIN_DESC_1).Posicion + m_Columnas(CampoIndex.c_MOD_FIN_DESC_1).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MOD_FIN_DESC_3) = New CFileColumn( _
-              CampoIndex.c_MOD_FIN_DESC_3, m_Columnas(CampoIndex.c_MOD_FIN_DESC_2).Inicio + m_Columnas(CampoIndex.c_MOD_FIN_DESC_2).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_MOD_FIN_DESC_3, m_Columnas(CampoIndex.c_MOD_FIN_DESC_2).Posicion + m_Columnas(CampoIndex.c_MOD_FIN_DESC_2).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MOD_PRECIO) = New CFileColumn( _
-              CampoIndex.c_MOD_PRECIO, m_Columnas(CampoIndex.c_MOD_FIN_DESC_3).Inicio + m_Columnas(CampoIndex.c_MOD_FIN_DESC_3).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_MOD_PRECIO, m_Columnas(CampoIndex.c_MOD_FIN_DESC_3).Posicion + m_Columnas(CampoIndex.c_MOD_FIN_DESC_3).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MOD_LINEA_DESC_1) = New CFileColumn( _
-              CampoIndex.c_MOD_LINEA_DESC_1, m_Columnas(CampoIndex.c_MOD_PRECIO).Inicio + m_Columnas(CampoIndex.c_MOD_PRECIO).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_MOD_LINEA_DESC_1, m_Columnas(CampoIndex.c_MOD_PRECIO).Posicion + m_Columnas(CampoIndex.c_MOD_PRECIO).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MOD_LINEA_DESC_2) = New CFileColumn( _
-              CampoIndex.c_MOD_LINEA_DESC_2, m_Columnas(CampoIndex.c_MOD_LINEA_DESC_1).Inicio + m_Columnas(CampoIndex.c_MOD_LINEA_DESC_1).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_MOD_LINEA_DESC_2, m_Columnas(CampoIndex.c_MOD_LINEA_DESC_1).Posicion + m_Columnas(CampoIndex.c_MOD_LINEA_DESC_1).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MOD_LINEA_DESC_3) = New CFileColumn( _
-              CampoIndex.c_MOD_LINEA_DESC_3, m_Columnas(CampoIndex.c_MOD_LINEA_DESC_2).Inicio + m_Columnas(CampoIndex.c_MOD_LINEA_DESC_2).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_MOD_LINEA_DESC_3, m_Columnas(CampoIndex.c_MOD_LINEA_DESC_2).Posicion + m_Columnas(CampoIndex.c_MOD_LINEA_DESC_2).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_OBSERV_LINEAS) = New CFileColumn( _
-              CampoIndex.c_OBSERV_LINEAS, m_Columnas(CampoIndex.c_MOD_LINEA_DESC_3).Inicio + m_Columnas(CampoIndex.c_MOD_LINEA_DESC_3).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_OBSERV_LINEAS, m_Columnas(CampoIndex.c_MOD_LINEA_DESC_3).Posicion + m_Columnas(CampoIndex.c_MOD_LINEA_DESC_3).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_OBSERV_FIN) = New CFileColumn( _
-              CampoIndex.c_OBSERV_FIN, m_Columnas(CampoIndex.c_OBSERV_LINEAS).Inicio + m_Columnas(CampoIndex.c_OBSERV_LINEAS).Longitud, 1, DbType.String, True, "M")
+              CampoIndex.c_OBSERV_FIN, m_Columnas(CampoIndex.c_OBSERV_LINEAS).Posicion + m_Columnas(CampoIndex.c_OBSERV_LINEAS).Ancho, 1, DbType.String, True, "M")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_UNID_VENTA) = New CFileColumn( _
-              CampoIndex.c_UNID_VENTA, m_Columnas(CampoIndex.c_OBSERV_FIN).Inicio + m_Columnas(CampoIndex.c_OBSERV_FIN).Longitud, 1, DbType.String, True, "2")
+              CampoIndex.c_UNID_VENTA, m_Columnas(CampoIndex.c_OBSERV_FIN).Posicion + m_Columnas(CampoIndex.c_OBSERV_FIN).Ancho, 1, DbType.String, True, "2")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_DEVOL_1) = New CFileColumn( _
-              CampoIndex.c_DEVOL_1, m_Columnas(CampoIndex.c_UNID_VENTA).Inicio + m_Columnas(CampoIndex.c_UNID_VENTA).Longitud, 1, DbType.String, True, "1")
+              CampoIndex.c_DEVOL_1, m_Columnas(CampoIndex.c_UNID_VENTA).Posicion + m_Columnas(CampoIndex.c_UNID_VENTA).Ancho, 1, DbType.String, True, "1")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_DEVOL_2) = New CFileColumn( _
-              CampoIndex.c_DEVOL_2, m_Columnas(CampoIndex.c_DEVOL_1).Inicio + m_Columnas(CampoIndex.c_DEVOL_1).Longitud, 1, DbType.String, True, "2")
+              CampoIndex.c_DEVOL_2, m_Columnas(CampoIndex.c_DEVOL_1).Posicion + m_Columnas(CampoIndex.c_DEVOL_1).Ancho, 1, DbType.String, True, "2")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_DEVOL_3) = New CFileColumn( _
-              CampoIndex.c_DEVOL_3, m_Columnas(CampoIndex.c_DEVOL_2).Inicio + m_Columnas(CampoIndex.c_DEVOL_2).Longitud, 1, DbType.String, True, "3")
+              CampoIndex.c_DEVOL_3, m_Columnas(CampoIndex.c_DEVOL_2).Posicion + m_Columnas(CampoIndex.c_DEVOL_2).Ancho, 1, DbType.String, True, "3")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_DEVOL_4) = New CFileColumn( _
-              CampoIndex.c_DEVOL_4, m_Columnas(CampoIndex.c_DEVOL_3).Inicio + m_Columnas(CampoIndex.c_DEVOL_3).Longitud, 1, DbType.String, True, "4")
+              CampoIndex.c_DEVOL_4, m_Columnas(CampoIndex.c_DEVOL_3).Posicion + m_Columnas(CampoIndex.c_DEVOL_3).Ancho, 1, DbType.String, True, "4")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_DEVOL_5) = New CFileColumn( _
-             CampoIndex.c_DEVOL_5, m_Columnas(CampoIndex.c_DEVOL_4).Inicio + m_Columnas(CampoIndex.c_DEVOL_4).Longitud, 1, DbType.String, True, "")
+             CampoIndex.c_DEVOL_5, m_Columnas(CampoIndex.c_DEVOL_4).Posicion + m_Columnas(CampoIndex.c_DEVOL_4).Ancho, 1, DbType.String, True, "")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_DEVOL_6) = New CFileColumn( _
-             CampoIndex.c_DEVOL_6, m_Columnas(CampoIndex.c_DEVOL_5).Inicio + m_Columnas(CampoIndex.c_DEVOL_5).Longitud, 1, DbType.String, True, "")
+             CampoIndex.c_DEVOL_6, m_Columnas(CampoIndex.c_DEVOL_5).Posicion + m_Columnas(CampoIndex.c_DEVOL_5).Ancho, 1, DbType.String, True, "")
             ' 10 Alfabéticos ------------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_L_PRECIO) = New CFileColumn( _
-             CampoIndex.c_L_PRECIO, m_Columnas(CampoIndex.c_DEVOL_6).Inicio + m_Columnas(CampoIndex.c_DEVOL_6).Longitud, 10, DbType.String, True, "Precio")
+             CampoIndex.c_L_PRECIO, m_Columnas(CampoIndex.c_DEVOL_6).Posicion + m_Columnas(CampoIndex.c_DEVOL_6).Ancho, 10, DbType.String, True, "Precio")
             ' 10 Alfabéticos ------------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_L_DESC_1) = New CFileColumn( _
-             CampoIndex.c_L_DESC_1, m_Columnas(CampoIndex.c_L_PRECIO).Inicio + m_Columnas(CampoIndex.c_L_PRECIO).Longitud, 10, DbType.String, True, "D")
+             CampoIndex.c_L_DESC_1, m_Columnas(CampoIndex.c_L_PRECIO).Posicion + m_Columnas(CampoIndex.c_L_PRECIO).Ancho, 10, DbType.String, True, "D")
             ' 10 Alfabéticos ------------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_L_DESC_2) = New CFileColumn( _
-             CampoIndex.c_L_DESC_2, m_Columnas(CampoIndex.c_L_DESC_1).Inicio + m_Columnas(CampoIndex.c_L_DESC_1).Longitud, 10, DbType.String, True, "D%")
+             CampoIndex.c_L_DESC_2, m_Columnas(CampoIndex.c_L_DESC_1).Posicion + m_Columnas(CampoIndex.c_L_DESC_1).Ancho, 10, DbType.String, True, "D%")
             ' 10 Alfabéticos ------------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_L_DESC_3) = New CFileColumn( _
-             CampoIndex.c_L_DESC_3, m_Columnas(CampoIndex.c_L_DESC_2).Inicio + m_Columnas(CampoIndex.c_L_DESC_2).Longitud, 10, DbType.String, True, "D%")
+             CampoIndex.c_L_DESC_3, m_Columnas(CampoIndex.c_L_DESC_2).Posicion + m_Columnas(CampoIndex.c_L_DESC_2).Ancho, 10, DbType.String, True, "D%")
             ' 10 Alfabéticos ------------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_L_UNID_1) = New CFileColumn( _
-             CampoIndex.c_L_UNID_1, m_Columnas(CampoIndex.c_L_DESC_3).Inicio + m_Columnas(CampoIndex.c_L_DESC_3).Longitud, 10, DbType.String, True, "Cajas")
+             CampoIndex.c_L_UNID_1, m_Columnas(CampoIndex.c_L_DESC_3).Posicion + m_Columnas(CampoIndex.c_L_DESC_3).Ancho, 10, DbType.String, True, "Cajas")
             ' 10 Alfabéticos ------------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_L_UNID_2) = New CFileColumn( _
-             CampoIndex.c_L_UNID_2, m_Columnas(CampoIndex.c_L_UNID_1).Inicio + m_Columnas(CampoIndex.c_L_UNID_1).Longitud, 10, DbType.String, True, "Unidades")
+             CampoIndex.c_L_UNID_2, m_Columnas(CampoIndex.c_L_UNID_1).Posicion + m_Columnas(CampoIndex.c_L_UNID_1).Ancho, 10, DbType.String, True, "Unidades")
             ' 10 Alfabéticos ------------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_L_UNID_3) = New CFileColumn( _
-             CampoIndex.c_L_UNID_3, m_Columnas(CampoIndex.c_L_UNID_2).Inicio + m_Columnas(CampoIndex.c_L_UNID_2).Longitud, 10, DbType.String, True, "Peso")
+             CampoIndex.c_L_UNID_3, m_Columnas(CampoIndex.c_L_UNID_2).Posicion + m_Columnas(CampoIndex.c_L_UNID_2).Ancho, 10, DbType.String, True, "Peso")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_IMPRIMIR) = New CFileColumn( _
-             CampoIndex.c_IMPRIMIR, m_Columnas(CampoIndex.c_L_UNID_3).Inicio + m_Columnas(CampoIndex.c_L_UNID_3).Longitud, 1, DbType.String, True, "3")
+             CampoIndex.c_IMPRIMIR, m_Columnas(CampoIndex.c_L_UNID_3).Posicion + m_Columnas(CampoIndex.c_L_UNID_3).Ancho, 1, DbType.String, True, "3")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_DEJAR_ABIERTA) = New CFileColumn( _
-             CampoIndex.c_DEJAR_ABIERTA, m_Columnas(CampoIndex.c_IMPRIMIR).Inicio + m_Columnas(CampoIndex.c_IMPRIMIR).Longitud, 1, DbType.String, True, "3")
+             CampoIndex.c_DEJAR_ABIERTA, m_Columnas(CampoIndex.c_IMPRIMIR).Posicion + m_Columnas(CampoIndex.c_IMPRIMIR).Ancho, 1, DbType.String, True, "3")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_MODIFICAR) = New CFileColumn( _
-             CampoIndex.c_MODIFICAR, m_Columnas(CampoIndex.c_DEJAR_ABIERTA).Inicio + m_Columnas(CampoIndex.c_DEJAR_ABIERTA).Longitud, 1, DbType.String, True, "3")
+             CampoIndex.c_MODIFICAR, m_Columnas(CampoIndex.c_DEJAR_ABIERTA).Posicion + m_Columnas(CampoIndex.c_DEJAR_ABIERTA).Ancho, 1, DbType.String, True, "3")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_ANULAR) = New CFileColumn( _
-             CampoIndex.c_ANULAR, m_Columnas(CampoIndex.c_MODIFICAR).Inicio + m_Columnas(CampoIndex.c_MODIFICAR).Longitud, 1, DbType.String, True, "3")
+             CampoIndex.c_ANULAR, m_Columnas(CampoIndex.c_MODIFICAR).Posicion + m_Columnas(CampoIndex.c_MODIFICAR).Ancho, 1, DbType.String, True, "3")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_CONFIRMAR) = New CFileColumn( _
-             CampoIndex.c_CONFIRMAR, m_Columnas(CampoIndex.c_ANULAR).Inicio + m_Columnas(CampoIndex.c_ANULAR).Longitud, 1, DbType.String, True, "3")
+             CampoIndex.c_CONFIRMAR, m_Columnas(CampoIndex.c_ANULAR).Posicion + m_Columnas(CampoIndex.c_ANULAR).Ancho, 1, DbType.String, True, "3")
             ' Numerico (4 Enteros) ------------------------------------------------------------------>
 
             m_Columnas(CampoIndex.c_NUM_COPIAS) = New CFileColumn( _
-             CampoIndex.c_NUM_COPIAS, m_Columnas(CampoIndex.c_CONFIRMAR).Inicio + m_Columnas(CampoIndex.c_CONFIRMAR).Longitud, 4, DbType.Int32, True, "1")
+             CampoIndex.c_NUM_COPIAS, m_Columnas(CampoIndex.c_CONFIRMAR).Posicion + m_Columnas(CampoIndex.c_CONFIRMAR).Ancho, 4, DbType.Int32, True, "1")
             ' 2 Alfabéticos ------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_CALCULOS_PESOS) = New CFileColumn( _
-             CampoIndex.c_CALCULOS_PESOS, m_Columnas(CampoIndex.c_NUM_COPIAS).Inicio + m_Columnas(CampoIndex.c_NUM_COPIAS).Longitud, 2, DbType.String, True)
+             CampoIndex.c_CALCULOS_PESOS, m_Columnas(CampoIndex.c_NUM_COPIAS).Posicion + m_Columnas(CampoIndex.c_NUM_COPIAS).Ancho, 2, DbType.String, True)
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_FIRMA) = New CFileColumn( _
-            CampoIndex.c_FIRMA, m_Columnas(CampoIndex.c_CALCULOS_PESOS).Inicio + m_Columnas(CampoIndex.c_CALCULOS_PESOS).Longitud, 1, DbType.String, True, "3")
+            CampoIndex.c_FIRMA, m_Columnas(CampoIndex.c_CALCULOS_PESOS).Posicion + m_Columnas(CampoIndex.c_CALCULOS_PESOS).Ancho, 1, DbType.String, True, "3")
             ' 1 Alfabético -------------------------------------------------------------------------->
 
             m_Columnas(CampoIndex.c_TARIFA) = New CFileColumn( _
-            CampoIndex.c_TARIFA, m_Columnas(CampoIndex.c_FIRMA).Inicio + m_Columnas(CampoIndex.c_FIRMA).Longitud, 1, DbType.String, True, "N")
+            CampoIndex.c_TARIFA, m_Columnas(CampoIndex.c_FIRMA).Posicion + m_Columnas(CampoIndex.c_FIRMA).Ancho, 1, DbType.String, True, "N")
+            ' 1 Alfabético: unidades de venta (flags CTools.eUnidadVenta) ------------------------->
 
-            ' This comes after every column is defined, so the whole 158-position layout is known
+            m_Columnas(CampoIndex.c_UNIDAD_VENTA) = New CFileColumn( _
+            CampoIndex.c_UNIDAD_VENTA, m_Columnas(CampoIndex.c_TARIFA).Posicion + m_Columnas(CampoIndex.c_TARIFA).Ancho, 1, DbType.String, True, "2")
+            ' 1 Alfabético: "I" ignora el descuento ---------------------------------------------->
+
+            m_Columnas(CampoIndex.c_USA_DESCUENTO_1) = New CFileColumn( _
+            CampoIndex.c_USA_DESCUENTO_1, m_Columnas(CampoIndex.c_UNIDAD_VENTA).Posicion + m_Columnas(CampoIndex.c_UNIDAD_VENTA).Ancho, 1, DbType.String, True, "S")
+            ' 1 Alfabético -------------------------------------------------------------------------->
+
+            m_Columnas(CampoIndex.c_USA_DESCUENTO_2) = New CFileColumn( _
+            CampoIndex.c_USA_DESCUENTO_2, m_Columnas(CampoIndex.c_USA_DESCUENTO_1).Posicion + m_Columnas(CampoIndex.c_USA_DESCUENTO_1).Ancho, 1, DbType.String, True, "S")
+            ' 1 Alfabético -------------------------------------------------------------------------->
+
+            m_Columnas(CampoIndex.c_USA_DESCUENTO_3) = New CFileColumn( _
+            CampoIndex.c_USA_DESCUENTO_3, m_Columnas(CampoIndex.c_USA_DESCUENTO_2).Posicion + m_Columnas(CampoIndex.c_USA_DESCUENTO_2).Ancho, 1, DbType.String, True, "S")
+            ' 10 Alfabéticos ------------------------------------------------------------------------>
+
+            m_Columnas(CampoIndex.c_TEXTO_UNIDAD_1) = New CFileColumn( _
+            CampoIndex.c_TEXTO_UNIDAD_1, m_Columnas(CampoIndex.c_USA_DESCUENTO_3).Posicion + m_Columnas(CampoIndex.c_USA_DESCUENTO_3).Ancho, 10, DbType.String, True, "Cajas")
+            ' 10 Alfabéticos ------------------------------------------------------------------------>
+
+            m_Columnas(CampoIndex.c_TEXTO_UNIDAD_2) = New CFileColumn( _
+            CampoIndex.c_TEXTO_UNIDAD_2, m_Columnas(CampoIndex.c_TEXTO_UNIDAD_1).Posicion + m_Columnas(CampoIndex.c_TEXTO_UNIDAD_1).Ancho, 10, DbType.String, True, "Unidades")
+            ' 10 Alfabéticos ------------------------------------------------------------------------>
+
+            m_Columnas(CampoIndex.c_TEXTO_UNIDAD_3) = New CFileColumn( _
+            CampoIndex.c_TEXTO_UNIDAD_3, m_Columnas(CampoIndex.c_TEXTO_UNIDAD_2).Posicion + m_Columnas(CampoIndex.c_TEXTO_UNIDAD_2).Ancho, 10, DbType.String, True, "Peso")
+
+            ' This comes after every column is defined, so the whole 192-position layout is known
             ' at this point.
             TamanoRegistro(m_TamanoReg)
 

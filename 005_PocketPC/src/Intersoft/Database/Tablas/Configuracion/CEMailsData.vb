@@ -7,7 +7,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
   ''' string column and is kept ordered, so it can be searched by binary search.
   ''' </summary>
   Public Class CEmailsData
-    Inherits Database.Tables.File.CFileTable
+    Inherits Database.CFileTable
     Public Enum CampoIndex As Integer
       c_EMAIL = 0
     End Enum
@@ -35,12 +35,12 @@ Namespace Intersoft.Database.Tablas.Configuracion
       MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, False)
       Dim pError As New Errors.CErrorDesc
       ReDim m_Columnas(1) ' Creamos el array de columnas
-      m_Columnas(0) = New Database.Tables.File.CFileColumn(0, 0, 50, DbType.String, True)
+      m_Columnas(0) = New Database.CFileColumn(0, 0, 50, DbType.String, True)
       Me.TamanoRegistro(m_TamanoReg)
       ReDim m_DBIndex(1) 'Creamos el array de índices
       ' The clustered index and the search object on the e-mail column are what GuardarValor uses
       ' to find and to place rows.
-      m_DBIndex(0) = New Database.Tables.File.CClusteredIndex(Me)
+      m_DBIndex(0) = New Database.CClusteredIndex(Me)
 
       ' Objetos de búsqueda
       m_BusquedaCodigo = New Database.Busqueda.CBusquedaCampo(m_Columnas(CampoIndex.c_EMAIL))
@@ -79,7 +79,7 @@ Namespace Intersoft.Database.Tablas.Configuracion
         ' OpenOrCreate creates the file on the first save.
         pError = oEMA.AbrirFichero(True, FileMode.OpenOrCreate)
         If pError.IsError Then Return pError
-        Dim oRow As Database.Tables.File.CFileRow = Nothing
+        Dim oRow As Database.CFileRow = Nothing
         oEMA.ObjetoBusquedaDicotomica.Valor = strEmail
         pError = oEMA.BusquedaDicotomica(oEMA.ObjetoBusquedaDicotomica, oRow)
         If pError.IsError Then Return pError

@@ -1,0 +1,443 @@
+Imports PocketPC.Intersoft.Database
+Imports PocketPC.Intersoft.Database.Tablas.Configuracion
+Imports PocketPC.Intersoft.Database.Tablas.Importacion
+Imports PocketPC.Intersoft.Errors
+Imports PocketPC.Intersoft.Tools
+Imports PocketPC.Intersoft.Preventa.Config
+Imports Temporales = PocketPC.Intersoft.Database.Tablas.Temporales
+Imports Exportacion = PocketPC.Intersoft.Database.Tablas.Exportacion
+
+Namespace Intersoft.Preventa
+''' <summary>
+''' The sales note being entered on the sale screen (frmVenta): its header row in the working
+''' header table (Temporales.CNotaCabeceraData, NCT&lt;emp&gt;.TMP), its own line table
+''' (Temporales.CNotaLineaData, kept open while the note lives), the note type row it follows, its
+''' client and supplier rows, and the screen mode of its note type.
+''' </summary>
+Public Class CNota
+
+    Private m_drCabecera As CFileRow
+    Private m_objLineas As Temporales.CNotaLineaData
+    Private m_drTipoNota As CFileRow
+    Private m_drCliente As CFileRow
+    Private m_drProveedor As CFileRow
+    Private m_objModoPresentacion As CModoDatoGrupo
+
+#Region "Propiedades"
+
+    ''' <summary>
+    ''' The note type row (CTipoNotaData) of the note.
+    ''' </summary>
+    Public ReadOnly Property ConfigTipoNota() As CFileRow
+        Get
+            Return m_drTipoNota
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The client row (CClienteData).
+    ''' </summary>
+    Public ReadOnly Property Cliente() As CFileRow
+        Get
+            Return m_drCliente
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The supplier row (CProveedorData) of an indirect note; Nothing for the other notes.
+    ''' </summary>
+    Public ReadOnly Property Proveedor() As CFileRow
+        Get
+            Return m_drProveedor
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The screen mode of the note type (labels, visible and editable fields).
+    ''' </summary>
+    Public ReadOnly Property ModoPresentacion() As CModoDatoGrupo
+        Get
+            Return m_objModoPresentacion
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The note's line table, open; NumRegistros is the number of lines.
+    ''' </summary>
+    Public ReadOnly Property Lineas() As Temporales.CNotaLineaData
+        Get
+            Return m_objLineas
+        End Get
+    End Property
+
+#End Region
+
+#Region "Constructores"
+
+    ''' <summary>
+    ''' Starts a new note of type objTipoNota for the client (and, on indirect notes, the supplier):
+    ''' the header gets the next note ID, the next number of the type's counter and the client,
+    ''' type, supplier and order data, and is added to the working header table; the note's line
+    ''' table is created empty. A failure throws.
+    ''' </summary>
+    Public Sub New(ByVal objTipoNota As CFileRow, _
+                   ByVal drCliente As CFileRow, _
+                   ByVal drProveedor As CFileRow, _
+                   ByVal NumPedido As String, _
+                   ByVal SuPedido As String, _
+                   ByVal SuProveedor As String)
+        Dim oError As IErrorDesc
+        Const cFunctionName As String = "CNota::New()"
+
+        m_drTipoNota = objTipoNota
+        m_drCliente = drCliente
+        m_drProveedor = drProveedor
+
+        oError = CrearCabecera(NumPedido, SuPedido, SuProveedor)
+        If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
+
+        oError = Inicializar()
+        If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
+    End Sub
+
+    ''' <summary>
+    ''' Loads the stored note with this ID: its header, note type, client, supplier (when the header
+    ''' names one) and line table. A failure, or a note, type or client that is not found, throws.
+    ''' </summary>
+    Public Sub New(ByVal IDNota As Integer)
+        Dim oError As IErrorDesc
+        Const cFunctionName As String = "CNota::New(IDNota)"
+
+        oError = CargarCabecera(IDNota)
+        If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
+
+        oError = Inicializar()
+        If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
+    End Sub
+
+    ''' <summary>
+    ''' Closes the line table. The note stays stored.
+    ''' </summary>
+    Public Sub Dispose()
+        If Not m_objLineas Is Nothing Then
+            m_objLineas.Dispose()
+            m_objLineas = Nothing
+        End If
+    End Sub
+
+#End Region
+
+#Region "Metodos"
+
+    ''' <summary>
+    ''' Whether the note's supplier may sell to the note's client (CExclusividad: only indirect
+    ''' notes are restricted).
+    ''' </summary>
+    Public Function SePuedeVenderACliente(ByRef bPuedeVender As Boolean) As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::SePuedeVenderACliente()"
+        Dim objExclusividad As CExclusividad
+
+        Try
+            objExclusividad = New CExclusividad(m_drProveedor, m_drTipoNota, m_drCliente)
+            oError = objExclusividad.SePuedeVenderACliente(bPuedeVender)
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        End Try
+
+        Return oError
+    End Function
+
+    ''' <summary>
+    ''' Deletes the note: its header record and its line and lot files. The line table is closed.
+    ''' </summary>
+    Public Function Borrar() As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::Borrar()"
+        Dim objCabecera As Temporales.CNotaCabeceraData = Nothing
+        Dim objLotes As Temporales.CNotaLoteLineaData = Nothing
+        Dim dr As CFileRow = Nothing
+        Dim iIDNota As Integer
+
+        Try
+            iIDNota = CInt(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IDNOTA))
+
+            objCabecera = New Temporales.CNotaCabeceraData
+            ' BuscarPorID closes the file, so it is opened again for the delete.
+            oError = objCabecera.BuscarPorID(iIDNota, dr, True)
+            If oError.IsError Then Return oError
+            If Not dr Is Nothing Then
+                oError = objCabecera.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+                If oError.IsError Then Return oError
+                oError = objCabecera.Borrar(dr)
+                If oError.IsError Then Return oError
+            End If
+
+            If m_objLineas Is Nothing Then
+                m_objLineas = New Temporales.CNotaLineaData(iIDNota)
+            End If
+            oError = m_objLineas.BorrarFichero()
+            If oError.IsError Then Return oError
+
+            objLotes = New Temporales.CNotaLoteLineaData(iIDNota)
+            oError = objLotes.BorrarFichero()
+            If oError.IsError Then Return oError
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        Finally
+            If Not objCabecera Is Nothing Then
+                objCabecera.Dispose()
+                objCabecera = Nothing
+            End If
+            If Not objLotes Is Nothing Then
+                objLotes.Dispose()
+                objLotes = Nothing
+            End If
+        End Try
+
+        Return oError
+    End Function
+
+    ''' <summary>
+    ''' Whether the print file of a note exists. The note's document is kept in the temporary folder
+    ''' as "NV" + company code + the digits of the note number + the note type + ".INF" (the load
+    ''' notes of frmVerNotasCarga use "NC" the same way); FicheroImpresion returns its full path and
+    ''' NombreFichero its name. drCabeceraNota is a header of the finished notes
+    ''' (Exportacion.CNotaCabeceraData: number 1, type 2), or with bTemporales = True a working
+    ''' header (Temporales.CNotaCabeceraData: number 4, type 5). Any failure counts as no file.
+    ''' </summary>
+    Public Shared Function ExisteFicheroTemporalImpresion(ByVal drCabeceraNota As CFileRow, _
+                                                          Optional ByVal bTemporales As Boolean = False, _
+                                                          Optional ByRef FicheroImpresion As String = Nothing, _
+                                                          Optional ByRef NombreFichero As String = Nothing, _
+                                                          Optional ByRef TipoNota As String = Nothing) As Boolean
+        Dim NumNota As String
+        Dim Buffer As New System.Text.StringBuilder(20)
+        Dim i As Integer
+
+        Try
+            If bTemporales Then
+                NumNota = CStr(drCabeceraNota.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NUM_NOTA)).Trim
+                TipoNota = CStr(drCabeceraNota.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_TIPO_NOTA)).Trim
+            Else
+                NumNota = CStr(drCabeceraNota.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_NUM_NOTA)).Trim
+                TipoNota = CStr(drCabeceraNota.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_COD_TIPO_NOTA)).Trim
+            End If
+
+            ' Only the digits of the number go into the name: note "A-0012" gives "0012".
+            For i = 0 To NumNota.Length - 1
+                If Char.IsDigit(NumNota.Chars(i)) Then
+                    Buffer.Append(NumNota.Chars(i))
+                End If
+            Next
+
+            NombreFichero = "NV" & CEmpresaData.CodigoEmpresa & Buffer.ToString() & TipoNota _
+                          & "." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_INFORME)
+            FicheroImpresion = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_TEMP) & NombreFichero
+
+            Return System.IO.File.Exists(FicheroImpresion)
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+#End Region
+
+#Region "Privados"
+
+    ''' <summary>
+    ''' Opens the note's line table and builds the screen mode of its note type.
+    ''' </summary>
+    Private Function Inicializar() As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::Inicializar()"
+        Dim iIDNota As Integer
+
+        Try
+            iIDNota = CInt(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IDNOTA))
+
+            m_objLineas = New Temporales.CNotaLineaData(iIDNota)
+            oError = m_objLineas.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If oError.IsError Then Return oError
+
+            oError = CModoDatoGrupo.CrearPorTipoNota(m_drTipoNota, m_objModoPresentacion)
+            If oError.IsError Then Return oError
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        End Try
+
+        Return oError
+    End Function
+
+    ''' <summary>
+    ''' Writes the header of a new note at the end of the working header table (IDs grow with the
+    ''' file, as CNotaCabeceraData.ObtenerNuevoID expects).
+    ''' </summary>
+    Private Function CrearCabecera(ByVal NumPedido As String, ByVal SuPedido As String, ByVal SuProveedor As String) As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::CrearCabecera()"
+        Dim objCabecera As Temporales.CNotaCabeceraData = Nothing
+        Dim dr As CFileRow = Nothing
+        Dim iIDNota As Integer
+        Dim strNumNota As String = ""
+        Dim bValorada As Boolean = True
+
+        Try
+            oError = CTipoNotaData.EsNotaValorada(CStr(m_drTipoNota.Value(CTipoNotaData.CampoIndex.c_CODIGO)).Trim, m_drCliente, bValorada)
+            If oError.IsError Then Return oError
+
+            oError = SiguienteNumeroNota(strNumNota)
+            If oError.IsError Then Return oError
+
+            objCabecera = New Temporales.CNotaCabeceraData
+            ' ObtenerNuevoID closes the file, so it is opened again to add the header.
+            oError = objCabecera.ObtenerNuevoID(iIDNota, True)
+            If oError.IsError Then Return oError
+            oError = objCabecera.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If oError.IsError Then Return oError
+
+            oError = objCabecera.CrearFileRow(dr)
+            If oError.IsError Then Return oError
+
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IDNOTA) = iIDNota
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_CODCLIENTE) = CStr(m_drCliente.Value(CClienteData.CampoIndex.c_CODIGO)).Trim
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NOMBRE_COMERCIAL) = CStr(m_drCliente.Value(CClienteData.CampoIndex.c_NOMBRE)).Trim
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_RAZON_SOCIAL) = CStr(m_drCliente.Value(CClienteData.CampoIndex.c_RAZON_SOCIAL)).Trim
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NUM_NOTA) = strNumNota
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_TIPO_NOTA) = CStr(m_drTipoNota.Value(CTipoNotaData.CampoIndex.c_CODIGO)).Trim
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NOM_TIPO_NOTA) = CStr(m_drTipoNota.Value(CTipoNotaData.CampoIndex.c_DESCRIPCION)).Trim
+            If Not m_drProveedor Is Nothing Then
+                dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_PROVEEDOR) = CStr(m_drProveedor.Value(CProveedorData.CampoIndex.c_CODIGO)).Trim
+                dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NOM_PROVEEDOR) = CStr(m_drProveedor.Value(CProveedorData.CampoIndex.c_RAZON_SOCIAL)).Trim
+            End If
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NUM_PEDIDO) = NumPedido
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_SU_PEDIDO) = SuPedido
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_SU_PROVEEDOR) = SuProveedor
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_FECHA) = Date.Now
+            ' notas.inf.vb prints the note without prices when this is "N".
+            dr.Value(Temporales.CNotaCabeceraData.CampoIndex.c_VALORAR_NOTA) = CConversion.FromBoolToChar(bValorada)
+
+            oError = objCabecera.AgregarAlFinal(dr)
+            If oError.IsError Then Return oError
+
+            m_drCabecera = dr
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        Finally
+            If Not objCabecera Is Nothing Then
+                objCabecera.Dispose()
+                objCabecera = Nothing
+            End If
+        End Try
+
+        Return oError
+    End Function
+
+    ''' <summary>
+    ''' Takes the next number of the note type's counter (c_COD_CONTADOR in CContadorData, CNT):
+    ''' the last number plus one, stored at once so no other note gets it. The text is the
+    ''' counter's series followed by the number, "A" and 12 giving "A12". A counter not yet in the
+    ''' table is added, starting at 1.
+    ''' </summary>
+    Private Function SiguienteNumeroNota(ByRef strNumNota As String) As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::SiguienteNumeroNota()"
+        Dim objContador As CContadorData = Nothing
+        Dim dr As CFileRow = Nothing
+        Dim strCodContador As String
+        Dim iNumero As Integer
+        Dim strSerie As String = ""
+
+        Try
+            strCodContador = CStr(m_drTipoNota.Value(CTipoNotaData.CampoIndex.c_COD_CONTADOR)).Trim
+
+            objContador = New CContadorData
+            oError = objContador.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If oError.IsError Then Return oError
+
+            oError = objContador.BuscarPorCodigo(strCodContador, dr)
+            If oError.IsError Then Return oError
+
+            If dr Is Nothing Then
+                iNumero = 1
+                oError = objContador.CrearFileRow(dr)
+                If oError.IsError Then Return oError
+                dr.Value(CContadorData.iIdContador) = strCodContador
+                dr.Value(CContadorData.iNumero) = iNumero
+                objContador.ObjetoBusquedaDicotomica.Valor = strCodContador
+                oError = objContador.InsertarOrdenado(dr, objContador.ObjetoBusquedaDicotomica, False)
+                If oError.IsError Then Return oError
+            Else
+                iNumero = CInt(dr.Value(CContadorData.iNumero)) + 1
+                strSerie = CStr(dr.Value(CContadorData.iSerie)).Trim
+                dr.Value(CContadorData.iNumero) = iNumero
+                oError = objContador.Modificar(dr)
+                If oError.IsError Then Return oError
+            End If
+
+            strNumNota = strSerie & iNumero.ToString
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        Finally
+            If Not objContador Is Nothing Then
+                objContador.Dispose()
+                objContador = Nothing
+            End If
+        End Try
+
+        Return oError
+    End Function
+
+    ''' <summary>
+    ''' Reads the header of a stored note and the rows it refers to.
+    ''' </summary>
+    Private Function CargarCabecera(ByVal IDNota As Integer) As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::CargarCabecera()"
+        Dim objCabecera As Temporales.CNotaCabeceraData = Nothing
+        Dim objTipoNota As CTipoNotaData = Nothing
+        Dim objCliente As CClienteData = Nothing
+        Dim objProveedor As CProveedorData = Nothing
+        Dim strCodigo As String
+
+        Try
+            objCabecera = New Temporales.CNotaCabeceraData
+            oError = objCabecera.BuscarPorID(IDNota, m_drCabecera, True)
+            If oError.IsError Then Return oError
+            If m_drCabecera Is Nothing Then Throw New Exception("No se encontro la nota con id: '" & IDNota & "'")
+
+            strCodigo = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_TIPO_NOTA)).Trim
+            objTipoNota = New CTipoNotaData
+            oError = objTipoNota.BuscarPorCodigo(strCodigo, m_drTipoNota, True)
+            If oError.IsError Then Return oError
+            If m_drTipoNota Is Nothing Then Throw New Exception("No se encontro el tipo de nota con codigo: '" & strCodigo & "'")
+
+            strCodigo = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_CODCLIENTE)).Trim
+            objCliente = New CClienteData
+            oError = objCliente.BuscarPorCodigo(strCodigo, m_drCliente, True)
+            If oError.IsError Then Return oError
+            If m_drCliente Is Nothing Then Throw New Exception("No se encontro el cliente con codigo: '" & strCodigo & "'")
+
+            m_drProveedor = Nothing
+            strCodigo = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_PROVEEDOR)).Trim
+            If strCodigo.Length > 0 Then
+                objProveedor = New CProveedorData
+                oError = objProveedor.BuscarPorCodigo(strCodigo, m_drProveedor, True)
+                If oError.IsError Then Return oError
+            End If
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        Finally
+            If Not objCabecera Is Nothing Then objCabecera.Dispose()
+            If Not objTipoNota Is Nothing Then objTipoNota.Dispose()
+            If Not objCliente Is Nothing Then objCliente.Dispose()
+            If Not objProveedor Is Nothing Then objProveedor.Dispose()
+        End Try
+
+        Return oError
+    End Function
+
+#End Region
+
+End Class
+End Namespace
