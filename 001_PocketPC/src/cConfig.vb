@@ -98,7 +98,7 @@ Public Class cConfig
             m_objXMLDoc = Nothing
             m_objXMLDoc = New XmlDocument
 
-            objFile = New IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly.GetName().CodeBase)
+            objFile = New IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly.Location)
             'Cargamos el fichero PID de la empresa
             Dim nombrefichero As String = objFile.Name.Substring(0, objFile.Name.Length - 4)
             l_PathPIDEmp = objFile.DirectoryName & "\" & nombrefichero & Empresa & ".PID"

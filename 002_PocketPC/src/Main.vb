@@ -289,7 +289,7 @@ Public Class CInformeCliente
         wCab.Append("       " & _
             Configuracion.CAgenteData.CodigoAgente & "  " & _
             Configuracion.CAgenteData.NombreAgente & "        " & _
-            Format(Now, "dd/MM/yyyy hh:mm") & vbCrLf)
+            Format(Now, "dd/MM/yyyy HH:mm") & vbCrLf)
         wCab.Append(New String("-"c, 60) & vbCrLf)
 
         Return wCab.ToString
@@ -399,7 +399,7 @@ Public Class CInformeArticulo
         wCab.Append("  " & _
             Configuracion.CAgenteData.CodigoAgente & " " & _
             Configuracion.CAgenteData.NombreAgente & "    " & _
-            Format(Now, "dd/MM/yyyy hh:mm") & vbCrLf)
+            Format(Now, "dd/MM/yyyy HH:mm") & vbCrLf)
         wCab.Append(New String("-"c, 60) & vbCrLf)
         ' Column layout for the second line of each item. It uses 7 characters of family, six
         ' price columns of 8 and one of 5: 7 + 48 + 5 = 60.
@@ -511,7 +511,7 @@ Public Class CInformeFamilia
         wCab.Append("       " & _
             Configuracion.CAgenteData.CodigoAgente & "  " & _
             Configuracion.CAgenteData.NombreAgente & "        " & _
-            Format(Now, "dd/MM/yyyy hh:mm") & vbCrLf)
+            Format(Now, "dd/MM/yyyy HH:mm") & vbCrLf)
         wCab.Append(New String("-"c, 60) & vbCrLf)
         wCab.Append("CODIGO              DESCRIPCION" & vbCrLf)
         wCab.Append("------- -------------------------------" & vbCrLf)
@@ -609,7 +609,7 @@ Public Class CInformeProveedor
         wCab.Append("       " & _
             Configuracion.CAgenteData.CodigoAgente & "  " & _
             Configuracion.CAgenteData.NombreAgente & "        " & _
-            Format(Now, "dd/MM/yyyy hh:mm") & vbCrLf)
+            Format(Now, "dd/MM/yyyy HH:mm") & vbCrLf)
         wCab.Append(New String("-"c, 60) & vbCrLf)
 
         Return wCab.ToString

@@ -114,7 +114,7 @@ Public Class cConfig
             m_objXMLDoc = Nothing
 
             m_objXMLDoc = New XmlDocument
-            FileInf = New System.IO.FileInfo(Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+            FileInf = New System.IO.FileInfo(Reflection.Assembly.GetExecutingAssembly.Location)
 
             ' The template lies next to the assembly. For App.exe and company 01 the first try is
             ' App01.PID, and the fallback is App.PID. The two Substring lengths differ because the

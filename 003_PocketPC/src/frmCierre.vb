@@ -170,10 +170,11 @@ Partial Public Class frmCierre
             If nBorrados < 0 Then nBorrados = 0
 
             Dim sDirBackup As String = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VentaBackup)
-            ' Example: backup dir + company code + "yyMMdd - hhmmss" + "\". The trailing backslash
+            ' Example: backup dir + company code + "yyMMdd - HHmmss" + "\". The trailing backslash
             ' is kept because file names are appended by plain concatenation. Directory.Exists
-            ' gets the path without it.
-            Dim sDirFirmaBackup As String = sDirBackup & CEmpresaData.CodigoEmpresa & Date.Now.ToString("yyMMdd - hhmmss") & "\"
+            ' gets the path without it. The 24-hour clock keeps the names in date order, which the
+            ' pruning below and frmSelBackup rely on.
+            Dim sDirFirmaBackup As String = sDirBackup & CEmpresaData.CodigoEmpresa & Date.Now.ToString("yyMMdd - HHmmss") & "\"
             Dim sDirVentas As String = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VENTA)
             Dim sDirTemp As String = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_TEMP)
 
@@ -211,7 +212,8 @@ Partial Public Class frmCierre
             Directory.CreateDirectory(sDirFirmaBackup)
 
             dirinfo = New DirectoryInfo(CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_FIRMA))
-            arFiles = dirinfo.GetFiles(CEmpresaData.CodigoEmpresa & "*.bmp")
+            ' The signatures are written as <emp>....BMP; the pattern's case counts on Linux.
+            arFiles = dirinfo.GetFiles(CEmpresaData.CodigoEmpresa & "*." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_FIRMA))
 
             For Each f In arFiles
                 ' Signature bitmaps are moved, not copied, so they leave the signature directory.

@@ -221,7 +221,9 @@ Partial Public Class frmMantConexion
                     Dim Valor As String
                     Valor = CStr(dr(8)).Trim()
                     If Valor.Length = 0 OrElse Me.cbConexion.Items.Count = 1 Then
-                        Me.cbConexion.SelectedItem = 0
+                        ' The "<Sin Conexion>" entry. (SelectedItem = 0 looked for an item 0: none,
+                        ' and Mono then clears the selection, which GrabarLinea cannot save.)
+                        Me.cbConexion.SelectedIndex = 0
                     Else
                         ' If the stored entry is not among the enumerated dial-up entries, the
                         ' selection is left as it was.
@@ -312,9 +314,9 @@ Partial Public Class frmMantConexion
 
     Public Sub evEnumEntries(ByVal iEntry As Int32, ByVal iNumEntries As Int32, ByVal strEntry As String)
         Dim cError As New CErrorDesc
-        ' strEntry must not be empty, or Substring throws. Entries starting with a backtick or
-        ' a NUL character are skipped.
-        If Not strEntry.Substring(0, 1) = "`" And Not Asc(strEntry.Substring(0, 1)) = 0 Then Me.cbConexion.Items.Add(strEntry)
+        ' With no entries CRas raises this once with an empty name, which adds nothing. Entries
+        ' starting with a backtick or a NUL character are skipped.
+        If strEntry.Length > 0 AndAlso Not strEntry.Substring(0, 1) = "`" AndAlso Not Asc(strEntry.Substring(0, 1)) = 0 Then Me.cbConexion.Items.Add(strEntry)
     End Sub
 #End Region
 
@@ -328,7 +330,8 @@ Partial Public Class frmMantConexion
         Else
             ' A new row is created only when none was loaded. Otherwise the loaded row is
             ' overwritten in place.
-            If Me.dr Is Nothing Then
+            Dim bNuevo As Boolean = Me.dr Is Nothing
+            If bNuevo Then
                 Me.ce = db.CrearFileRow(Me.dr)
             End If
             ' Columns 2 and 4 are written empty. The user goes to column 10 and the address to
@@ -360,9 +363,10 @@ Partial Public Class frmMantConexion
             End If
 
             db.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
-            ' Column 0, the padded code, is the key for the ordered insert.
+            ' Column 0, the padded code, is the key for the ordered insert. A loaded row keeps its
+            ' position: the insert would refuse it as a duplicate.
             bc.Valor = Me.dr(bc.Columna.Index)
-            db.InsertarOrdenado(Me.dr, bc, False)
+            If bNuevo Then db.InsertarOrdenado(Me.dr, bc, False) Else db.Modificar(Me.dr)
             db.CerrarFichero()
 
             Me.ActivarControles(False)

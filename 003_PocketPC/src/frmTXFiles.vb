@@ -19,6 +19,9 @@ Public Class frmTXFiles
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
+        ' The screen's controls are updated through Invoke, from here on and from the transfer
+        ' threads, which needs the window to exist before MostrarForm shows it.
+        Dim hWnd As IntPtr = Handle
         InicializarDisposicionControles()
         Traducir(cmdCancelar, "Cancelar")
         Traducir(Me, "Progreso de la Transferencia")
@@ -1208,7 +1211,7 @@ Public Class frmTXFiles
             End If
         End Sub
         Public Sub Write(ByVal strTexto As String)
-            Dim objStream As New System.IO.FileStream(m_strNombreFicheroOrigen, System.IO.FileMode.Append, System.IO.FileAccess.ReadWrite, System.IO.FileShare.Read)
+            Dim objStream As New System.IO.FileStream(m_strNombreFicheroOrigen, System.IO.FileMode.Append, System.IO.FileAccess.Write, System.IO.FileShare.Read)
 
             Dim writer As New System.IO.StreamWriter(objStream, New System.Text.ASCIIEncoding())
             objStream.Seek(0, System.IO.SeekOrigin.End)

@@ -91,7 +91,7 @@ Public Class cConfig
             m_objXMLDoc = Nothing
             m_objXMLDoc = New Xml.XmlDocument
 
-            fiInfo = New System.IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+            fiInfo = New System.IO.FileInfo(System.Reflection.Assembly.GetExecutingAssembly.Location)
 
             ' Drops the last four characters of the executable name (the dot and extension)
             ' and adds the company code. "App.exe" with company "01" gives "App01.PID".

@@ -81,6 +81,11 @@ Partial Public Class frmContadores
             m_drContador.Value(CContadorData.iNumero) = CType(txtContador.Text, Integer)
             ' Serie is stored trimmed, so leading or trailing blanks never reach the row.
             m_drContador.Value(CContadorData.iSerie) = txtSerie.Text.Trim
+            ' The row goes back to its own place in the counters file.
+            ErrDesc = Tabla.AbrirFichero(True, System.IO.FileMode.Open)
+            If Not ErrDesc.IsError Then ErrDesc = Tabla.Modificar(m_drContador)
+            Tabla.Dispose()
+            ErrDesc.MsgBoxError()
 
             ' Focus goes back to the list so the next document type can be picked.
             lstTipoContador.Focus()
@@ -155,8 +160,8 @@ Partial Public Class frmContadores
                 Tabla.LeerAleatorio(i, dr)
                 If dr Is Nothing Then Exit Do
 
-                Id = CType(dr.Value(CTipoNotaData.iIdTipoNota), String).Trim
-                desc = CType(dr.Value(CTipoNotaData.iDescripccion), String).Trim
+                Id = CType(dr.Value(CContadorData.iIdContador), String).Trim
+                desc = CType(dr.Value(CContadorData.iDescripcion), String).Trim
 
                 ' Type ids below 11 are listed only when ExisteTipoNota sets bExiste; ids of 11
                 ' and up are always listed. A non-numeric Id makes CType throw, and the Catch
@@ -200,10 +205,11 @@ Partial Public Class frmContadores
         Dim Tabla As New CTipoNotaData
         Dim dr As CFileRow
 
-        ErrDesc = Tabla.BuscarPorCodigo(Codigo.Trim, dr, True)
+        ' The counter of note type "1" is "01": the type code is the number without its zeros.
+        ErrDesc = Tabla.BuscarPorCodigo(CInt(Codigo).ToString, dr, True)
 
         If ErrDesc.IsError Then Return ErrDesc
-        bExiste = CBool(dr Is Nothing)
+        bExiste = Not dr Is Nothing
         Tabla.Dispose()
         Tabla = Nothing
 
@@ -228,7 +234,7 @@ Partial Public Class frmContadores
         m_drContador = CType(itm.m_ItemData, CFileRow)
         If m_drContador Is Nothing Then Exit Sub
 
-        Id = CType(m_drContador.Value(CTipoNotaData.iIdTipoNota), String)
+        Id = CType(m_drContador.Value(CContadorData.iIdContador), String)
 
         ' A blank Id leaves the text boxes showing the previous row's values.
         If Id.Trim = "" Then Exit Sub

@@ -119,8 +119,9 @@ Public Class frmEnvioNotas
     Sub evEnumEntries(ByVal iEntry As Integer, ByVal iNumEntries As Integer, ByVal strEntry As String)
         ' Entries whose first character is a backquote or a NUL character are not listed.
         Dim objError As New CErrorDesc
-        If strEntry.Substring(0, 1) <> "`" And _
-        Asc(strEntry.Substring(0, 1)) <> 0 _
+        ' CRas reports an empty phone book as one empty entry, which is skipped too.
+        If strEntry <> "" AndAlso (strEntry.Substring(0, 1) <> "`" And _
+        Asc(strEntry.Substring(0, 1)) <> 0) _
         Then
             Dim item As New CListItem(strEntry, strEntry)
             Me.cmbConexion.Items.Add(item)

@@ -91,8 +91,9 @@ Partial Public Class frmFecha
         Const csMethodName As String = "CMain::MostrarFormulario"
 
         Try
-            ' g_frmFecha must be assigned before this call. Errors inside Inicializar are shown
-            ' there and only skip showing the form.
+            ' The one screen is created on first use and kept, with its picker, for later calls.
+            ' Errors inside Inicializar are shown there and only skip showing the form.
+            If g_frmFecha Is Nothing Then g_frmFecha = New frmFecha
             If (g_frmFecha.Inicializar()) Then
                 g_frmFecha.MostrarForm(frmParent, True) 'Abrimos el Formulario en Modal
 

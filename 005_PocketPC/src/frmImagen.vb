@@ -59,7 +59,7 @@ Public Class frmImagen
             ' When the file does not exist no Return runs, so the function gives its default False
             ' and shows no message.
             If ExisteFoto(RutaImagen) Then
-                ImagenBit = New System.Drawing.Bitmap(RutaImagen)
+                ImagenBit = New System.Drawing.Bitmap(RutaImagen.Replace("\"c, System.IO.Path.DirectorySeparatorChar))
                 Me.PictureBox1.Image = ImagenBit
                 Return True
             End If

@@ -306,12 +306,11 @@ Partial Public Class frmLiqPantalla
                     If (CDate(drCobro.Value(7)).Date >= FechaIni.Date) And (CDate(drCobro.Value(7)).Date <= FechaFin.Date) Then
                         ' sumamos al cobro y a la forma de pago
                         Cobros = CDec(Cobros + drCobro.Value(6))
-                        iFormaPago = CInt(drCobro.Value(8))
-
-                        ' Converting the integer code to a string and back through Convertir keeps
-                        ' a digit code unchanged, so 3 maps to slot 3. Receipts add to their
-                        ' method's slot without checking EsCobrado.
-                        FormaPago(Convertir(CStr(iFormaPago))) = CDec(FormaPago(Convertir(CStr(iFormaPago))) + drCobro.Value(6))
+                        ' The payment code goes through Convertir like the notes' codes, so a letter
+                        ' code finds its slot too. Receipts add to their method's slot without
+                        ' checking EsCobrado.
+                        iFormaPago = Convertir(CStr(drCobro.Value(8)))
+                        FormaPago(iFormaPago) = CDec(FormaPago(iFormaPago) + drCobro.Value(6))
                         NumCobros = NumCobros + 1
                     End If
                 End If
@@ -716,8 +715,9 @@ Partial Public Class frmLiqPantalla
             ' Cancelling the company choice returns with no error and does not open the form.
             If Not bOk Then Return Error_
 
-            ' g_frmLiqPantalla must already hold an instance; it is not created here. The form is
-            ' shown only when initialisation succeeds.
+            ' The one screen is created on first use and kept for later calls. The form is shown
+            ' only when initialisation succeeds.
+            If g_frmLiqPantalla Is Nothing Then g_frmLiqPantalla = New frmLiqPantalla
             If g_frmLiqPantalla.Inicializar() Then
                 g_frmLiqPantalla.MostrarForm(frmParent, True)
             End If

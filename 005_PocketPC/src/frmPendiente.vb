@@ -312,6 +312,9 @@ Public Class frmPendiente
             objError = Cobros.AgregarAlFinal(drCobro)
             If objError.IsError Then Return objError
             PosRegistro = drCobro.Posicion
+            ' The number as the column gives it back, padded to its width: the receipt report
+            ' compares it with each record's, as it does when frmVerRecibos reprints.
+            NumRecibo = CStr(drCobro.Value(eCobroDataColumn.c_idRecibo))
 
             objError = CContadorData.SetValor(CType(c_CONTADOR_RECIBO, CContadorData.CodContador), iRecibo)
             If objError.IsError Then Return objError

@@ -259,7 +259,8 @@ Public Class frmRegistro
         '******************[ Asignaciones ]*************************************
         'Locales
         '*********************************************************************
-        If strEntry.Substring(0, 1) <> "`" And Asc(strEntry.Substring(0, 1)) <> 0 Then
+        ' CRas reports an empty phone book as one empty entry, which is skipped too.
+        If strEntry <> "" AndAlso (strEntry.Substring(0, 1) <> "`" And Asc(strEntry.Substring(0, 1)) <> 0) Then
             oListItem = New CListItem(strEntry, strEntry)
             Me.cmbConexion.Items.Add(oListItem)
             ' The comparison ignores case. An entry with this name becomes the preselected

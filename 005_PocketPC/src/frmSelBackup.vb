@@ -54,9 +54,9 @@ Public Class frmSelBackup
         ' Walks the sorted names backwards so the newest is listed first. With no folders the list
         ' stays empty and True is returned.
         For i As Int32 = Dir.GetUpperBound(0) To 0 Step -1
-            ' Buscar donde empieza el directorio a partir del último \
+            ' Buscar donde empieza el directorio a partir del último \ (o /, con Mono)
             Dim Carpeta As String = CStr(Dir(i))
-            Dim pos As Int32 = Carpeta.LastIndexOf("\") + 1
+            Dim pos As Int32 = Carpeta.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1
 
             ' Iniciar Valores
             Dim _año, _mes, _dia As Int32

@@ -185,6 +185,7 @@ Partial Public Class frmVenta
         Me.tbMain.Buttons.Add(Me.tbSeparator2)
         Me.tbMain.Buttons.Add(Me.tbFinalizarNota)
         Me.tbMain.ImageList = Me.imgList
+        Me.tbMain.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.tbBuscar.DropDownMenu = Me.cmnuBuscar
         Me.tbBuscar.ImageIndex = 3
         Me.tbBuscar.Style = System.Windows.Forms.ToolBarButtonStyle.DropDownButton

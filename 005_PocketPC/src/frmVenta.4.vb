@@ -53,12 +53,11 @@ Partial Public Class frmVenta
                 m_objNota = New CNota(IDNota)
             End If
             PocketPC.Intersoft.Tools.PocketPC.CWaitCursor.ShowWaitCursor(False)
-            m_strPrecio = 0
+            m_strPrecio = ""
             m_bModificado = False
 
             ' Por defecto no permitimos insertar nota
-            Posicion = ePosLinea.ePos_Nueva
-            Dim curPos As Integer = -1
+            Dim curPos As Integer = Posicion
 
             ' Inicializamos el formulario en Nota cargada pero inicialmente en modo Lectura
             m_iCurLinea = -1
@@ -102,7 +101,7 @@ Partial Public Class frmVenta
 
             If curPos > -1 Then
                 ' recuperamos la linea
-                Err = InicializarLinea()
+                Err = CargarLinea(curPos)
                 If Err.MsgBoxError Then
                     Return False
                 End If

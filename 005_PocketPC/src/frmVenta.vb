@@ -177,6 +177,7 @@ Partial Public Class frmVenta
         Me.picConsumos.Image = bitConsumo
 
         'Configurar text_boxes
+        Me.CrearTeclado()
         Me.ConfigurarTextBox()
 
         ' The labels are cast to Control so this call takes the Control overload of Traducir. The

@@ -48,9 +48,9 @@ Public Class frmVerTotales
     ''' Devuelve False si surgio algún error o si se ha cancelado
     ''' </returns>
     Public Function Inicializar(ByVal Cabecera As CFileRow, ByVal IGIC As Boolean) As Boolean
-        ' Cabecera must expose TipoIVA1..5, BaseImp1..5, ImpBaseImp1..5, RecBaseImp1..5 (read
-        ' only when not IGIC), ImpuestoEsp1..5 and Total. A missing field or a value that does
-        ' not convert to Decimal throws into the Catch.
+        ' Cabecera is a working note header (Temporales.CNotaCabeceraData): per VAT slot 1..5 the
+        ' gross (a slot with gross 0 is unused), base, VAT, surcharge (read only when not IGIC) and
+        ' special taxes, and the note's total; the VAT rates come from CIVAData.
         Dim drTipo As CFileRow
         Dim objError As New Intersoft.Errors.CErrorDesc
         Dim sumaImporte As Decimal = 0
@@ -89,7 +89,7 @@ Public Class frmVerTotales
             dbTipo = New Tablas.Configuracion.CIVAData
 
             ' T1 ( Bases e Impuestos )
-            If Cabecera("TipoIVA1") <> 0 Then
+            If Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_BRUTO1) <> 0 Then
 
                 ' Contendrá el total para cada tipo de IVA
                 sumaTotal = 0
@@ -102,7 +102,7 @@ Public Class frmVerTotales
                 If drTipo Is Nothing Then
                     li = New ListViewItem("T1")
                 Else
-                    Aux = drTipo("porcentaje")
+                    Aux = drTipo(Tablas.Configuracion.CIVAData.CampoIndex.c_PORCENTAJE)
                     ' Decimal.ToString follows the current culture, so 10.5 shows as "10,5%"
                     ' under a Spanish culture.
                     li = New ListViewItem(Aux.ToString + "%")
@@ -110,7 +110,7 @@ Public Class frmVerTotales
 
 
                 ' Sumamos la base imponible
-                Aux = Cabecera("BaseImp1")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_B_IMPONIBLE1)
                 ' sumaTotal is reset per slot and holds only this row's total, while
                 ' sumaImporte and sumaImpuestos accumulate across all slots.
                 sumaTotal += Aux
@@ -119,7 +119,7 @@ Public Class frmVerTotales
 
 
                 ' Sumamos el total del Impuesto
-                Aux = Cabecera("ImpBaseImp1")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IVA1)
                 sumaTotal += Aux
                 sumaImpuestos += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
@@ -127,7 +127,7 @@ Public Class frmVerTotales
 
                 ' Sumamos el total del Recargo siempre que no sea IGIC
                 If (Not IGIC) Then
-                    Aux = Cabecera("RecBaseImp1")
+                    Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_RECARGO1)
                     sumaTotal += Aux
                     ' The surcharge counts towards the overall taxes figure. For example, base
                     ' 100.00, tax 10.00 and surcharge 1.40 give a row total of 111.40 and add
@@ -145,7 +145,7 @@ Public Class frmVerTotales
 
 
             ' T2 ( Bases e Impuestos )
-            If Cabecera("TipoIVA2") <> 0 Then
+            If Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_BRUTO2) <> 0 Then
 
                 ' Contendrá el total para cada tipo de IVA
                 sumaTotal = 0
@@ -156,18 +156,18 @@ Public Class frmVerTotales
                 If drTipo Is Nothing Then
                     li = New ListViewItem("T2")
                 Else
-                    Aux = drTipo("porcentaje")
+                    Aux = drTipo(Tablas.Configuracion.CIVAData.CampoIndex.c_PORCENTAJE)
                     li = New ListViewItem(Aux.ToString + "%")
                 End If
 
                 ' Sumamos la base imponible
-                Aux = Cabecera("BaseImp2")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_B_IMPONIBLE2)
                 sumaTotal += Aux
                 sumaImporte += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
 
                 ' Sumamos el total del Impuesto
-                Aux = Cabecera("ImpBaseImp2")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IVA2)
                 sumaTotal += Aux
                 sumaImpuestos += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
@@ -175,7 +175,7 @@ Public Class frmVerTotales
                 ' Sumamos el total del Recargo
                 If Not IGIC Then
 
-                    Aux = Cabecera("RecBaseImp2")
+                    Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_RECARGO2)
                     sumaTotal += Aux
                     sumaImpuestos += Aux
 
@@ -190,7 +190,7 @@ Public Class frmVerTotales
 
 
             ' T3 ( Bases e Impuestos )
-            If Cabecera("TipoIVA3") <> 0 Then
+            If Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_BRUTO3) <> 0 Then
 
                 ' Contendrá el total para cada tipo de IVA
                 sumaTotal = 0
@@ -201,18 +201,18 @@ Public Class frmVerTotales
                 If drTipo Is Nothing Then
                     li = New ListViewItem("T3")
                 Else
-                    Aux = drTipo("porcentaje")
+                    Aux = drTipo(Tablas.Configuracion.CIVAData.CampoIndex.c_PORCENTAJE)
                     li = New ListViewItem(Aux.ToString + "%")
                 End If
 
                 ' Sumamos la base imponible
-                Aux = Cabecera("BaseImp3")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_B_IMPONIBLE3)
                 sumaTotal += Aux
                 sumaImporte += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
 
                 ' Sumamos el total del Impuesto
-                Aux = Cabecera("ImpBaseImp3")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IVA3)
                 sumaTotal += Aux
                 sumaImpuestos += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
@@ -220,7 +220,7 @@ Public Class frmVerTotales
                 ' Sumamos el total del Recargo
                 If Not IGIC Then
 
-                    Aux = Cabecera("RecBaseImp3")
+                    Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_RECARGO3)
                     sumaTotal += Aux
                     sumaImpuestos += Aux
 
@@ -235,7 +235,7 @@ Public Class frmVerTotales
 
 
             ' T4 ( Bases e Impuestos )
-            If Cabecera("TipoIVA4") <> 0 Then
+            If Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_BRUTO4) <> 0 Then
 
                 ' Contendrá el total para cada tipo de IVA
                 sumaTotal = 0
@@ -246,25 +246,25 @@ Public Class frmVerTotales
                 If drTipo Is Nothing Then
                     li = New ListViewItem("T4")
                 Else
-                    Aux = drTipo("porcentaje")
+                    Aux = drTipo(Tablas.Configuracion.CIVAData.CampoIndex.c_PORCENTAJE)
                     li = New ListViewItem(Aux.ToString + "%")
                 End If
 
                 ' Sumamos la base imponible
-                Aux = Cabecera("BaseImp4")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_B_IMPONIBLE4)
                 sumaTotal += Aux
                 sumaImporte += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
 
                 ' Sumamos el total del Impuesto
-                Aux = Cabecera("ImpBaseImp4")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IVA4)
                 sumaTotal += Aux
                 sumaImpuestos += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
 
                 ' Sumamos el total del Recargo
                 If Not IGIC Then
-                    Aux = Cabecera("RecBaseImp4")
+                    Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_RECARGO4)
                     sumaTotal += Aux
                     sumaImpuestos += Aux
 
@@ -280,7 +280,7 @@ Public Class frmVerTotales
             End If
 
             ' T5 ( Bases e Impuestos )
-            If Cabecera("TipoIVA5") <> 0 Then
+            If Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_BRUTO5) <> 0 Then
 
                 ' Contendrá el total para cada tipo de IVA
                 sumaTotal = 0
@@ -291,25 +291,25 @@ Public Class frmVerTotales
                 If drTipo Is Nothing Then
                     li = New ListViewItem("t5")
                 Else
-                    Aux = drTipo("porcentaje")
+                    Aux = drTipo(Tablas.Configuracion.CIVAData.CampoIndex.c_PORCENTAJE)
                     li = New ListViewItem(Aux.ToString + "%")
                 End If
 
                 ' Sumamos la base imponible
-                Aux = Cabecera("BaseImp5")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_B_IMPONIBLE5)
                 sumaTotal += Aux
                 sumaImporte += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
 
                 ' Sumamos el total del Impuesto
-                Aux = Cabecera("ImpBaseImp5")
+                Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IVA5)
                 sumaTotal += Aux
                 sumaImpuestos += Aux
                 li.SubItems.Add(Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux))
 
                 ' Sumamos el total del Recargo
                 If Not IGIC Then
-                    Aux = Cabecera("RecBaseImp5")
+                    Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_RECARGO5)
                     sumaTotal += Aux
                     sumaImpuestos += Aux
 
@@ -324,13 +324,13 @@ Public Class frmVerTotales
             End If
 
             ' Impuestos especiales
-            Aux = Cabecera("ImpuestoEsp1")
+            Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IMP_ESP1)
             ' Special taxes are summed from all five slots regardless of TipoIVAn. They stay
             ' out of sumaImpuestos and out of the row totals.
-            Aux += Cabecera("ImpuestoEsp2")
-            Aux += Cabecera("ImpuestoEsp3")
-            Aux += Cabecera("ImpuestoEsp4")
-            Aux += Cabecera("ImpuestoEsp5")
+            Aux += Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IMP_ESP2)
+            Aux += Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IMP_ESP3)
+            Aux += Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IMP_ESP4)
+            Aux += Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IMP_ESP5)
 
 
             ' Ponemos todos los datos en la cabecera
@@ -342,7 +342,7 @@ Public Class frmVerTotales
 
             ' The grand total comes from the header's stored Total and is not recomputed from
             ' the figures shown above.
-            Aux = Cabecera("Total")
+            Aux = Cabecera(Tablas.Temporales.CNotaCabeceraData.CampoIndex.c_IMPORTE)
             txtTotal.Text = Intersoft.Database.Tablas.Configuracion.CEmpresaData.FormatImporte(Aux)
 
 

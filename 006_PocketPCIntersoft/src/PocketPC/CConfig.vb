@@ -110,7 +110,7 @@ Public Class cConfig
             Me.m_objXMLDoc = Nothing
 
             Me.m_objXMLDoc = New System.Xml.XmlDocument()
-            objFichero = New FileInfo(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+            objFichero = New FileInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
             ' The assembly name loses its last 4 characters and gets the company plus ".PID". With
             ' "Ventas.exe" and Empresa "01" the path is "Ventas01.PID".
             strPath = objFichero.DirectoryName & "\" & (objFichero.Name.Substring(0, objFichero.Name.Length - 4)) & Empresa & ".PID"

@@ -140,7 +140,8 @@ Namespace Intersoft.Controls
                                 y = CInt(fRowMenu.Value(3))
                                 ancho = CInt(fRowMenu.Value(4))
                                 alto = CInt(fRowMenu.Value(5))
-                                m_Color = Color.FromArgb(CInt(fRowMenu.Value(1)))
+                                ' The file stores RGB colours: they are made opaque here and below.
+                                m_Color = Color.FromArgb(&HFF000000 Or CInt(fRowMenu.Value(1)))
                                 strIconEnable = CStr(fRowMenu.Value(7)).Trim
                                 Dim LogoX, LogoY As Integer
                                 LogoX = CInt(fRowMenu.Value(8))
@@ -186,8 +187,8 @@ Namespace Intersoft.Controls
                                 y = CInt(fRowMenu.Value(4))
                                 ancho = CInt(fRowMenu.Value(5))
                                 alto = CInt(fRowMenu.Value(6))
-                                colorFondo = Color.FromArgb(CInt((fRowMenu.Value(1))))
-                                colorText = Color.FromArgb(CInt((fRowMenu.Value(2))))
+                                colorFondo = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(1))))
+                                colorText = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(2))))
                                 TextoPri = CStr(fRowMenu.Value(7)).Trim
                                 strButtonEnable = CStr(fRowMenu.Value(8)).Trim
                                 If TextoPri.Length = 0 Then
@@ -239,9 +240,9 @@ Namespace Intersoft.Controls
                                     y = CInt(fRowMenu.Value(5))
                                     ancho = CInt(fRowMenu.Value(6))
                                     alto = CInt(fRowMenu.Value(7))
-                                    colorFondo = Color.FromArgb(CInt((fRowMenu.Value(1))))
-                                    Dim colorTextoNivel2 As Color = Color.FromArgb(CInt((fRowMenu.Value(2))))
-                                    Dim colorMarcoBoton As Color = Color.FromArgb(CInt((fRowMenu.Value(3))))
+                                    colorFondo = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(1))))
+                                    Dim colorTextoNivel2 As Color = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(2))))
+                                    Dim colorMarcoBoton As Color = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(3))))
                                     TextoPri = CStr(fRowMenu.Value(8)).Trim
                                     Dim strSubEnableName As String = CStr(fRowMenu.Value(9)).Trim
                                     If TextoPri.Length = 0 Then
@@ -274,9 +275,9 @@ Namespace Intersoft.Controls
                                     y = CInt(fRowMenu.Value(5))
                                     ancho = CInt(fRowMenu.Value(6))
                                     alto = CInt(fRowMenu.Value(7))
-                                    colorFondo = Color.FromArgb(CInt((fRowMenu.Value(1))))
-                                    colorText = Color.FromArgb(CInt((fRowMenu.Value(2))))
-                                    Dim colorMarcoBoton As Color = Color.FromArgb(CInt((fRowMenu.Value(3))))
+                                    colorFondo = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(1))))
+                                    colorText = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(2))))
+                                    Dim colorMarcoBoton As Color = Color.FromArgb(&HFF000000 Or CInt((fRowMenu.Value(3))))
                                     TextoPri = CStr(fRowMenu.Value(9)).Trim
                                     strButtonEnable = CStr(fRowMenu.Value(10)).Trim
                                     If TextoPri.Length = 0 Then

@@ -746,7 +746,9 @@ Namespace Intersoft.NET
         Private Declare Function RasEnumConnections Lib "coredll.dll" Alias "RasEnumConnections" (ByVal lpRasCon As IntPtr, ByRef lpCb As Integer, ByRef lpcConnections As Integer) As Integer
         Private Declare Function RasDial Lib "coredll.dll" (ByVal dialExtensions As IntPtr, ByVal phoneBookPath As IntPtr, ByVal rasDialParam() As Byte, ByVal NotifierType As Integer, ByVal notifier As IntPtr, ByRef hRasConn As Integer) As Integer
         Private Declare Function RasHangUp Lib "coredll.dll" (ByVal hRasConn As Integer) As Integer
-        Private Declare Function RasEnumEntries Lib "coredll.dll" (ByVal strReserved As String, ByVal lpszPhoneBookPath As String, ByVal lprasentryname As IntPtr, ByRef lpcb As Integer, ByRef lpcEntries As Integer) As Integer
+        ' Both are always NULL. As Declare strings they would go by reference, and Mono's marshaller
+        ' fails on a null one.
+        Private Declare Function RasEnumEntries Lib "coredll.dll" (ByVal strReserved As IntPtr, ByVal lpszPhoneBookPath As IntPtr, ByVal lprasentryname As IntPtr, ByRef lpcb As Integer, ByRef lpcEntries As Integer) As Integer
         Private Declare Function RasGetEntryDialParams Lib "coredll.dll" (ByVal lpszPhoneBook As String, ByVal lpRasDialParams() As Byte, ByRef lpfPassword As Integer) As Integer
         ''' <summary>
         ''' lpbByte and lpdwSize receive device-specific data. Callers here pass Nothing and 0, so
@@ -795,7 +797,7 @@ Namespace Intersoft.NET
 
             ' bufSize and nEntries are ByRef, so the call may overwrite bufSize; the record stride
             ' below uses Sizeof, not bufSize.
-            ret = CRas.RasEnumEntries(Nothing, Nothing, ptrEnum, bufSize, nEntries)
+            ret = CRas.RasEnumEntries(IntPtr.Zero, IntPtr.Zero, ptrEnum, bufSize, nEntries)
 
             If ret <> 0 Then
                 Throw New CRasException("EnumerarEntries", ret)

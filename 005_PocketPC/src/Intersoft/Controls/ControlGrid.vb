@@ -86,10 +86,10 @@ Public Class ControlGrid
         Me.m_txtEdit.Parent = Me
 
         'Obtenemos los 2 scrolls para poder modificarlos cuando se edita un control.
-        m_vsb = CType(Me.GetType().GetField("m_sbVert", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetField).GetValue(Me), VScrollBar)
-        ' Both scroll bars are read by reflection from non-public fields of the base DataGrid. If
-        ' either field name is absent, GetField returns Nothing and the constructor throws.
-        m_hsb = CType(Me.GetType().GetField("m_sbHorz", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetField).GetValue(Me), HScrollBar)
+        m_vsb = CType(Me.VertScrollBar, VScrollBar)
+        ' Both scroll bars come from the protected properties of the base DataGrid (the private
+        ' fields m_sbVert/m_sbHorz read by reflection exist only in the Compact Framework's grid).
+        m_hsb = CType(Me.HorizScrollBar, HScrollBar)
 
         m_TxtControl = New TextBoxController(m_txtEdit, Nothing, TextBoxController.tbFormats.UserDefined, 0, "", 0, 0)
     End Sub
@@ -478,6 +478,20 @@ Public Class ControlGrid
         End If
         MyBase.OnKeyPress(e)
     End Sub
+
+    ' <ProcessDialogKey, ProcessKeyPreview>
+    ' The desktop grid takes Enter, Escape and the arrows for its own editing: leave them to our
+    ' edit text box while it edits, and Enter to OnKeyPress
+    ' </ProcessDialogKey, ProcessKeyPreview>
+    Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+        If m_bEditing OrElse keyData = Keys.Enter Then Return False
+        Return MyBase.ProcessDialogKey(keyData)
+    End Function
+
+    Protected Overrides Function ProcessKeyPreview(ByRef m As Message) As Boolean
+        If m_bEditing Then Return False
+        Return MyBase.ProcessKeyPreview(m)
+    End Function
 
     ' <OnMouseDown>
     ' Catch the mouse down of this control

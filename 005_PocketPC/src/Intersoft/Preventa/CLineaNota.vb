@@ -3,6 +3,7 @@ Imports PocketPC.Intersoft.Database.Tablas.Importacion
 Imports PocketPC.Intersoft.Errors
 Imports PocketPC.Intersoft.Preventa.Config
 Imports PocketPC.Intersoft.Database.Tablas.Configuracion
+Imports Temporales = PocketPC.Intersoft.Database.Tablas.Temporales
 
 Namespace Intersoft.Preventa
 ''' <summary>
@@ -157,6 +158,48 @@ Public Class CLineaNota
         If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
     End Sub
 
+    ''' <summary>
+    ''' The saved line at record PosLinea of the note's line table (Grabar's counterpart): its
+    ''' article decoded again without working out prices, its price, discounts, units, remarks and
+    ''' type as saved, and the article's tariffs in cmbPrecios. A failure throws.
+    ''' </summary>
+    Public Sub New(ByVal frmParent As Form, _
+                   ByVal objNota As CNota, _
+                   ByVal PosLinea As Integer, _
+                   ByVal cmbPrecios As ComboBox, _
+                   ByVal txtPrecio As TextBox)
+        Dim oError As IErrorDesc
+        Const cFunctionName As String = "CLineaNota::New(PosLinea)"
+        Dim dr As CFileRow = Nothing
+
+        m_objNota = objNota
+        oError = m_objNota.Lineas.LeerAleatorio(PosLinea, dr)
+        If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
+        If dr Is Nothing Then Throw New Exception("No existe la linea: " & PosLinea.ToString)
+
+        oError = CargarArticulo(frmParent, Nothing, CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_COD_ARTICULO)), cmbPrecios, txtPrecio, False)
+        If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
+
+        With m_objDecodificador.NotaLineaInfo
+            .Precio = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_PRECIO))
+            .Desc1 = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC1))
+            .Desc2 = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC2))
+            .Desc3 = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC3))
+            .Unidades1 = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES1))
+            .Unidades2 = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES2))
+            .Unidades3 = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES3))
+            .Observaciones = CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_OBSERVACIONES)).Trim
+            .TipoLinea = Temporales.CNotaLineaData.StringToTipoLinea(CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_LINEA)))
+        End With
+
+        If Not m_objDecodificador.NotaLineaInfo.Articulo Is Nothing Then
+            oError = m_objDecodificador.LlenarComboTarifas(cmbPrecios)
+            If oError.IsError Then Throw New Exception(cFunctionName, oError.InnerException)
+        End If
+
+        m_iPosLinea = PosLinea
+    End Sub
+
 #End Region
 
 #Region "Propiedades"
@@ -218,6 +261,111 @@ Public Class CLineaNota
                                     ByVal cmbPrecios As ComboBox, _
                                     ByVal txtPrecio As TextBox) As IErrorDesc
         Return CargarArticulo(frmParent, Nothing, CodArticulo, cmbPrecios, txtPrecio, True)
+    End Function
+
+    ''' <summary>
+    ''' Saves the line's working values (NotaLineaInfo, the screen's values once copied in) into the
+    ''' note's line table: a new line is added at the end with the next line number, a saved one is
+    ''' rewritten in place. The article gives the name, the VAT type and the sale units (its
+    ''' c_UNIDAD_VENTA, the note type's when "D"); the amount is CTools.ImporteLinea's, rounded to
+    ''' the company's first number of decimals. A price or discount with no value (-1) is saved as 0.
+    ''' </summary>
+    Public Function Grabar() As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CLineaNota::Grabar()"
+        Dim objLineas As Temporales.CNotaLineaData = m_objNota.Lineas
+        Dim objInfo As CNotaLineaInfo = m_objDecodificador.NotaLineaInfo
+        Dim drArticulo As CFileRow = objInfo.Articulo
+        Dim dr As CFileRow = Nothing
+        Dim drUltima As CFileRow = Nothing
+        Dim iNumLinea As Integer = 1
+        Dim strUnidadVenta As String
+        Dim Precio As Decimal = Math.Max(objInfo.Precio, 0)
+        Dim Desc1 As Decimal = Math.Max(objInfo.Desc1, 0)
+        Dim Desc2 As Decimal = Math.Max(objInfo.Desc2, 0)
+        Dim Desc3 As Decimal = Math.Max(objInfo.Desc3, 0)
+        Dim Importe As Double
+        Dim ImporteRedondeado As Decimal
+
+        Try
+            If m_iPosLinea >= 0 Then
+                oError = objLineas.LeerAleatorio(m_iPosLinea, dr)
+                If oError.IsError Then Return oError
+            Else
+                ' Lines are only added at the end, so the last one has the highest number.
+                If CInt(objLineas.NumRegistros) > 0 Then
+                    oError = objLineas.LeerAleatorio(CInt(objLineas.NumRegistros) - 1, drUltima)
+                    If oError.IsError Then Return oError
+                    iNumLinea = CInt(drUltima.Value(Temporales.CNotaLineaData.CampoIndex.c_NUM_LINEA)) + 1
+                End If
+                oError = objLineas.CrearFileRow(dr)
+                If oError.IsError Then Return oError
+                dr.Value(Temporales.CNotaLineaData.CampoIndex.c_IDNOTA) = CInt(m_objNota.Cabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IDNOTA))
+                dr.Value(Temporales.CNotaLineaData.CampoIndex.c_NUM_LINEA) = iNumLinea
+            End If
+
+            strUnidadVenta = CStr(drArticulo.Value(CArticuloData.CampoIndex.c_UNIDAD_VENTA)).Trim
+            If strUnidadVenta.ToUpper = "D" Then strUnidadVenta = CStr(m_objNota.ConfigTipoNota.Value(CTipoNotaData.CampoIndex.c_UNIDAD_VENTA)).Trim
+            If strUnidadVenta = "0" Then strUnidadVenta = "2"
+
+            oError = CTools.ImporteLinea(m_objNota.ConfigTipoNota, drArticulo, _
+                                         objInfo.Unidades1.ToString, objInfo.Unidades2.ToString, objInfo.Unidades3.ToString, _
+                                         Precio, Desc1, Desc2, Desc3, Importe)
+            If oError.IsError Then Return oError
+            oError = CTools.Redondear(CDec(Importe), CEmpresaData.CampoIndex.c_NUM_DECIMALES_1, ImporteRedondeado)
+            If oError.IsError Then Return oError
+
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_COD_ARTICULO) = objInfo.CodArticulo.Trim
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_NOMBRE) = CStr(drArticulo.Value(CArticuloData.CampoIndex.c_NOMBRE)).Trim
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_PRECIO) = CDbl(Precio)
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC1) = CDbl(Desc1)
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC2) = CDbl(Desc2)
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC3) = CDbl(Desc3)
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES1) = objInfo.Unidades1
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES2) = objInfo.Unidades2
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES3) = objInfo.Unidades3
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDAD_VENTA) = CInt(strUnidadVenta)
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_LINEA) = CInt(objInfo.TipoLinea).ToString
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_IVA) = CStr(drArticulo.Value(CArticuloData.CampoIndex.c_TIPO_IVA)).Trim
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_OBSERVACIONES) = objInfo.Observaciones
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_IMPORTE) = CDbl(ImporteRedondeado)
+
+            If m_iPosLinea >= 0 Then
+                oError = objLineas.Modificar(dr)
+            Else
+                oError = objLineas.AgregarAlFinal(dr)
+                If Not oError.IsError Then m_iPosLinea = dr.Posicion
+            End If
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        End Try
+
+        Return oError
+    End Function
+
+    ''' <summary>
+    ''' Deletes the saved line from the note's line table; the lines after it move up one record.
+    ''' A line not saved has nothing to delete.
+    ''' </summary>
+    Public Function Borrar() As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CLineaNota::Borrar()"
+        Dim dr As CFileRow = Nothing
+
+        Try
+            If m_iPosLinea < 0 Then Return oError
+            oError = m_objNota.Lineas.LeerAleatorio(m_iPosLinea, dr)
+            If oError.IsError Then Return oError
+            If Not dr Is Nothing Then
+                oError = m_objNota.Lineas.Borrar(dr)
+                If oError.IsError Then Return oError
+            End If
+            m_iPosLinea = -1
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        End Try
+
+        Return oError
     End Function
 
     ''' <summary>

@@ -70,6 +70,16 @@ Public Class CNota
         End Get
     End Property
 
+    ''' <summary>
+    ''' The note's header row in the working header table (Temporales.CNotaCabeceraData): ID, number,
+    ''' type and, as ActualizarTotales leaves them, the amounts by VAT type and the total.
+    ''' </summary>
+    Public ReadOnly Property Cabecera() As CFileRow
+        Get
+            Return m_drCabecera
+        End Get
+    End Property
+
 #End Region
 
 #Region "Constructores"
@@ -239,6 +249,218 @@ Public Class CNota
         Catch ex As Exception
             Return False
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Works the note's totals out from its saved lines and writes them into its header, in the
+    ''' row (Cabecera) and in the working header table: the line amounts are added up by the line's
+    ''' VAT type ("1" to "5", any other type counts as "1") into BRUTOn and B_IMPONIBLEn, the VAT of
+    ''' that type (CIVAData percentage; none when the note type's c_IVA is "N") into IVAn, and bases
+    ''' plus VAT into IMPORTE. Amounts are rounded to the company's first number of decimals. The
+    ''' sale screen runs it after each line saved or deleted.
+    ''' </summary>
+    Public Function ActualizarTotales() As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::ActualizarTotales()"
+        Dim objCabecera As Temporales.CNotaCabeceraData = Nothing
+        Dim objIVA As CIVAData = Nothing
+        Dim dr As CFileRow = Nothing
+        Dim drIVA As CFileRow = Nothing
+        Dim Bases(5) As Decimal
+        Dim Cuota As Decimal
+        Dim Total As Decimal = 0
+        Dim iTipo As Integer
+        Dim strTipo As String
+        Dim bConIVA As Boolean
+        Dim i As Integer
+
+        Try
+            For i = 0 To CInt(m_objLineas.NumRegistros) - 1
+                oError = m_objLineas.LeerAleatorio(i, dr)
+                If oError.IsError Then Return oError
+                If Not dr Is Nothing Then
+                    strTipo = CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_IVA)).Trim
+                    If strTipo.Length = 1 AndAlso "12345".IndexOf(strTipo) >= 0 Then iTipo = CInt(strTipo) Else iTipo = 1
+                    Bases(iTipo) += CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_IMPORTE))
+                End If
+            Next
+
+            bConIVA = CStr(m_drTipoNota.Value(CTipoNotaData.CampoIndex.c_IVA)).Trim.ToUpper <> "N"
+            objIVA = New CIVAData
+            oError = objIVA.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If oError.IsError Then Return oError
+
+            For iTipo = 1 To 5
+                oError = CTools.Redondear(Bases(iTipo), CEmpresaData.CampoIndex.c_NUM_DECIMALES_1, Bases(iTipo))
+                If oError.IsError Then Return oError
+
+                Cuota = 0
+                If bConIVA AndAlso Bases(iTipo) <> 0 Then
+                    oError = objIVA.BuscarPorCodigo(iTipo.ToString, drIVA)
+                    If oError.IsError Then Return oError
+                    If Not drIVA Is Nothing Then
+                        oError = CTools.Redondear(Bases(iTipo) * CDec(drIVA.Value(CIVAData.CampoIndex.c_PORCENTAJE)) / 100, _
+                                                  CEmpresaData.CampoIndex.c_NUM_DECIMALES_1, Cuota)
+                        If oError.IsError Then Return oError
+                    End If
+                End If
+
+                m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_BRUTO1 + iTipo - 1) = CDbl(Bases(iTipo))
+                m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_B_IMPONIBLE1 + iTipo - 1) = CDbl(Bases(iTipo))
+                m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IVA1 + iTipo - 1) = CDbl(Cuota)
+                m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_RECARGO1 + iTipo - 1) = CDbl(0)
+                Total += Bases(iTipo) + Cuota
+            Next
+
+            m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IMPORTE) = CDbl(Total)
+
+            ' The header is found again by its ID, as its record may have moved since it was added.
+            objCabecera = New Temporales.CNotaCabeceraData
+            oError = objCabecera.BuscarPorID(CInt(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IDNOTA)), dr, True)
+            If oError.IsError Then Return oError
+            If dr Is Nothing Then Throw New Exception("No se encontro la cabecera de la nota")
+            m_drCabecera.Posicion = dr.Posicion
+            oError = objCabecera.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If oError.IsError Then Return oError
+            oError = objCabecera.Modificar(m_drCabecera)
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        Finally
+            If Not objIVA Is Nothing Then
+                objIVA.Dispose()
+                objIVA = Nothing
+            End If
+            If Not objCabecera Is Nothing Then
+                objCabecera.Dispose()
+                objCabecera = Nothing
+            End If
+        End Try
+
+        Return oError
+    End Function
+
+    ''' <summary>
+    ''' Finishes the note: its totals (ActualizarTotales) are written into its working header, and the
+    ''' header and the lines are added to the tables of finished notes that the office receives and
+    ''' frmVerNotas lists (Exportacion.CNotaCabeceraData NOC, Exportacion.CNotaLineaData NOL, the
+    ''' lines of the note one after another). Unless the note type's c_STOCK is "N", the units of
+    ''' each line go into the van's stock (CStockData.IncrementarUnidades) as sold, or as returned,
+    ''' faulty, expired or credited after the line's type. The working header and lines stay for the
+    ''' notes plug-in.
+    ''' </summary>
+    Public Function Finalizar() As IErrorDesc
+        Dim oError As IErrorDesc = New CErrorDesc
+        Const cFunctionName As String = "CNota::Finalizar()"
+        Dim objCabeceraExp As Exportacion.CNotaCabeceraData = Nothing
+        Dim objLineasExp As Exportacion.CNotaLineaData = Nothing
+        Dim objStock As Temporales.CStockData = Nothing
+        Dim eTipoStock As Temporales.CStockData.eTipoStock
+        Dim dr As CFileRow = Nothing
+        Dim drExp As CFileRow = Nothing
+        Dim strNumNota As String
+        Dim strTipoNota As String
+        Dim i As Integer
+
+        Try
+            oError = ActualizarTotales()
+            If oError.IsError Then Return oError
+
+            strNumNota = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NUM_NOTA)).Trim
+            strTipoNota = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_TIPO_NOTA)).Trim
+
+            objCabeceraExp = New Exportacion.CNotaCabeceraData
+            oError = objCabeceraExp.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If oError.IsError Then Return oError
+            oError = objCabeceraExp.CrearFileRow(drExp)
+            If oError.IsError Then Return oError
+
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_COD_CLIENTE) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_CODCLIENTE)).Trim
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_NUM_NOTA) = strNumNota
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_COD_TIPO_NOTA) = strTipoNota
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_NUM_PEDIDO) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_NUM_PEDIDO)).Trim
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_SU_PEDIDO) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_SU_PEDIDO)).Trim
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_SU_PROVEEDOR) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_SU_PROVEEDOR)).Trim
+            ' Discounts and the amounts by VAT type are the same fields in the same order in both.
+            For i = 0 To Exportacion.CNotaCabeceraData.CampoIndex.c_RECARGO5 - Exportacion.CNotaCabeceraData.CampoIndex.c_DESC1
+                drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_DESC1 + i) = CDbl(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_DESC1 + i))
+            Next
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_IMPORTE) = CDbl(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_IMPORTE))
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_COBRADO) = CDbl(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COBRADO))
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_COD_FPAGO1) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_FPAGO1)).Trim
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_COD_FPAGO2) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_COD_FPAGO2)).Trim
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_FECHA) = CDate(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_FECHA))
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_REPARTIDOR) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_REPARTIDOR)).Trim
+            drExp.Value(Exportacion.CNotaCabeceraData.CampoIndex.c_OBSERVACIONES) = CStr(m_drCabecera.Value(Temporales.CNotaCabeceraData.CampoIndex.c_OBSERVACIONES)).Trim
+
+            oError = objCabeceraExp.AgregarAlFinal(drExp)
+            If oError.IsError Then Return oError
+
+            objLineasExp = New Exportacion.CNotaLineaData
+            oError = objLineasExp.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If oError.IsError Then Return oError
+
+            For i = 0 To CInt(m_objLineas.NumRegistros) - 1
+                oError = m_objLineas.LeerAleatorio(i, dr)
+                If oError.IsError Then Return oError
+                If Not dr Is Nothing Then
+                    oError = objLineasExp.CrearFileRow(drExp)
+                    If oError.IsError Then Return oError
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_NUM_NOTA) = strNumNota
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_COD_TIPO_NOTA) = strTipoNota
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_COD_ARTICULO) = CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_COD_ARTICULO)).Trim
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_PRECIO) = CDbl(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_PRECIO))
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_DESC1) = CDbl(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC1))
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_DESC2) = CDbl(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC2))
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_DESC3) = CDbl(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC3))
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_UNIDADES1) = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES1))
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_UNIDADES2) = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES2))
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_UNIDADES3) = CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES3))
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_TIPO_LINEA) = CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_LINEA)).Trim
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_TIPO_IVA) = CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_IVA)).Trim
+                    drExp.Value(Exportacion.CNotaLineaData.CampoIndex.c_OBSERVACIONES) = CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_OBSERVACIONES)).Trim
+                    oError = objLineasExp.AgregarAlFinal(drExp)
+                    If oError.IsError Then Return oError
+                End If
+            Next
+
+            If CStr(m_drTipoNota.Value(CTipoNotaData.CampoIndex.c_STOCK)).Trim.ToUpper <> "N" Then
+                objStock = New Temporales.CStockData
+                oError = objStock.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+                If oError.IsError Then Return oError
+
+                For i = 0 To CInt(m_objLineas.NumRegistros) - 1
+                    oError = m_objLineas.LeerAleatorio(i, dr)
+                    If oError.IsError Then Return oError
+                    If Not dr Is Nothing Then
+                        Select Case Temporales.CNotaLineaData.StringToTipoLinea(CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_LINEA)))
+                            Case Temporales.CNotaLineaData.eNotaLineaTipo.eNLT_Devolucion
+                                eTipoStock = Temporales.CStockData.eTipoStock.c_Devolucion
+                            Case Temporales.CNotaLineaData.eNotaLineaTipo.eNLT_Defectuoso
+                                eTipoStock = Temporales.CStockData.eTipoStock.c_Defectuoso
+                            Case Temporales.CNotaLineaData.eNotaLineaTipo.eNLT_Caducado
+                                eTipoStock = Temporales.CStockData.eTipoStock.c_Caducado
+                            Case Temporales.CNotaLineaData.eNotaLineaTipo.eNLT_Abono
+                                eTipoStock = Temporales.CStockData.eTipoStock.c_Abono
+                            Case Else
+                                eTipoStock = Temporales.CStockData.eTipoStock.c_Venta
+                        End Select
+                        oError = objStock.IncrementarUnidades(CStr(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_COD_ARTICULO)).Trim, eTipoStock, _
+                                                              CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES1)), _
+                                                              CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES2)), _
+                                                              CDec(dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES3)))
+                        If oError.IsError Then Return oError
+                    End If
+                Next
+            End If
+        Catch ex As Exception
+            oError.Publish(ex, cFunctionName)
+        Finally
+            If Not objCabeceraExp Is Nothing Then objCabeceraExp.Dispose()
+            If Not objLineasExp Is Nothing Then objLineasExp.Dispose()
+            If Not objStock Is Nothing Then objStock.Dispose()
+        End Try
+
+        Return oError
     End Function
 
 #End Region

@@ -113,10 +113,10 @@ Namespace Intersoft.Print
 
                     If m_iTamanoBloque = 0 Then
 
-                        ReDim bytes(1)
-                        ' Byte-by-byte mode sends while PeekChar returns a positive value. At the
-                        ' end of the file it returns -1.
-                        While (br.PeekChar > 0)
+                        ReDim bytes(0)
+                        ' Byte-by-byte mode sends every byte up to the end of the file (PeekChar
+                        ' decodes UTF-8: it stopped at a zero byte and threw on bytes above 127).
+                        While objFile.Position < iLongitud
 
                             Dim bytByte As Byte = br.ReadByte
                             ' Polls every 50 ms with no time limit until the device reports ready.

@@ -483,7 +483,7 @@ Namespace Intersoft.NET.FTP
                     'Pasamos a modo pasivo
 
                     objError = SendCommand("PASV")
-                    If objError.MsgBoxError Then Return objError
+                    If objError.IsError Then Return objError
 
                     objError = WaitPassiveSettings(strHostPort, iPort)
                     If objError.IsError Then Return objError
@@ -955,10 +955,11 @@ Namespace Intersoft.NET.FTP
         End Function
 
         ''' <summary>
-        ''' Disposing sends QUIT and closes the connection through Disconnect.
+        ''' Disposing sends QUIT and closes the connection through Disconnect, unless
+        ''' DisconnectWithEvent has already closed it.
         ''' </summary>
         Public Overrides Sub Dispose()
-            Disconnect()
+            If Not m_clientSocket Is Nothing Then Disconnect()
         End Sub
 
 #End Region

@@ -9,8 +9,9 @@ Imports PocketPC.Intersoft.Database.Tablas.Configuracion.CIdiomaData
 Namespace Intersoft.Preventa.FTP
 #Region " Clase de Definición del Fichero de Transmisión "
     ''' <summary>
-    ''' One file exchanged with the office. The directory and both names are uppercased on
-    ''' construction, so later comparisons on these names ignore the caller's casing.
+    ''' One file exchanged with the office. Both names are uppercased on construction, so later
+    ''' comparisons on these names ignore the caller's casing. The directory is kept as given: it
+    ''' is a local folder, and on a case-sensitive file system an uppercased one is another folder.
     ''' </summary>
     Public Class CTXFile
         Protected m_strDir As String
@@ -305,7 +306,7 @@ Namespace Intersoft.Preventa.FTP
         End Property
 
         Public Sub New(ByVal Dir As String, ByVal FileNameOrigen As String, ByVal FileNameDestino As String, ByVal eDir As eTXDirection)
-            m_strDir = Dir.ToUpper
+            m_strDir = Dir
             m_eDir = eDir
             m_strFileNameOrigen = FileNameOrigen.ToUpper
             m_strFileNameDestino = FileNameDestino.ToUpper

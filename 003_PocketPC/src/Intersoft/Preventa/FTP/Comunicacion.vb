@@ -65,19 +65,25 @@ Namespace Intersoft.Preventa.FTP
         ''' Runs the transfer with drServidor in frmTXFiles, which shows its progress until the user
         ''' closes it. An export sends this company's sales files (???emp.*) and signatures (emp*.BMP)
         ''' from the sales and signature folders, or both from DirBackup when a backup is sent again;
-        ''' on the server each name carries the agent code. An import fetches every file of this
-        ''' company and agent that the server lists. A server of type "Z" gets the sales files packed
-        ''' in one zip. bOk is True when the transfer ended neither cancelled nor with an error, and
-        ''' that error is returned.
+        ''' on the server each name carries the agent code. The transfers configured for this server
+        ''' in CFileTransferData (folder, local and server names) are added: its exports unless a
+        ''' backup is sent, its imports always. An import fetches those, or, when the server has none
+        ''' configured, every file of this company and agent that the server lists. A server of type
+        ''' "S" lets the user pick the files in frmSelTXFiles first (when there are any to pick); a
+        ''' server of type "Z" gets the sales files packed in one zip. bOk is True when the transfer
+        ''' ended neither cancelled nor with an error, and that error is returned.
         ''' </summary>
         Public Function TransferirArchivos(ByVal frmParent As Form, ByVal drServidor As CFileRow, ByVal DirBackup As String, ByVal direccion As eTXDirection, ByRef bOk As Boolean) As CErrorDesc
             Dim Err As New CErrorDesc
             Dim frm As frmTXFiles = Nothing
+            Dim frmSel As frmSelTXFiles = Nothing
             Const cProcName As String = "Comunicacion::TransferirArchivos()"
             Try
                 bOk = False
                 Dim objFiles As New CTXFiles
                 Dim bBackup As Boolean = DirBackup.Length > 0
+                Dim bImportarTodos As Boolean = False
+                Dim strTipo As String = CStr(drServidor.Value(CServidorFTPData.CampoIndex.c_ASK_FILES)).Trim
 
                 If (direccion And eTXDirection.e_Exportacion) = eTXDirection.e_Exportacion Then
                     Dim strDirVentas As String
@@ -92,16 +98,30 @@ Namespace Intersoft.Preventa.FTP
                     Else
                         strDirVentas = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VENTA)
                         strDirFirmas = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_FIRMA)
+                        Err = AgregarConfiguradas(objFiles, drServidor, eTXDirection.e_Exportacion)
+                        If Err.IsError Then Return Err
                     End If
                     AgregarExportaciones(objFiles, strDirVentas, "???" & CEmpresaData.CodigoEmpresa & ".*", False)
                     AgregarExportaciones(objFiles, strDirFirmas, CEmpresaData.CodigoEmpresa & "*." & CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_FIRMA), True)
                 End If
 
+                If (direccion And eTXDirection.e_Importacion) = eTXDirection.e_Importacion Then
+                    Dim iExportaciones As Integer = objFiles.Count
+                    Err = AgregarConfiguradas(objFiles, drServidor, eTXDirection.e_Importacion)
+                    If Err.IsError Then Return Err
+                    bImportarTodos = (objFiles.Count = iExportaciones)
+                End If
+
+                If strTipo = "S" AndAlso objFiles.Count > 0 Then
+                    frmSel = New frmSelTXFiles
+                    If Not frmSel.Inicializar(objFiles, Not bImportarTodos, direccion) Then Return Err
+                    frmSel.MostrarForm(frmParent, True)
+                    If frmSel.ExitSeleccion <> frmSelTXFiles.eExitSeleccion.c_ES_OK Then Return Err
+                    objFiles = frmSel.OUTTXFiles
+                End If
+
                 frm = New frmTXFiles
-                frm.Inicializar(drServidor, objFiles, direccion, _
-                                (direccion And eTXDirection.e_Importacion) = eTXDirection.e_Importacion, _
-                                bBackup, _
-                                CStr(drServidor.Value(CServidorFTPData.CampoIndex.c_ASK_FILES)).Trim = "Z")
+                frm.Inicializar(drServidor, objFiles, direccion, bImportarTodos, bBackup, strTipo = "Z")
                 frm.MostrarForm(frmParent, True)
 
                 If Not frm.ErrorObject Is Nothing Then Return frm.ErrorObject
@@ -109,7 +129,36 @@ Namespace Intersoft.Preventa.FTP
             Catch ex As Exception
                 Err.Publish(ex, cProcName)
             Finally
+                If Not frmSel Is Nothing Then frmSel.Dispose()
                 If Not frm Is Nothing Then frm.Dispose()
+            End Try
+            Return Err
+        End Function
+
+        ''' <summary>
+        ''' Adds to objFiles the transfers of this direction that CFileTransferData holds for the
+        ''' server's code: an export sends Directorio + origin under the destination name, an import
+        ''' fetches origin into Directorio + destination.
+        ''' </summary>
+        Private Shared Function AgregarConfiguradas(ByVal objFiles As CTXFiles, ByVal drServidor As CFileRow, ByVal direccion As eTXDirection) As CErrorDesc
+            Dim Err As New CErrorDesc
+            Dim objTransferencias As CFileTransferData = Nothing
+            Dim drs As CFileRows = Nothing
+            Try
+                Dim eDireccion As CFileTransferData.eDireccion = CFileTransferData.eDireccion.e_Exportacion
+                If direccion = eTXDirection.e_Importacion Then eDireccion = CFileTransferData.eDireccion.e_Importacion
+                objTransferencias = New CFileTransferData
+                Err = CType(objTransferencias.BuscarPorCodigo(CStr(drServidor.Value(CServidorFTPData.CampoIndex.c_CODIGO)), eDireccion, drs, True), CErrorDesc)
+                If Err.IsError Then Return Err
+                For Each dr As CFileRow In drs
+                    objFiles.Agregar(New CTXFile(CStr(dr.Value(CFileTransferData.CampoIndex.c_DIRECTORIO)).Trim, _
+                                                 CStr(dr.Value(CFileTransferData.CampoIndex.c_FICHERO_ORIGEN)).Trim, _
+                                                 CStr(dr.Value(CFileTransferData.CampoIndex.c_FICHERO_DESTINO)).Trim, direccion))
+                Next
+            Catch ex As Exception
+                Err.Publish(ex, "Comunicacion::AgregarConfiguradas()")
+            Finally
+                If Not objTransferencias Is Nothing Then objTransferencias.Dispose()
             End Try
             Return Err
         End Function
