@@ -111,9 +111,9 @@ Public Class VentaAyudasTests
 #Region "Busquedas"
 
     ''' <summary>
-    ''' Each search menu opens frmBuscarArticulo on its field (the exact code, the description
-    ''' containing the text in any case, the family) or frmArticuloBuscarFamilia (on the first
-    ''' family, or on every article), and the article chosen is loaded with its price.
+    ''' Each search menu opens frmBusca on the articles, on its field (the exact code, the
+    ''' description containing the text in any case, the family), or frmArticuloBuscarFamilia (on
+    ''' the first family, or on every article), and the article chosen is loaded with its price.
     ''' </summary>
     <Fact>
     Public Sub CadaBusquedaCargaElArticuloElegido()
@@ -121,12 +121,12 @@ Public Class VentaAyudasTests
         Dim Vistos As New List(Of String)
         Vender(Sub(v)
                    Dim Buscar = Sub(Menu As MenuItem, Texto As String)
-                                    Pantallas.AlAbrirse(Of frmBuscarArticulo)(
+                                    Pantallas.AlAbrirse(Of frmBusca)(
                                         Sub(b)
                                             b.txtBuscarPor.Text = Texto
                                             b.mnuBuscar.PerformClick()
-                                            b.lvwArticulos.Items(0).Selected = False
-                                            b.lvwArticulos.Items(b.lvwArticulos.Items.Count - 1).Selected = True
+                                            b.lvwDatos.Items(0).Selected = False
+                                            b.lvwDatos.Items(b.lvwDatos.Items.Count - 1).Selected = True
                                             b.mnuAceptar.PerformClick()
                                         End Sub)
                                     Menu.PerformClick()

@@ -11,8 +11,9 @@ Imports PocketPC.Intersoft.Controls
 
 ''' <summary>
 ''' Generic search screen: the user picks a field of the table named by Inicializado, types a text
-''' and searches; the matching rows are listed and the chosen one is returned in drItem. One
-''' instance is shared through g_frmBusca, so Inicializado clears the previous search and result.
+''' and searches; the matching rows are listed and the chosen one is returned in drItem. The client
+''' searches share one instance through g_frmBusca, so Inicializado clears the previous search and
+''' result; the article searches of the sale screen use BuscarArticulo.
 ''' </summary>
 Partial Public Class frmBusca
 
@@ -28,6 +29,7 @@ Partial Public Class frmBusca
     ''' </summary>
     Public Enum eListaTablas
         c_LT_Cliente = 0
+        c_LT_Articulo = 1
     End Enum
 
     ''' <summary>
@@ -43,6 +45,8 @@ Partial Public Class frmBusca
         c_FL_POBLACION = 5
         c_FL_CIF = 6
         c_FL_CONTACTO = 7
+        c_FL_DESCRIPCION = 8
+        c_FL_FAMILIA = 9
     End Enum
 
 #End Region
@@ -104,6 +108,39 @@ Partial Public Class frmBusca
 
     End Sub
 
+    ''' <summary>
+    ''' The article search of the sale screen (frmVenta, search menus "Codigo Articulo",
+    ''' "Descripcion" and "Codigo Familia") with Campo preselected; the chosen article (a
+    ''' CArticuloData row) is returned in drArticulo. bOk is True only when an article was chosen;
+    ''' a cancel gives bOk False with no error.
+    ''' </summary>
+    Public Shared Function BuscarArticulo(ByVal frmParent As Form, ByVal Campo As FieldList, ByRef drArticulo As CFileRow, ByRef bOk As Boolean) As IErrorDesc
+        Dim objError As New CErrorDesc
+        Dim frm As frmBusca = Nothing
+
+        Try
+            bOk = False
+            frm = New frmBusca
+            frm.Traducir(frm, "Buscar Articulo")
+            If frm.Inicializado(Campo, eListaTablas.c_LT_Articulo) Then
+                frm.MostrarForm(frmParent, True)
+                If frm.ExitSeleccion = eExitSeleccion.c_ES_OK Then
+                    drArticulo = frm.drItem
+                    bOk = True
+                End If
+            End If
+        Catch ex As Exception
+            objError.Publish(ex, "frmBusca::BuscarArticulo()")
+        Finally
+            If Not frm Is Nothing Then
+                frm.Dispose()
+                frm = Nothing
+            End If
+        End Try
+
+        Return objError
+    End Function
+
 #Region " Inescindible hasta SEL_OK "
     ''' <summary>
     ''' Prepares the screen for a new search of Tabla with Campo preselected, and must run before
@@ -153,6 +190,10 @@ Partial Public Class frmBusca
                 cmbCampos.Items.Add(New CListItem(Traducir("Población:"), FieldList.c_FL_POBLACION))
                 cmbCampos.Items.Add(New CListItem(Traducir("Cif/Nif:"), FieldList.c_FL_CIF))
                 cmbCampos.Items.Add(New CListItem(Traducir("P.Contacto:"), FieldList.c_FL_CONTACTO))
+            Case eListaTablas.c_LT_Articulo
+                cmbCampos.Items.Add(New CListItem(Traducir("Codigo:"), FieldList.c_FL_CODIGO))
+                cmbCampos.Items.Add(New CListItem(Traducir("Descripcion:"), FieldList.c_FL_DESCRIPCION))
+                cmbCampos.Items.Add(New CListItem(Traducir("Familia:"), FieldList.c_FL_FAMILIA))
         End Select
 
         If cmbCampos.Items.Count > 0 Then cmbCampos.SelectedIndex = 0
@@ -173,6 +214,8 @@ Partial Public Class frmBusca
         Select Case m_Tabla
             Case eListaTablas.c_LT_Cliente
                 Return New CClienteData
+            Case eListaTablas.c_LT_Articulo
+                Return New CArticuloData
         End Select
         Return Nothing
     End Function
@@ -199,8 +242,39 @@ Partial Public Class frmBusca
                     Case FieldList.c_FL_CONTACTO
                         Return CClienteData.CampoIndex.c_CONTACTO
                 End Select
+            Case eListaTablas.c_LT_Articulo
+                Select Case Campo
+                    Case FieldList.c_FL_CODIGO
+                        Return CArticuloData.CampoIndex.c_CODIGO
+                    Case FieldList.c_FL_DESCRIPCION
+                        Return CArticuloData.CampoIndex.c_NOMBRE
+                    Case FieldList.c_FL_FAMILIA
+                        Return CArticuloData.CampoIndex.c_FAMILIA
+                End Select
         End Select
         Return -1
+    End Function
+
+    ''' <summary>
+    ''' How the fields other than the code are searched: the article family for the exact text,
+    ''' the rest for rows that contain the text.
+    ''' </summary>
+    Private Function TipoBusquedaCampo(ByVal Campo As FieldList) As CBusquedaCampoLike.TipoBusqueda
+        If m_Tabla = eListaTablas.c_LT_Articulo And Campo = FieldList.c_FL_FAMILIA Then
+            Return CBusquedaCampoLike.TipoBusqueda.Exacta
+        End If
+        Return CBusquedaCampoLike.TipoBusqueda.Contiene
+    End Function
+
+    ''' <summary>
+    ''' The text the search compares: the article code and family without surrounding spaces (as
+    ''' CArticuloData.BuscarPorCodigo trims the code); anything else as typed.
+    ''' </summary>
+    Private Function TextoBuscado(ByVal Campo As FieldList, ByVal Query As String) As String
+        If m_Tabla = eListaTablas.c_LT_Articulo And Campo <> FieldList.c_FL_DESCRIPCION Then
+            Return Query.Trim
+        End If
+        Return Query
     End Function
 #End Region
 
@@ -250,8 +324,9 @@ Partial Public Class frmBusca
 
     ''' <summary>
     ''' Lists the rows whose Campo holds Query. The code is searched by bisection for the exact
-    ''' code, in the column's stored format; the other fields are searched from the first record
-    ''' to the last for rows that contain the text, whatever its case.
+    ''' code, in the column's stored format (the table is kept in code order); the other fields are
+    ''' searched from the first record to the last for rows that contain the text, or for the
+    ''' article family the exact code, whatever its case.
     ''' </summary>
     Private Function RealizarBusqueda(ByVal Campo As FieldList, ByVal Query As String, ByVal strNombreCampo As String) As IErrorDesc
         Dim objError As New CErrorDesc
@@ -276,13 +351,13 @@ Partial Public Class frmBusca
             dr = Nothing
             If Campo = FieldList.c_FL_CODIGO Then
                 objBusqueda = New CBusquedaCampo(Columna)
-                objBusqueda.Valor = Columna.StringToFormat(Query, True)
+                objBusqueda.Valor = Columna.StringToFormat(TextoBuscado(Campo, Query), True)
                 objError = objTabla.BusquedaDicotomica(objBusqueda, dr)
                 If objError.IsError Then Return objError
                 If Not dr Is Nothing Then drs.Agregar(dr)
             Else
-                objBusquedaLike = New CBusquedaCampoLike(Columna, CBusquedaCampoLike.TipoBusqueda.Contiene)
-                objBusquedaLike.Valor = Query
+                objBusquedaLike = New CBusquedaCampoLike(Columna, TipoBusquedaCampo(Campo))
+                objBusquedaLike.Valor = TextoBuscado(Campo, Query)
                 ' Passing the last match back continues the search after it.
                 Do
                     objError = objTabla.BusquedaSecuencial(objBusquedaLike, dr, True)
@@ -291,7 +366,8 @@ Partial Public Class frmBusca
                 Loop While Not dr Is Nothing
             End If
 
-            ' Code and name are always shown; the searched field is added when it is another one.
+            ' Code and name are always shown; for clients the searched field is added when it is
+            ' another one, for articles the family when it is the searched field.
             m_lvwTabla.ListaMostrarColumnas.Clear()
             Select Case m_Tabla
                 Case eListaTablas.c_LT_Cliente
@@ -299,6 +375,12 @@ Partial Public Class frmBusca
                     m_lvwTabla.ListaMostrarColumnas.Agregar(CClienteData.CampoIndex.c_NOMBRE, Traducir("Nombre"), 150, "")
                     If Campo <> FieldList.c_FL_CODIGO And Campo <> FieldList.c_FL_NOMBRE Then
                         m_lvwTabla.ListaMostrarColumnas.Agregar(iColumna, strNombreCampo.TrimEnd(":"c), 150, "")
+                    End If
+                Case eListaTablas.c_LT_Articulo
+                    m_lvwTabla.ListaMostrarColumnas.Agregar(CArticuloData.CampoIndex.c_CODIGO, Traducir("Cod"), 60, "")
+                    m_lvwTabla.ListaMostrarColumnas.Agregar(CArticuloData.CampoIndex.c_NOMBRE, Traducir("Nombre"), 150, "")
+                    If Campo = FieldList.c_FL_FAMILIA Then
+                        m_lvwTabla.ListaMostrarColumnas.Agregar(CArticuloData.CampoIndex.c_FAMILIA, Traducir("Familia"), 60, "")
                     End If
             End Select
 

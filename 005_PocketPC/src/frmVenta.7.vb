@@ -55,15 +55,15 @@ Partial Public Class frmVenta
 #Region "Busquedas de articulos"
 
     Private Sub mnuBuscarCodArticulo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBuscarCodArticulo.Click
-        OnBuscarArticuloPor(frmBuscarArticulo.FieldList.c_FL_CODIGO)
+        OnBuscarArticuloPor(frmBusca.FieldList.c_FL_CODIGO)
     End Sub
 
     Private Sub mnuBuscarDescripcion_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBuscarDescripcion.Click
-        OnBuscarArticuloPor(frmBuscarArticulo.FieldList.c_FL_DESCRIPCION)
+        OnBuscarArticuloPor(frmBusca.FieldList.c_FL_DESCRIPCION)
     End Sub
 
     Private Sub mnuBuscarCodFamilia_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBuscarCodFamilia.Click
-        OnBuscarArticuloPor(frmBuscarArticulo.FieldList.c_FL_FAMILIA)
+        OnBuscarArticuloPor(frmBusca.FieldList.c_FL_FAMILIA)
     End Sub
 
     Private Sub mnuBuscarListaFamilias_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBuscarListaFamilias.Click
@@ -75,14 +75,15 @@ Partial Public Class frmVenta
     End Sub
 
     ''' <summary>
-    ''' The article search (frmBuscarArticulo) on the field Campo; the chosen article is loaded.
+    ''' The article search (frmBusca on the articles) on the field Campo; the chosen article is
+    ''' loaded.
     ''' </summary>
-    Private Sub OnBuscarArticuloPor(ByVal Campo As frmBuscarArticulo.FieldList)
+    Private Sub OnBuscarArticuloPor(ByVal Campo As frmBusca.FieldList)
         Dim oError As IErrorDesc
         Dim drArticulo As CFileRow = Nothing
         Dim bOk As Boolean
 
-        oError = frmBuscarArticulo.BuscarArticulo(Me, Campo, drArticulo, bOk)
+        oError = frmBusca.BuscarArticulo(Me, Campo, drArticulo, bOk)
         If Not oError.IsError AndAlso bOk Then
             oError = CargarArticuloSeleccionado(drArticulo)
         End If
@@ -94,15 +95,7 @@ Partial Public Class frmVenta
     ''' loaded.
     ''' </summary>
     Private Sub OnShowListaFamilia(ByVal frmParent As Form)
-        Dim oError As IErrorDesc
-        Dim drArticulo As CFileRow = Nothing
-        Dim bOk As Boolean
-
-        oError = frmArticuloBuscarFamilia.BuscarArticulo(frmParent, False, drArticulo, bOk)
-        If Not oError.IsError AndAlso bOk Then
-            oError = CargarArticuloSeleccionado(drArticulo)
-        End If
-        oError.MsgBoxError()
+        OnShowListaArticulosFamilia(frmParent, False)
     End Sub
 
     ''' <summary>
@@ -110,11 +103,19 @@ Partial Public Class frmVenta
     ''' article is loaded.
     ''' </summary>
     Private Sub OnShowListaArticulos(ByVal frmParent As Form)
+        OnShowListaArticulosFamilia(frmParent, True)
+    End Sub
+
+    ''' <summary>
+    ''' frmArticuloBuscarFamilia on the first family, or on every article when bTodos; the chosen
+    ''' article is loaded.
+    ''' </summary>
+    Private Sub OnShowListaArticulosFamilia(ByVal frmParent As Form, ByVal bTodos As Boolean)
         Dim oError As IErrorDesc
         Dim drArticulo As CFileRow = Nothing
         Dim bOk As Boolean
 
-        oError = frmArticuloBuscarFamilia.BuscarArticulo(frmParent, True, drArticulo, bOk)
+        oError = frmArticuloBuscarFamilia.BuscarArticulo(frmParent, bTodos, drArticulo, bOk)
         If Not oError.IsError AndAlso bOk Then
             oError = CargarArticuloSeleccionado(drArticulo)
         End If

@@ -507,14 +507,20 @@ Public Class frmVerNotas
 
         Dim strFicheroImpresion As String
         Dim strImpresora As String
+        Dim drNota As CFileRow
 
         Dim strClassName As String = "CMain::Imprimir"
 
         Try
-            oErr = CConfigDir.FicheroTemporal(CConfigDir.eCodDir.c_DIR_TEMP, strDirTemporal)
+            ' The document goes into the note's print file, named as the reprint looks for it
+            ' (CNota.ExisteFicheroTemporalImpresion over the working header of the note ID).
+            Using oCabecera As New Intersoft.Database.Tablas.Temporales.CNotaCabeceraData
+                oErr = oCabecera.BuscarPorID(CInt(NumNota), drNota, True)
+            End Using
             If (oErr.IsError) Then
                 Return oErr
             End If
+            CNota.ExisteFicheroTemporalImpresion(drNota, True, strDirTemporal)
 
             Dim itipo As CDocImprimirData.eTipoDocumento
             'Antes de imprimir seleccionar el informe a utilizar
@@ -570,9 +576,9 @@ Public Class frmVerNotas
             If (oErr.IsError) Then
                 Return oErr
             End If
-            ' The document is generated into the temp file first and printed from there in a
-            ' single copy.
-            oErr = CImpresoraEngine.ImprimirDocumento(strImpresora, strDirTemporal, 1, True, True)
+            ' The document is generated into the print file first and printed from there, in the
+            ' note type's number of copies; the file is kept for the reprint (frmVerNotas.Imprimir).
+            oErr = CImpresoraEngine.ImprimirDocumento(strImpresora, strDirTemporal, NumCopias, False, True)
             If (oErr.IsError) Then
                 Return oErr
             End If

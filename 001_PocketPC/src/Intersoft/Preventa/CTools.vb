@@ -159,12 +159,12 @@ Public Class CTools
         Try
             Dim Unidades As Double
 
-            ' Prefixing "0" turns an empty field into "0" and keeps a number's value ("12" becomes
-            ' "012"). Every string is then non-empty, so the highest unit the flags allow is
-            ' always chosen, even when it is zero.
-            Unidad1 = "0" & Unidad1
-            Unidad2 = "0" & Unidad2
-            Unidad3 = "0" & Unidad3
+            ' An empty field becomes "0"; a number, a negative one too, is kept ("0" in front of
+            ' "-5" would make "0-5"). Every string is then non-empty, so the highest unit the
+            ' flags allow is always chosen, even when it is zero.
+            If Unidad1 = "" Then Unidad1 = "0"
+            If Unidad2 = "" Then Unidad2 = "0"
+            If Unidad3 = "" Then Unidad3 = "0"
 
             ' Unidades starts at 0 and stays 0 if no flag matches, so the amount becomes 0.
             objErrHnd = UnidadVenta(objTipoNota, drArticulo, Unidad1, Unidad2, Unidad3, Unidades)
