@@ -224,8 +224,8 @@ Public Class frmVerRecibos
             If objError.IsError Then Return objError
             If Not bOk Then Return objError
 
-            Dim FicheroJob As String = CStr(row.Value(CDocImprimirData.eColumn.c_InformeFichero)).Trim
-            Dim Impresora As String = CStr(row.Value(CDocImprimirData.eColumn.c_ImpresoraDefault)).Trim
+            Dim FicheroJob As String = CStr(row.Value(CDocImprimirData.CampoIndex.c_FICHERO)).Trim
+            Dim Impresora As String = CStr(row.Value(CDocImprimirData.CampoIndex.c_IMPRESORA)).Trim
 
             ' With no template or no printer configured, nothing is printed and no error is
             ' reported.

@@ -34,15 +34,6 @@ Namespace Database.Tablas.Configuracion
             c_RESERVADO
         End Enum
 
-        ''' <summary>
-        ''' The same columns under the names the receipt screen uses: the printer code and the
-        ''' report plug-in file.
-        ''' </summary>
-        Enum eColumn
-            c_ImpresoraDefault = CampoIndex.c_IMPRESORA
-            c_InformeFichero = CampoIndex.c_FICHERO
-        End Enum
-
 #End Region
 
 #Region " Directorios "

@@ -109,13 +109,14 @@ Namespace Intersoft.Database.Tablas.Configuracion
             c_CALCULOS_PESOS
             c_FIRMA
             c_TARIFA
-            c_UNIDAD_VENTA
-            c_USA_DESCUENTO_1
-            c_USA_DESCUENTO_2
-            c_USA_DESCUENTO_3
-            c_TEXTO_UNIDAD_1
-            c_TEXTO_UNIDAD_2
-            c_TEXTO_UNIDAD_3
+            ' The same columns under the names CTools reads them by.
+            c_UNIDAD_VENTA = c_UNID_VENTA
+            c_USA_DESCUENTO_1 = c_MOD_LINEA_DESC_1
+            c_USA_DESCUENTO_2 = c_MOD_LINEA_DESC_2
+            c_USA_DESCUENTO_3 = c_MOD_LINEA_DESC_3
+            c_TEXTO_UNIDAD_1 = c_L_UNID_1
+            c_TEXTO_UNIDAD_2 = c_L_UNID_2
+            c_TEXTO_UNIDAD_3 = c_L_UNID_3
         End Enum
 
         ''' <summary>
@@ -183,11 +184,11 @@ Namespace Intersoft.Database.Tablas.Configuracion
             MyBase.New(Directorio, NombreFichero, m_ExtensionFichero, False)
             Dim objError As New CErrorDesc
 
-            ' The upper bound must be at least the highest CampoIndex value, which is
-            ' c_TEXTO_UNIDAD_3 = 73. Each column starts where the previous one ends: CODIGO at 0,
-            ' ORDEN at 1, DESCRIPCION at 5, COD_CONTADOR at 25, L_PRECIO at 75, TARIFA at 157,
-            ' UNIDAD_VENTA at 158 and TEXTO_UNIDAD_3 at 182, so a record spans 192 positions.
-            ReDim m_Columnas(74)
+            ' The upper bound must be at least the highest CampoIndex value, which is c_TARIFA =
+            ' 66. Each column starts where the previous one ends: CODIGO at 0, ORDEN at 1,
+            ' DESCRIPCION at 5, COD_CONTADOR at 25, L_PRECIO at 75 and TARIFA at 157, so a record
+            ' spans 158 positions.
+            ReDim m_Columnas(67)
             ' Un carácter --------------------------------------------------------------------------->
             m_Columnas(CampoIndex.c_CODIGO) = New CFileColumn( _
                 CampoIndex.c_CODIGO, 0, 1, DbType.String, True, , CFileColumn.eAlineacion.Derecha)
@@ -436,36 +437,8 @@ Namespace Intersoft.Database.Tablas.Configuracion
 
             m_Columnas(CampoIndex.c_TARIFA) = New CFileColumn( _
             CampoIndex.c_TARIFA, m_Columnas(CampoIndex.c_FIRMA).Posicion + m_Columnas(CampoIndex.c_FIRMA).Ancho, 1, DbType.String, True, "N")
-            ' 1 Alfabético: unidades de venta (flags CTools.eUnidadVenta) ------------------------->
 
-            m_Columnas(CampoIndex.c_UNIDAD_VENTA) = New CFileColumn( _
-            CampoIndex.c_UNIDAD_VENTA, m_Columnas(CampoIndex.c_TARIFA).Posicion + m_Columnas(CampoIndex.c_TARIFA).Ancho, 1, DbType.String, True, "2")
-            ' 1 Alfabético: "I" ignora el descuento ---------------------------------------------->
-
-            m_Columnas(CampoIndex.c_USA_DESCUENTO_1) = New CFileColumn( _
-            CampoIndex.c_USA_DESCUENTO_1, m_Columnas(CampoIndex.c_UNIDAD_VENTA).Posicion + m_Columnas(CampoIndex.c_UNIDAD_VENTA).Ancho, 1, DbType.String, True, "S")
-            ' 1 Alfabético -------------------------------------------------------------------------->
-
-            m_Columnas(CampoIndex.c_USA_DESCUENTO_2) = New CFileColumn( _
-            CampoIndex.c_USA_DESCUENTO_2, m_Columnas(CampoIndex.c_USA_DESCUENTO_1).Posicion + m_Columnas(CampoIndex.c_USA_DESCUENTO_1).Ancho, 1, DbType.String, True, "S")
-            ' 1 Alfabético -------------------------------------------------------------------------->
-
-            m_Columnas(CampoIndex.c_USA_DESCUENTO_3) = New CFileColumn( _
-            CampoIndex.c_USA_DESCUENTO_3, m_Columnas(CampoIndex.c_USA_DESCUENTO_2).Posicion + m_Columnas(CampoIndex.c_USA_DESCUENTO_2).Ancho, 1, DbType.String, True, "S")
-            ' 10 Alfabéticos ------------------------------------------------------------------------>
-
-            m_Columnas(CampoIndex.c_TEXTO_UNIDAD_1) = New CFileColumn( _
-            CampoIndex.c_TEXTO_UNIDAD_1, m_Columnas(CampoIndex.c_USA_DESCUENTO_3).Posicion + m_Columnas(CampoIndex.c_USA_DESCUENTO_3).Ancho, 10, DbType.String, True, "Cajas")
-            ' 10 Alfabéticos ------------------------------------------------------------------------>
-
-            m_Columnas(CampoIndex.c_TEXTO_UNIDAD_2) = New CFileColumn( _
-            CampoIndex.c_TEXTO_UNIDAD_2, m_Columnas(CampoIndex.c_TEXTO_UNIDAD_1).Posicion + m_Columnas(CampoIndex.c_TEXTO_UNIDAD_1).Ancho, 10, DbType.String, True, "Unidades")
-            ' 10 Alfabéticos ------------------------------------------------------------------------>
-
-            m_Columnas(CampoIndex.c_TEXTO_UNIDAD_3) = New CFileColumn( _
-            CampoIndex.c_TEXTO_UNIDAD_3, m_Columnas(CampoIndex.c_TEXTO_UNIDAD_2).Posicion + m_Columnas(CampoIndex.c_TEXTO_UNIDAD_2).Ancho, 10, DbType.String, True, "Peso")
-
-            ' This comes after every column is defined, so the whole 192-position layout is known
+            ' This comes after every column is defined, so the whole 158-position layout is known
             ' at this point.
             TamanoRegistro(m_TamanoReg)
 
