@@ -7,7 +7,6 @@ Imports PocketPC.Intersoft.IO
 Imports PocketPC.Intersoft.IO.CRs232
 Imports PocketPC.Intersoft.Database.Tablas
 Imports PocketPC.Intersoft.Tools.PocketPC.PocketPCElements
-Imports System.IO
 Public Class frmSelImpresora
 
     Public Sub New()
@@ -75,7 +74,7 @@ Public Class frmSelImpresora
 
             ' OpenOrCreate creates the file if it is missing, so a device with no printers gets an
             ' empty list instead of an error.
-            oError = tblImpresora.AbrirFichero(True, FileMode.OpenOrCreate)
+            oError = tblImpresora.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If oError.MsgBoxError() Then Return False
 
             'Establecemos las caraterísticas del listview
@@ -195,7 +194,7 @@ Public Class frmSelImpresora
                     drImpresora.Value(5) = frm.TiempoBloque
 
                     tblImpresora = New Tablas.Configuracion.CImpresoraData
-                    oError = tblImpresora.AbrirFichero(True, FileMode.OpenOrCreate)
+                    oError = tblImpresora.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                     If oError.IsError() Then
                         Return oError
                     End If
@@ -264,7 +263,7 @@ Public Class frmSelImpresora
                     drImpresora.Value(5) = frm.TiempoBloque
 
                     tblImpresora = New Tablas.Configuracion.CImpresoraData
-                    oError = tblImpresora.AbrirFichero(True, FileMode.OpenOrCreate)
+                    oError = tblImpresora.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                     If oError.IsError() Then
                         Return oError
                     End If
@@ -325,7 +324,7 @@ Public Class frmSelImpresora
                     drImpresora.Value(5) = frm.TiempoBloque
 
                     tblImpresora = New Tablas.Configuracion.CImpresoraData
-                    oError = tblImpresora.AbrirFichero(True, FileMode.OpenOrCreate)
+                    oError = tblImpresora.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                     If oError.IsError() Then
                         Return oError
                     End If
