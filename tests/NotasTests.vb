@@ -197,7 +197,8 @@ Public Class NotasTests
             Assert.Equal(New String() {"Factura N. A42", "Fecha: " & Date.Today.ToString("dd/MM/yyyy"), "Cliente: C1 BAR C1", New String("-"c, 60), _
                                        "A1         AGUA 1,5L                4.00     2.50     10.00", _
                                        "A1         AGUA 1,5L                2.00     2.20      4.40", _
-                                       New String("-"c, 60), New String(" "c, 41) & "TOTAL:       17.42"}, L.Take(8).ToArray)
+                                       "IVA 1  21.00% Base:    14.40 IVA:    3.02 Total:    17.42", _
+                                       New String("-"c, 60), New String(" "c, 41) & "TOTAL:       17.42"}, L.Take(9).ToArray)
             Dim Cabeceras = Filas(New Exp.CNotaCabeceraData)
             Assert.Equal(1, Cabeceras.Count)
             Dim Fichero As String = Nothing
@@ -219,6 +220,45 @@ Public Class NotasTests
         End Using
         Assert.Equal(42, CInt(Contador(CContadorData.iNumero)))
         Assert.Equal(1, PosicionRuta())
+    End Sub
+
+    ''' <summary>
+    ''' A sale (4 x 2.5) and a line marked in frmSelTipoDevolucion as a return (2 x 2.5): the return
+    ''' counts against the note in its lines, its totals and its printed VAT block.
+    ''' </summary>
+    <Fact>
+    Public Sub UnaLineaDeDevolucionRestaDeLaNotaYLaFacturaImprimeSuIVA()
+        Datos()
+        Assert.False(CDocImprimirData.GrabarDocumento(CDocImprimirData.eTipoDocumento.c_Factura, "Factura", "03", "NOTAS.INF").IsError)
+        Using Impresora As New ImpresionTests.ImpresoraTCP(True)
+            Responder(DialogResult.Yes)
+            Pantallas.AlAbrirse(Of frmSelTipoDevolucion)(
+                Sub(s)
+                    s.listDevolucion.SelectedIndex = 0
+                    s.mnuAceptar.PerformClick()
+                End Sub)
+            Pantallas.AlAbrirse(Of frmVenta)(
+                Sub(v)
+                    Codigo(v, "A1")
+                    v.txtUnidad2.Text = "4"
+                    Boton(v, v.tbAgregar)
+                    Codigo(v, "A1")
+                    v.txtUnidad2.Text = "2"
+                    GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v.picRegalo, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+                    Boton(v, v.tbAgregar)
+                    Boton(v, v.tbFinalizarNota)
+                End Sub)
+
+            Ejecutar()
+
+            Assert.Equal(New String() {"A1         AGUA 1,5L                4.00     2.50     10.00", _
+                                       "A1         AGUA 1,5L               -2.00     2.50     -5.00", _
+                                       "IVA 1  21.00% Base:     5.00 IVA:    1.05 Total:     6.05"}, ImpresionTests.Lineas(Impresora.Recibido).Skip(4).Take(3).ToArray)
+        End Using
+        Assert.Equal("5|1.05|6.05", Texto(Filas(New Exp.CNotaCabeceraData)(0), Exp.CNotaCabeceraData.CampoIndex.c_B_IMPONIBLE1, _
+                                           Exp.CNotaCabeceraData.CampoIndex.c_IVA1, Exp.CNotaCabeceraData.CampoIndex.c_IMPORTE))
+        Assert.Equal(New String() {"4|0", "-2|1"}, (From Dr In Filas(New Exp.CNotaLineaData) _
+                                                  Select Texto(Dr, Exp.CNotaLineaData.CampoIndex.c_UNIDADES2, Exp.CNotaLineaData.CampoIndex.c_TIPO_LINEA)).ToArray)
     End Sub
 
     ''' <summary>

@@ -284,10 +284,15 @@ Public Class CLineaNota
         Dim Desc1 As Decimal = Math.Max(objInfo.Desc1, 0)
         Dim Desc2 As Decimal = Math.Max(objInfo.Desc2, 0)
         Dim Desc3 As Decimal = Math.Max(objInfo.Desc3, 0)
+        Dim Unidades() As Decimal = {objInfo.Unidades1, objInfo.Unidades2, objInfo.Unidades3}
         Dim Importe As Double
         Dim ImporteRedondeado As Decimal
 
         Try
+            ' A return line (every type but the normal sale) counts against the note: negative units.
+            If Temporales.CNotaLineaData.EsDevolucion(objInfo.TipoLinea) Then
+                For i As Integer = 0 To 2 : Unidades(i) = -Math.Abs(Unidades(i)) : Next
+            End If
             If m_iPosLinea >= 0 Then
                 oError = objLineas.LeerAleatorio(m_iPosLinea, dr)
                 If oError.IsError Then Return oError
@@ -309,7 +314,7 @@ Public Class CLineaNota
             If strUnidadVenta = "0" Then strUnidadVenta = "2"
 
             oError = CTools.ImporteLinea(m_objNota.ConfigTipoNota, drArticulo, _
-                                         objInfo.Unidades1.ToString, objInfo.Unidades2.ToString, objInfo.Unidades3.ToString, _
+                                         Unidades(0).ToString, Unidades(1).ToString, Unidades(2).ToString, _
                                          Precio, Desc1, Desc2, Desc3, Importe)
             If oError.IsError Then Return oError
             oError = CTools.Redondear(CDec(Importe), CEmpresaData.CampoIndex.c_NUM_DECIMALES_1, ImporteRedondeado)
@@ -321,9 +326,9 @@ Public Class CLineaNota
             dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC1) = CDbl(Desc1)
             dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC2) = CDbl(Desc2)
             dr.Value(Temporales.CNotaLineaData.CampoIndex.c_DESC3) = CDbl(Desc3)
-            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES1) = objInfo.Unidades1
-            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES2) = objInfo.Unidades2
-            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES3) = objInfo.Unidades3
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES1) = Unidades(0)
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES2) = Unidades(1)
+            dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDADES3) = Unidades(2)
             dr.Value(Temporales.CNotaLineaData.CampoIndex.c_UNIDAD_VENTA) = CInt(strUnidadVenta)
             dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_LINEA) = CInt(objInfo.TipoLinea).ToString
             dr.Value(Temporales.CNotaLineaData.CampoIndex.c_TIPO_IVA) = CStr(drArticulo.Value(CArticuloData.CampoIndex.c_TIPO_IVA)).Trim

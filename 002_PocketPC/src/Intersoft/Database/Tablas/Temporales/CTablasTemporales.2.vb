@@ -412,8 +412,8 @@ Namespace Intersoft.Database.Tablas.Temporales
                             drStock.Value(CampoIndex.c_DEFECTUOSO1 + 1) = drStock.Value(CampoIndex.c_DEFECTUOSO1 + 1) + Unidad2
                             drStock.Value(CampoIndex.c_DEFECTUOSO1 + 2) = drStock.Value(CampoIndex.c_DEFECTUOSO1 + 2) + Unidad3
 
-                        ' For example, a row with Venta 5, 0, 2 receiving a return of 1, 0, 0 gets
-                        ' Devolucion +1 and Venta 6, 0, 2.
+                        ' Return units come negative: a row with Venta 5, 0, 2 receiving a return
+                        ' of -1, 0, 0 gets Devolucion -1 and Venta 4, 0, 2.
                         Case eTipoStock.c_Devolucion
                             'Devolucion 1
                             drStock.Value(CampoIndex.c_DEVOLUCION1) = drStock.Value(CampoIndex.c_DEVOLUCION1) + Unidad1
