@@ -193,17 +193,37 @@ Public Class MantenimientoTests
         Assert.Equal(New String() {"1|1|C1", "1|1|C3", "1|1|C2", "1|2|C3", "2|1|C2"}, Filas(New CRutaData, 0, 1, 2))
     End Sub
 
+    ''' <summary>A new route with the code of an existing short one ("1") is refused; the list keeps one.</summary>
+    <Fact>
+    Public Sub UnaRutaNuevaConElCodigoDeOtraSeRechaza()
+        Empresa01()
+        ImpresionTests.Cliente("C1", "BAR C1")
+        ImpresionTests.Alta(New CRutaData, 0, "1", 1, "1", 2, "C1")
+        Dim Rutas As Integer
+        Pantallas.AlAbrirse(Of frmMantRuta)(
+            Sub(frm)
+                Boton(frm.picRuta)
+                frm.txtRuta.Text = "1"
+                frm.mnuAceptarRuta.PerformClick()
+                frm.mnuCancelarRuta.PerformClick()
+                Rutas = frm.lstRuta.Items.Count
+                frm.mnuSalir.PerformClick()
+            End Sub)
+
+        Assert.Equal(New String() {"El codigo de ruta introducido ya existe"}, _
+                     ImpresionTests.Avisos(Sub() Assert.False(CMain.MantenimientoRutas(Nothing).IsError)).ToArray)
+        Assert.Equal(1, Rutas)
+    End Sub
+
     ''' <summary>
-    ''' The counters listed are those of the note types that exist and those from 11 up; the new
-    ''' number and series of the invoices' counter is what the next invoice takes (plus one).
+    ''' On a fresh folder the counters screen lists the seeded counters: those of the default note
+    ''' types and the stock's; the new number and series of the invoices' counter is what the next
+    ''' invoice takes (plus one).
     ''' </summary>
     <Fact>
     Public Sub ElNuevoNumeroDeUnContadorEsElQueTomaLaSiguienteNota()
         Empresa01()
         ImpresionTests.Cliente("C1", "UNO")
-        ImpresionTests.Alta(New CContadorData, 0, "01", 1, "Facturas", 2, "A", 3, 12)
-        ImpresionTests.Alta(New CContadorData, 0, "05", 1, "Pedidos factura", 3, 3)
-        ImpresionTests.Alta(New CContadorData, 0, "98", 1, "Recibos", 3, 7)
         Dim Lista As New List(Of String), Mostrado As String = Nothing
         Pantallas.AlAbrirse(Of frmContadores)(
             Sub(frm)
@@ -219,8 +239,8 @@ Public Class MantenimientoTests
 
         Assert.Empty(ImpresionTests.Avisos(Sub() Assert.False(CMain.MantenimientoContador(Nothing).IsError)))
 
-        Assert.Equal(New String() {"Facturas", "Recibos"}, Lista.ToArray)
-        Assert.Equal("12 A", Mostrado)
+        Assert.Equal(New String() {"Factura", "Albaran", "Adicional", "Indirecto", "Pedidos General", "Stock"}, Lista.ToArray)
+        Assert.Equal("0 ", Mostrado)
         Dim TipoNota As CFileRow = Nothing, Cliente As CFileRow = Nothing
         Using Tabla As New CTipoNotaData
             Tabla.BuscarPorCodigo("1", TipoNota, True)
@@ -231,7 +251,7 @@ Public Class MantenimientoTests
         Dim Nota As New PocketPC.Intersoft.Preventa.CNota(TipoNota, Cliente, Nothing, "", "", "")
         Nota.Dispose()
         Assert.Equal(New String() {"B41"}, Filas(New CNotaCabeceraData, CNotaCabeceraData.CampoIndex.c_NUM_NOTA))
-        Assert.Equal(New String() {"01|B|41", "05||3", "98||7"}, Filas(New CContadorData, 0, 2, 3))
+        Assert.Equal(New String() {"01|B|41", "02||0", "03||0", "04||0", "09||0", "99||0"}, Filas(New CContadorData, 0, 2, 3))
     End Sub
 
     ''' <summary>The date screen takes the picker's date and time and sets the clock without a word.</summary>

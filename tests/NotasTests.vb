@@ -28,13 +28,20 @@ Public Class NotasTests
         ImpresionTests.Alta(New CRutaData, CRutaData.CampoIndex.c_CODIGO, "R01", CRutaData.CampoIndex.c_DIA, "1", CRutaData.CampoIndex.c_CLIENTE, "C2")
         Articulo("A1", "AGUA 1,5L", 2.5R)
         ImpresionTests.Alta(New CIVAData, CIVAData.CampoIndex.c_CODIGO, "1", CIVAData.CampoIndex.c_PORCENTAJE, 21D)
-        ImpresionTests.Alta(New CContadorData, CContadorData.iIdContador, "01", CContadorData.iSerie, "A", CContadorData.iNumero, 41)
         ImpresionTests.Alta(New CTipoIncidenciasData, CTipoIncidenciasData.CampoIndex.c_CODIGO, "1", CTipoIncidenciasData.CampoIndex.c_DESCRIPCION, "CERRADO")
         Using Tabla As New CTipoNotaData
             Dim Dr As CFileRow = Nothing
             Tabla.BuscarPorCodigo("1", Dr, True)
             Dr(CTipoNotaData.CampoIndex.c_FIRMA) = "N"
             Dr(CTipoNotaData.CampoIndex.c_IMPRIMIR) = "1"
+            Tabla.AbrirFichero(True, System.IO.FileMode.Open)
+            Assert.False(Tabla.Modificar(Dr).IsError)
+        End Using
+        Using Tabla As New CContadorData
+            Dim Dr As CFileRow = Nothing
+            Tabla.BuscarPorCodigo("01", Dr, True)
+            Dr(CContadorData.iSerie) = "A"
+            Dr(CContadorData.iNumero) = 41
             Tabla.AbrirFichero(True, System.IO.FileMode.Open)
             Assert.False(Tabla.Modificar(Dr).IsError)
         End Using

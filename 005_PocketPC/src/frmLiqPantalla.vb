@@ -602,6 +602,14 @@ Partial Public Class frmLiqPantalla
     Private Sub btnCalcular_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCalcular.Click
         Recalcular()
     End Sub
+
+    ' This screen is reused, and Inicializar fills the lists while it is hidden; Mono only lays a
+    ' list's header out while it is shown, so the view is set again each time the screen shows.
+    Private Sub frmLiqPantalla_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
+        If Not Visible Then Exit Sub
+        lvwDetalles.View = View.List : lvwDetalles.View = View.Details
+        lvwTotales.View = View.List : lvwTotales.View = View.Details
+    End Sub
 #End Region
 
 #Region " Manejadores Aplicacion "

@@ -185,7 +185,7 @@ Public Class frmMantRuta
 
                 If Not drRuta Is Nothing Then
                     'Creamos el objeto listitem
-                    Rt = New CListItem(CType(drRuta.Value(0), String), drRuta)
+                    Rt = New CListItem(CType(drRuta.Value(0), String).Trim, drRuta)
                     'Lo añadimos al listComboBox
                     lstRuta.Items.Add(Rt)
 

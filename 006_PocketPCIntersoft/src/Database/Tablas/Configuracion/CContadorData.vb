@@ -57,7 +57,42 @@ Public Class CContadorData
         ReDim m_DBIndex(1)
         m_DBIndex(0) = New CClusteredIndex(Me)
         m_BusquedaCodigo = New CBusquedaCampo(m_Columnas(iIdContador))
+
+        If System.IO.File.Exists(Ruta) = False Then
+            Dim ErrRet As IErrorDesc = Inicializado()
+            If ErrRet.IsError Then Throw New Exception(ErrRet.ToString)
+        End If
     End Sub
+
+    ''' <summary>
+    ''' Writes the counters of the default note types (CTipoNotaData: 01-04 and 09) and those of
+    ''' CodContador, each at number 0 with no series.
+    ''' </summary>
+    Public Function Inicializado() As IErrorDesc
+        Dim ErrRet As New CErrorDesc
+        Dim Dr As CFileRow
+        Dim Codigos() As String = {"01", "02", "03", "04", "09", CStr(CInt(CodContador.c_CONTADOR_STOCK))}
+        Dim Descripciones() As String = {"Factura", "Albaran", "Adicional", "Indirecto", "Pedidos General", "Stock"}
+        Try
+            ErrRet = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
+            If ErrRet.IsError Then Return ErrRet
+            For i As Integer = 0 To Codigos.Length - 1
+                ErrRet = CrearFileRow(Dr)
+                If ErrRet.IsError Then Return ErrRet
+                Dr.Value(iIdContador) = Codigos(i)
+                Dr.Value(iDescripcion) = CIdiomaData.TRANS(Descripciones(i))
+                Dr.Value(iNumero) = 0
+                m_BusquedaCodigo.Valor = Codigos(i)
+                ErrRet = InsertarOrdenado(Dr, m_BusquedaCodigo, False)
+                If ErrRet.IsError Then Return ErrRet
+            Next
+        Catch ex As Exception
+            ErrRet.Publish(ex, "CContadorData::Inicializado()")
+        Finally
+            CerrarFichero()
+        End Try
+        Return ErrRet
+    End Function
 
     Public Function BuscarPorCodigo(ByVal Codigo As String, ByRef dr As CFileRow, Optional ByVal bAbrirFichero As Boolean = False) As IErrorDesc
         Dim ErrRet As New CErrorDesc
