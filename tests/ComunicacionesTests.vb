@@ -55,8 +55,11 @@ Public Class ComunicacionesTests
 
 #Region "Servidor y ficheros"
 
-    ''' <summary>Row Posicion of FTP01.CFG (the seeded one, or a new one) pointed at the local vsftpd.</summary>
-    Private Shared Sub ApuntarServidor(ByVal Posicion As Integer, ByVal Codigo As String, ByVal Tipo As String, Optional ByVal Clave As String = "pocket01")
+    ''' <summary>
+    ''' Row Posicion of FTP01.CFG (the seeded one, or a new one) pointed at the local vsftpd, through
+    ''' the dial-up entry Conexion when one is given.
+    ''' </summary>
+    Private Shared Sub ApuntarServidor(ByVal Posicion As Integer, ByVal Codigo As String, ByVal Tipo As String, Optional ByVal Clave As String = "pocket01", Optional ByVal Conexion As String = "")
         Using Tabla As New CServidorFTPData
             Assert.False(Tabla.AbrirFichero(True, FileMode.Open).IsError)
             Dim Dr As CFileRow = Nothing
@@ -70,6 +73,7 @@ Public Class ComunicacionesTests
             Dr(CServidorFTPData.CampoIndex.c_USUARIO) = "pocketftp"
             Dr(CServidorFTPData.CampoIndex.c_PASSWORD) = Clave
             Dr(CServidorFTPData.CampoIndex.c_ASK_FILES) = Tipo
+            Dr(CServidorFTPData.CampoIndex.c_NOMBRE_CONEXION_RAS) = Conexion
             Assert.False(If(bNuevo, Tabla.AgregarAlFinal(Dr), Tabla.Modificar(Dr)).IsError)
         End Using
     End Sub
@@ -215,9 +219,15 @@ Public Class ComunicacionesTests
         Assert.Equal(File.ReadAllBytes(Dir(CConfigDir.eCodDir.c_DIR_VENTA) & "NOC01.DES"), File.ReadAllBytes(Servidor & "NOC01001.DES"))
     End Sub
 
-    ''' <summary>A server of type "Z" gets the sales packed in one zip, VEN + company + agent.</summary>
-    <Fact>
-    Public Sub UnServidorDeTipoZRecibeLasVentasEnUnZip()
+    ''' <summary>
+    ''' A server of type "Z" gets the sales packed in one zip, VEN + company + agent, through either
+    ''' FTP client; the zip does not stay in the temp folder.
+    ''' </summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub UnServidorDeTipoZRecibeLasVentasEnUnZip(ByVal bRebex As Boolean)
+        CDatosConfigData.SetFTPRebex(bRebex)
         ApuntarServidor(0, "01", "Z")
         Ventas()
 
@@ -232,6 +242,26 @@ Public Class ComunicacionesTests
             Assert.Equal(New String() {"01N1001.BMP", "COB01001.DES", "NOC01001.DES"}, Nombres.ToArray)
         End Using
         Assert.False(File.Exists(Servidor & "NOC01001.DES"))
+        Assert.Empty(Array.FindAll(Directory.GetFiles(Dir(CConfigDir.eCodDir.c_DIR_TEMP)), Function(f) f.ToUpper.EndsWith(".ZIP")))
+    End Sub
+
+    ''' <summary>
+    ''' A server reached through the dial-up entry (stubs/ce: this machine's network) dials it, sends
+    ''' the sales and hangs up.
+    ''' </summary>
+    <Fact>
+    Public Sub UnServidorConConexionTelefonicaLlamaEnviaYCuelga()
+        ApuntarServidor(0, "01", "T", Conexion:="Red local")
+        Dim Notas = Ventas()
+
+        Transferido(eTXDirection.e_Exportacion)
+
+        Assert.Equal(Notas, File.ReadAllBytes(Servidor & "NOC01001.DES"))
+        Dim Conexiones As Integer = -1
+        Dim Ras As New PocketPC.Intersoft.NET.CRas
+        AddHandler Ras.evEnumConnection, Sub(i, n, Nombre) Conexiones = n
+        Ras.EnumerarConexiones()
+        Assert.Equal(0, Conexiones)
     End Sub
 
     ''' <summary>With the Rebex client set (Configuracion General), a synchronisation fetches and sends through it.</summary>
@@ -378,10 +408,12 @@ Public Class ComunicacionesTests
 
     ''' <summary>
     ''' The servers screen loads a server picked in its list (frmBuscaTodo) to change it, and creates
-    ''' one from a new code; the rows it writes give the transfer its address and user.
+    ''' one from a new code; the rows it writes give the transfer its address and user. A lower code
+    ''' typed after that shows its server again.
     ''' </summary>
     <Fact>
     Public Sub LaPantallaDeServidoresModificaUnoYCreaOtro()
+        Dim Anterior As String = Nothing
         Pantallas.AlAbrirse(Of frmMantConexion)(
             Sub(frm)
                 Pantallas.AlAbrirse(Of frmBuscaTodo)(Sub(b)
@@ -399,12 +431,17 @@ Public Class ComunicacionesTests
                 frm.txtUsuario.Text = "pocketftp"
                 frm.txtContraseña.Text = "pocket01"
                 frm.mnuAceptar.PerformClick()
+
+                frm.txtCodigo.Text = "1"
+                VentaAyudasTests.Pulsar(frm.picBuscar)
+                Anterior = frm.txtNombre.Text
                 frm.mnuSalir.PerformClick()
             End Sub)
 
         Assert.False(CMain.ComunicacionConfiguracion(Nothing).IsError)
 
         Assert.Empty(Mensajes)
+        Assert.Equal("Servidor 01", Anterior)
         Dim Drs As CFileRows = Nothing
         Assert.False(CServidorFTPData.BuscarServidores(Drs).IsError)
         Assert.Equal(2, Drs.Count)

@@ -387,7 +387,7 @@ Public Class frmTXFiles
             If m_bComprimirFicheros And m_objFiles.NumFicherosExportacion() > 0 Then
                 ActualizarLabelInfo(CIdiomaData.TRANS("Comprimiendo Ficheros de Exportación"))
                 Dim strDirTemp As String = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_TEMP)
-                Dim strZipName As String = "VEN" + CEmpresaData.CodigoEmpresa + ".zip"
+                Dim strZipName As String = "VEN" + CEmpresaData.CodigoEmpresa + "." + CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_ZIP)
                 m_objZip = New CCompresionZip(Me, strDirTemp, strZipName, m_objFiles)
                 AddHandler m_objZip.Terminado, AddressOf ComandoFinalizado
                 m_eCommState = eEstadosComuniacion.eComprimirFicheros
@@ -1375,6 +1375,10 @@ Public Class frmTXFiles
             m_objCurFile = New CTXFile(m_strZipDir, m_strZipName, strFileName, eTXDirection.e_Exportacion)
             m_objFiles.Agregar(m_objCurFile)
 
+            m_frmParent.lvwFiles.Invoke(New EventHandler(AddressOf AvisarTerminado))
+        End Sub
+
+        Protected Sub AvisarTerminado(ByVal sender As Object, ByVal e As EventArgs)
             RaiseEvent Terminado(Nothing)
         End Sub
 

@@ -24,7 +24,9 @@
  *     it is given, starting at the current local time, and answers DTM_GETSYSTEMTIME with it;
  *   - device identity (KernelIoControl, SystemParametersInfo) and telephony (TAPI): "not
  *     supported"; GetSystemInfo describes this machine;
- *   - dial-up (RAS): no phone-book entries and no connections.
+ *   - dial-up (RAS): the device's dial-up is a host, not rebuilt: one phone-book entry, "Red local",
+ *     stands for this machine's own network; dialing it connects at once (the connection is
+ *     listed until it is hung up) and hanging up ends it.
  *
  * Argument types follow the VB declarations, not the CE headers: handles are 32-bit Integer
  * except where a declaration uses IntPtr, and every string is declared with the default ANSI
@@ -1040,27 +1042,114 @@ EXPORT int32_t GetSystemPowerStatusEx(SYSTEM_POWER_STATUS_EX *p)
 
 /* ---------------------------------------------------------------- dial-up */
 
-/* RasEnumEntries, RasEnumConnections: CRas.EnumerarEntries/EnumerarConexiones (003 CRas.vb),
- * the connection settings screens, the FTP transfer and the e-mail sending: no phone-book
- * entries, no connections; 0 is success. */
-EXPORT int32_t RasEnumEntries(const char *strReserved, const char *lpszPhoneBookPath, void *lprasentryname,
+/* CRas (003 CRas.vb), for the connection settings screens, the FTP transfer and the e-mail
+ * sending. The structures are laid out as CRas reads them: RASENTRYNAME 48 bytes with the name at
+ * 4, RASCONN 52 bytes with the handle at 4 and the name at 8, RASDIALPARAMS with the name at 4;
+ * names are UTF-16 there and compared without case. 0 is success. */
+#define RAS_ENTRY "Red local"
+#define ERROR_BUFFER_TOO_SMALL 603
+#define ERROR_CANNOT_FIND_PHONEBOOK_ENTRY 623
+
+static volatile int32_t ras_conn; /* handle of the dialed connection, 0 while none */
+
+static void put_name16(uint8_t *p, const char *s)
+{
+    for (; *s; s++, p += 2) {
+        p[0] = (uint8_t)*s;
+        p[1] = 0;
+    }
+    p[0] = p[1] = 0;
+}
+
+static int is_entry16(const uint8_t *p)
+{
+    const char *s = RAS_ENTRY;
+    for (; *s; s++, p += 2)
+        if (p[1] != 0 || tolower(p[0]) != tolower((unsigned char)*s))
+            return 0;
+    return p[0] == 0 && p[1] == 0;
+}
+
+EXPORT int32_t RasEnumEntries(const char *strReserved, const char *lpszPhoneBookPath, uint8_t *lprasentryname,
                               int32_t *lpcb, int32_t *lpcEntries)
 {
-    (void)strReserved; (void)lpszPhoneBookPath; (void)lprasentryname;
-    if (lpcb != NULL)
-        *lpcb = 0;
-    if (lpcEntries != NULL)
-        *lpcEntries = 0;
+    (void)strReserved; (void)lpszPhoneBookPath;
+    if (lpcb == NULL || lpcEntries == NULL)
+        return ERROR_INVALID_PARAMETER;
+    *lpcEntries = 1;
+    if (lprasentryname == NULL || *lpcb < 48) {
+        *lpcb = 48;
+        return ERROR_BUFFER_TOO_SMALL;
+    }
+    memset(lprasentryname, 0, 48);
+    put32(lprasentryname, 48);
+    put_name16(lprasentryname + 4, RAS_ENTRY);
+    *lpcb = 48;
     return 0;
 }
 
-EXPORT int32_t RasEnumConnections(void *lpRasCon, int32_t *lpCb, int32_t *lpcConnections)
+EXPORT int32_t RasEnumConnections(uint8_t *lpRasCon, int32_t *lpCb, int32_t *lpcConnections)
 {
-    (void)lpRasCon;
-    if (lpCb != NULL)
+    if (lpCb == NULL || lpcConnections == NULL)
+        return ERROR_INVALID_PARAMETER;
+    *lpcConnections = ras_conn != 0;
+    if (ras_conn == 0) {
         *lpCb = 0;
-    if (lpcConnections != NULL)
-        *lpcConnections = 0;
+        return 0;
+    }
+    if (lpRasCon == NULL || *lpCb < 52) {
+        *lpCb = 52;
+        return ERROR_BUFFER_TOO_SMALL;
+    }
+    memset(lpRasCon, 0, 52);
+    put32(lpRasCon, 52);
+    put32(lpRasCon + 4, (uint32_t)ras_conn);
+    put_name16(lpRasCon + 8, RAS_ENTRY);
+    *lpCb = 52;
+    return 0;
+}
+
+/* The entry has no user, password, phone number or device: the parameters and properties are
+ * left as the caller set them. */
+EXPORT int32_t RasGetEntryDialParams(const char *lpszPhoneBook, const uint8_t *lpRasDialParams, int32_t *lpfPassword)
+{
+    (void)lpszPhoneBook;
+    if (lpRasDialParams == NULL || !is_entry16(lpRasDialParams + 4))
+        return ERROR_CANNOT_FIND_PHONEBOOK_ENTRY;
+    if (lpfPassword != NULL)
+        *lpfPassword = 0;
+    return 0;
+}
+
+EXPORT int32_t RasGetEntryProperties(const char *lpszPhoneBook, const char *szEntry, uint8_t *lpbEntry,
+                                     int32_t *lpdwEntrySize, void *lpbByte, int32_t *lpdwSize)
+{
+    (void)lpszPhoneBook; (void)lpbEntry; (void)lpdwEntrySize; (void)lpbByte;
+    if (szEntry == NULL || strcasecmp(szEntry, RAS_ENTRY) != 0)
+        return ERROR_CANNOT_FIND_PHONEBOOK_ENTRY;
+    if (lpdwSize != NULL)
+        *lpdwSize = 0;
+    return 0;
+}
+
+/* Synchronous dial (no notifier, as CRas.Llamar calls it): this machine's network is up. */
+EXPORT int32_t RasDial(void *dialExtensions, void *phoneBookPath, const uint8_t *rasDialParam, int32_t NotifierType,
+                       void *notifier, int32_t *hRasConn)
+{
+    (void)dialExtensions; (void)phoneBookPath; (void)NotifierType; (void)notifier;
+    if (rasDialParam == NULL || !is_entry16(rasDialParam + 4))
+        return ERROR_CANNOT_FIND_PHONEBOOK_ENTRY;
+    ras_conn = 1;
+    if (hRasConn != NULL)
+        *hRasConn = ras_conn;
+    return 0;
+}
+
+EXPORT int32_t RasHangUp(int32_t hRasConn)
+{
+    if (hRasConn == 0 || hRasConn != ras_conn)
+        return ERROR_INVALID_HANDLE;
+    ras_conn = 0;
     return 0;
 }
 

@@ -557,8 +557,8 @@ Namespace Database
 
 #Region "Lectura"
         ''' <summary>
-        ''' A row passed in supplies its Posicion as the starting point of the search; with Nothing
-        ''' the search starts at 0.
+        ''' A row passed in is replaced by the result; the search covers the whole file whatever
+        ''' row is passed.
         ''' </summary>
         Public Overloads Function BusquedaDicotomica(ByVal objBusqueda As IBusqueda, ByRef dr As CFileRow) As IErrorDesc
             Dim eDesc As New CErrorDesc

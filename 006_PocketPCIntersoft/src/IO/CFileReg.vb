@@ -256,8 +256,8 @@ Namespace IO
         End Function
 
         ''' <summary>
-        ''' Busqueda binaria entre PosReg (cota inferior) y el ultimo registro. Sin encontrar,
-        ''' Buffer = "".
+        ''' Busqueda binaria en todo el fichero; PosReg devuelve la posicion encontrada. Sin
+        ''' encontrar, Buffer = "".
         ''' </summary>
         Public Function BusquedaDicotomica(ByVal objBusqueda As IBusqueda, ByRef Buffer As String, ByRef PosReg As Integer, ByRef Encontrado As Boolean) As IErrorDesc
             Dim eDesc As New CErrorDesc
@@ -272,7 +272,7 @@ Namespace IO
             Encontrado = False
             Try
                 ActualizarNumRegistros()
-                Inferior = Math.Max(PosReg, 0)
+                Inferior = 0
                 Superior = m_NumRegs - 1
                 Do While Inferior <= Superior
                     Medio = (Inferior + Superior) \ 2

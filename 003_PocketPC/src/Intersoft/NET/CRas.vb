@@ -746,15 +746,15 @@ Namespace Intersoft.NET
         Private Declare Function RasEnumConnections Lib "coredll.dll" Alias "RasEnumConnections" (ByVal lpRasCon As IntPtr, ByRef lpCb As Integer, ByRef lpcConnections As Integer) As Integer
         Private Declare Function RasDial Lib "coredll.dll" (ByVal dialExtensions As IntPtr, ByVal phoneBookPath As IntPtr, ByVal rasDialParam() As Byte, ByVal NotifierType As Integer, ByVal notifier As IntPtr, ByRef hRasConn As Integer) As Integer
         Private Declare Function RasHangUp Lib "coredll.dll" (ByVal hRasConn As Integer) As Integer
-        ' Both are always NULL. As Declare strings they would go by reference, and Mono's marshaller
-        ' fails on a null one.
+        ' The reserved and phone-book arguments here and below are always NULL. As Declare strings
+        ' they would go by reference, and Mono's marshaller fails on a null one.
         Private Declare Function RasEnumEntries Lib "coredll.dll" (ByVal strReserved As IntPtr, ByVal lpszPhoneBookPath As IntPtr, ByVal lprasentryname As IntPtr, ByRef lpcb As Integer, ByRef lpcEntries As Integer) As Integer
-        Private Declare Function RasGetEntryDialParams Lib "coredll.dll" (ByVal lpszPhoneBook As String, ByVal lpRasDialParams() As Byte, ByRef lpfPassword As Integer) As Integer
+        Private Declare Function RasGetEntryDialParams Lib "coredll.dll" (ByVal lpszPhoneBook As IntPtr, ByVal lpRasDialParams() As Byte, ByRef lpfPassword As Integer) As Integer
         ''' <summary>
         ''' lpbByte and lpdwSize receive device-specific data. Callers here pass Nothing and 0, so
         ''' no device data is requested.
         ''' </summary>
-        Private Declare Function RasGetEntryProperties Lib "coredll.dll" (ByVal lpszPhoneBook As String, ByVal szEntry As String, ByVal lpbEntry() As Byte, ByRef lpdwEntrySize As Integer, ByRef lpbByte() As Byte, ByRef lpdwSize As Integer) As Integer
+        Private Declare Function RasGetEntryProperties Lib "coredll.dll" (ByVal lpszPhoneBook As IntPtr, ByVal szEntry As String, ByVal lpbEntry() As Byte, ByRef lpdwEntrySize As Integer, ByRef lpbByte() As Byte, ByRef lpdwSize As Integer) As Integer
 
         ''' <summary>
         ''' -1 means no connection has been dialed. It is reset before each dial attempt and after

@@ -61,6 +61,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
         m_strPassword = Password
         Try
             'Abrir el canal de comunicación:
+            m_objFTPIPRebex = New Rebex.Net.Ftp
             m_objFTPIPRebex.Passive = m_bPassive
             ' The same value is used both to abort a transfer and as the command timeout.
             m_objFTPIPRebex.AbortTimeout = m_iRXTimeOut
@@ -111,8 +112,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
         Dim l_Error As PocketPC.Intersoft.Errors.CErrorDesc
         Try
             Me.m_objFTPIPRebex.EndDisconnect(ar)
-            ' The Ftp object is created only in the constructor, so after this dispose a new
-            ' instance is needed to connect again.
+            ' ConnectWithEvent makes a new Ftp object to connect again.
             Me.m_objFTPIPRebex.Dispose()
             RaiseEvent ComandoFinalizado(Nothing)
         Catch FTPExcp As Exception
