@@ -253,8 +253,9 @@ Public Class ImpresionTests
         Assert.Equal(New String() {"FACTURA N. F-12", "Fecha: 09/03/2024", "Cliente: C1 UNO", Raya, _
                                    "A1         TORNILLO                 4.00     2.50     10.00", _
                                    "A2         TUERCA                  10.00     1.00     10.00", _
-                                   Raya, New String(" "c, 41) & "TOTAL:       24.20"}, L.Take(8).ToArray)
-        Blancas(L, 8, 47)
+                                   "IVA 1   0.00% Base:    20.00 IVA:    4.20 Total:    24.20", _
+                                   Raya, New String(" "c, 41) & "TOTAL:       24.20"}, L.Take(9).ToArray)
+        Blancas(L, 9, 47)
         Assert.Equal(49, L.Length)
     End Sub
 
