@@ -454,19 +454,13 @@ Partial Public Class frmVenta
     Private Sub mnuVerFoto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuVerFoto.Click
         Dim oError As IErrorDesc = New CErrorDesc
         Dim frm As frmImagen = Nothing
-        Dim strRuta As String
 
         Try
             ' The menu is enabled only when the line's article has a photo (CLineaNota.TieneImagen).
             If m_objLineaNota Is Nothing Then Exit Try
 
-            strRuta = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_IMAGES) _
-                    & CEmpresaData.CodigoEmpresa _
-                    & m_objLineaNota.DecodificadorCodArticulo.NotaLineaInfo.CodArticulo.Trim _
-                    & ".JPG"
-
             frm = New frmImagen
-            If frm.Inicializar(strRuta) Then
+            If frm.Inicializar(m_objLineaNota.RutaImagen) Then
                 frm.MostrarForm(Me, True)
             End If
         Catch ex As Exception

@@ -211,17 +211,24 @@ Public Class CLineaNota
     End Property
 
     ''' <summary>
-    ''' Whether the article has a photo: "&lt;company&gt;&lt;article code&gt;.JPG" in the images
-    ''' folder, the name the communications give the photos they receive.
+    ''' The article's photo: "&lt;company&gt;&lt;article code&gt;.JPG" in the images folder, the
+    ''' name the communications give the photos they receive.
     ''' </summary>
+    Public ReadOnly Property RutaImagen() As String
+        Get
+            Return CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_IMAGES) _
+                   & CEmpresaData.CodigoEmpresa _
+                   & m_objDecodificador.NotaLineaInfo.CodArticulo.Trim _
+                   & ".JPG"
+        End Get
+    End Property
+
+    ''' <summary>Whether the article has a photo (RutaImagen exists).</summary>
     Public ReadOnly Property TieneImagen() As Boolean
         Get
             Try
                 If m_objDecodificador Is Nothing OrElse m_objDecodificador.NotaLineaInfo.Articulo Is Nothing Then Return False
-                Return System.IO.File.Exists(CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_IMAGES) _
-                                             & CEmpresaData.CodigoEmpresa _
-                                             & m_objDecodificador.NotaLineaInfo.CodArticulo.Trim _
-                                             & ".JPG")
+                Return System.IO.File.Exists(RutaImagen)
             Catch ex As Exception
                 Return False
             End Try
