@@ -251,7 +251,7 @@ Public Class NotasTests
                     Boton(v, v.tbAgregar)
                     Codigo(v, "A1")
                     v.txtUnidad2.Text = "2"
-                    GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(v.picRegalo, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0)})
+                    VentaAyudasTests.Pulsar(v.picRegalo)
                     Boton(v, v.tbAgregar)
                     Boton(v, v.tbFinalizarNota)
                 End Sub)
