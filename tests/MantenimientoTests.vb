@@ -193,7 +193,10 @@ Public Class MantenimientoTests
         Assert.Equal(New String() {"1|1|C1", "1|1|C3", "1|1|C2", "1|2|C3", "2|1|C2"}, Filas(New CRutaData, 0, 1, 2))
     End Sub
 
-    ''' <summary>A new route with the code of an existing short one ("1") is refused; the list keeps one.</summary>
+    ''' <summary>
+    ''' A new route with the code of an existing short one ("1") is refused, and so is a short one
+    ''' ("2") typed again after it was added in the same opening; the list keeps one of each.
+    ''' </summary>
     <Fact>
     Public Sub UnaRutaNuevaConElCodigoDeOtraSeRechaza()
         Empresa01()
@@ -206,13 +209,19 @@ Public Class MantenimientoTests
                 frm.txtRuta.Text = "1"
                 frm.mnuAceptarRuta.PerformClick()
                 frm.mnuCancelarRuta.PerformClick()
+                For Each Codigo As String In New String() {"2", "2"}
+                    Boton(frm.picRuta)
+                    frm.txtRuta.Text = Codigo
+                    frm.mnuAceptarRuta.PerformClick()
+                Next
+                frm.mnuCancelarRuta.PerformClick()
                 Rutas = frm.lstRuta.Items.Count
                 frm.mnuSalir.PerformClick()
             End Sub)
 
-        Assert.Equal(New String() {"El codigo de ruta introducido ya existe"}, _
+        Assert.Equal(New String() {"El codigo de ruta introducido ya existe", "El codigo de ruta introducido ya existe"}, _
                      ImpresionTests.Avisos(Sub() Assert.False(CMain.MantenimientoRutas(Nothing).IsError)).ToArray)
-        Assert.Equal(1, Rutas)
+        Assert.Equal(2, Rutas)
     End Sub
 
     ''' <summary>

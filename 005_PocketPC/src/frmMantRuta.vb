@@ -1138,7 +1138,7 @@ Public Class frmMantRuta
                 'llenar el fileROw
                 dr.Value(0) = strCodRuta
                 'crear el objItemList
-                objlstItem = New CListItem(CStr(dr.Value(0)), dr)
+                objlstItem = New CListItem(CStr(dr.Value(0)).Trim, dr)
                 'Entrarlo en el listComboBox
                 lstRuta.Items.Add(objlstItem)
                 ' Situarlo en el listComboBox
