@@ -75,8 +75,8 @@ Public Class CInformeRecibo
                 Call m_db.Dispose()
                 m_db = Nothing
             End If
-            ' Every failure in the Try, including a missing template, ends in this one exception.
-            Throw New System.Exception("Informe (Error al abrir el fichero): " & Err.ToString)
+            ' Every failure in the Try, including a missing template, is passed on to the caller.
+            Throw
         End Try
     End Sub
 
@@ -146,10 +146,11 @@ Public Class CInformeRecibo
             m_Cobrado = m_Cobrado + Importe
 
 
-            ' Every child of the section must be an element; a comment or text node fails the cast
-            ' and the whole line comes back empty. Element names not listed below are skipped.
-            For Each xmlElemento As Xml.XmlElement In m_objConfig.objXMLSeccion
-                If xmlElemento.NodeType = Xml.XmlNodeType.Element Then
+            ' Children of the section that are not elements, and element names not listed below,
+            ' are skipped.
+            For Each xmlNodo As Xml.XmlNode In m_objConfig.objXMLSeccion
+                If xmlNodo.NodeType = Xml.XmlNodeType.Element Then
+                    Dim xmlElemento As Xml.XmlElement = CType(xmlNodo, Xml.XmlElement)
                     Select Case xmlElemento.Name
                         Case "ITEM"
                             strLinea.Append(m_objConfig.ProcesarElementoItem(xmlElemento))
@@ -220,8 +221,9 @@ Public Class CInformeRecibo
                 objError.MsgBoxError()
             End If
 
-            For Each xmlElemento As Xml.XmlElement In m_objConfig.objXMLSeccion
-                If xmlElemento.NodeType = Xml.XmlNodeType.Element Then
+            For Each xmlNodo As Xml.XmlNode In m_objConfig.objXMLSeccion
+                If xmlNodo.NodeType = Xml.XmlNodeType.Element Then
+                    Dim xmlElemento As Xml.XmlElement = CType(xmlNodo, Xml.XmlElement)
                     Select Case xmlElemento.Name
                         Case "ITEM"
                             strCab.Append(m_objConfig.ProcesarElementoItem(xmlElemento))
@@ -280,8 +282,9 @@ Public Class CInformeRecibo
 
         Dim strPie As New System.Text.StringBuilder(200)
         Try
-            For Each xmlElemento As Xml.XmlElement In m_objConfig.objXMLSeccion
-                If xmlElemento.NodeType = Xml.XmlNodeType.Element Then
+            For Each xmlNodo As Xml.XmlNode In m_objConfig.objXMLSeccion
+                If xmlNodo.NodeType = Xml.XmlNodeType.Element Then
+                    Dim xmlElemento As Xml.XmlElement = CType(xmlNodo, Xml.XmlElement)
                     Select Case xmlElemento.Name
                         Case "ITEM"
                             strPie.Append(m_objConfig.ProcesarElementoItem(xmlElemento))
