@@ -121,10 +121,11 @@ Public Class CMain
         Dim IDX, FilePath, CodEmpresa As String
 
 		Dim objInf As CPrintDocBase = Nothing
+		Dim dbg As PocketPC.Intersoft.Errors.FileListener = Nothing
 
             Try
 
-                Dim dbg As New PocketPC.Intersoft.Errors.FileListener("\My Documents\dbg_inf.txt")
+                dbg = New PocketPC.Intersoft.Errors.FileListener("\My Documents\dbg_inf.txt")
                 System.Diagnostics.Debug.Listeners.Add(dbg)
 
                 FilePath = CType(objCol(1), String)
@@ -161,6 +162,7 @@ Public Class CMain
 			Finally
 				' The report is disposed whatever the outcome, which closes its data file.
 				If Not objInf Is Nothing Then objInf.Dispose() : objInf = Nothing
+				If Not dbg Is Nothing Then System.Diagnostics.Debug.Listeners.Remove(dbg) : dbg.Close() : dbg = Nothing
 			End Try
 
 	End Function
@@ -231,7 +233,7 @@ Public Class CInformePendiente
             ' The data file is closed before rethrowing, because a failed constructor gives the
             ' caller no object to dispose.
             If Not m_db Is Nothing Then m_db.Dispose() : m_db = Nothing
-            Throw New System.Exception("Informe (Error al abrir el fichero): " & res.ToString)
+            Throw
         End Try
 	End Sub
 
