@@ -182,7 +182,7 @@ Namespace Intersoft.Database
         Public Function AbrirFichero(Optional ByVal ModoApertura As System.IO.FileMode = System.IO.FileMode.OpenOrCreate) As IErrorDesc Implements IFileIndexBase.AbrirFichero
             Dim objErrDesc As New CErrorDesc
 
-            objErrDesc = MyBase.AbrirFichero(CBool(ModoApertura), System.IO.FileMode.OpenOrCreate)
+            objErrDesc = MyBase.AbrirFichero(CBool(ModoApertura), ModoApertura)
 
             Return objErrDesc
         End Function
@@ -256,7 +256,7 @@ Namespace Intersoft.Database
                 Dim objReg As CFileRow
 
                 Dim strValor As String = CType(dr.ItemValor(m_objCampoIndexado.Index), String)
-                m_BusquedaCodigo.Valor = strValor
+                m_BusquedaCodigo.Valor = strValor.Trim
 
                 strValor = strValor.Trim
                 '"Buscamos los que tengan ese código.
@@ -363,7 +363,7 @@ Namespace Intersoft.Database
 
             Dim strProc As String = "COrderedIndex:Regenerar"
 
-            Dim bDataOpen As Boolean
+            Dim bDataOpen As Boolean = True
 
             Try
                 ' The start notice is paired with the end notice in Finally, so the end is
