@@ -276,7 +276,10 @@ Namespace Intersoft.Database.Tablas.Configuracion
                     objErrDsc = Inicializado()
                     ' Turns a returned error into an exception, so construction fails instead of
                     ' going on without a menu file.
-                    If objErrDsc.IsError Then Throw New Exception(objErrDsc.ToString)
+                    If objErrDsc.IsError Then
+                        If System.IO.File.Exists(Ruta) Then System.IO.File.Delete(Ruta)
+                        Throw New Exception(objErrDsc.ToString)
+                    End If
                 End If
 
             Catch ex As Exception
@@ -323,8 +326,8 @@ Namespace Intersoft.Database.Tablas.Configuracion
                 ' produces them from the type "1" layout.
                 objFileRowM1.Value(CampoIndexMenu.c_COLOR) = 9413554
                 ' Every write is checked, and the first failure returns at once. Rows already
-                ' written stay in the file. Since the constructor only tests whether the file
-                ' exists, a file cut short this way is not rebuilt on the next start.
+                ' written stay in the file until the constructor deletes it on a returned error,
+                ' so a file cut short this way is rebuilt on the next start.
                 objErrDsc = GrabarRegistro(objConfigMenu, objFileRowM1.ToString)
                 If objErrDsc.IsError Then
                     Return objErrDsc
