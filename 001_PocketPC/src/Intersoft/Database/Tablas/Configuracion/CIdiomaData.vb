@@ -167,7 +167,7 @@ Public Class CIdiomaData
             Return strTexto.Trim
 
         Finally
-            g_objIdioma.CerrarFichero()
+            If Not g_objIdioma Is Nothing Then g_objIdioma.CerrarFichero()
         End Try
     End Function
 
