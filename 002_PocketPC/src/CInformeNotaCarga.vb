@@ -100,7 +100,7 @@ Public Class CInformeNotaCarga
                 m_db.Dispose()
                 m_db = Nothing
             End If
-            Throw New Exception("Informe (Error al abrir el fichero): " & objError.ToString)
+            Throw New Exception(ex.Message, ex)
         End Try
 
     End Sub
