@@ -91,7 +91,7 @@ Public Class CInformeStock
                 Me.m_db = Nothing
             End If
 
-            Throw New Exception("Informe (Error al abrir el fichero): " + objError.ToString)
+            Throw
         End Try
 
 
