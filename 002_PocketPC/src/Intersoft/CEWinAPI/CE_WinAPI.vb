@@ -15,12 +15,15 @@ Public Class ShellCommonControls
 End Class
 
 Public Class SystemInformation
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Unicode)> _
     Public Structure OSVERSIONINFO
         Public dwOSVersionInfoSize As Int32
         Public dwMajorVersion As Int32
         Public dwMinorVersion As Int32
         Public dwBuildNumber As Int32
         Public dwPlatformId As UInt32
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=128)> _
+        Public szCSDVersion As String
     End Structure
     ''' <summary>
     ''' Field order and widths mirror the native layout, with pointers held as 32-bit Integers.
@@ -66,7 +69,7 @@ Public Class SystemInformation
         ARM = 5
         IA64 = 6
         Alpha64 = 7
-        Unknown = &H8FFF
+        Unknown = &HFFFF
     End Enum
     Enum ProcessorType As Integer
         PROCESSOR_INTEL_386 = 386
@@ -97,9 +100,14 @@ Public Class SystemInformation
         SPI_GETPLATFORMTYPE = &H101
         SPI_GETOEMINFO = &H102
     End Enum
-    <DllImport("coredll.dll")> _
+    <DllImport("coredll.dll", EntryPoint:="GetSystemPowerStatusEx")> _
+    Private Shared Function GetSystemPowerStatusExNative( _
+          ByRef lpSystemPowerStatus As SYSTEM_POWER_STATUS, _
+          ByVal fUpdate As Integer) As Integer
+    End Function
     Public Shared Function GetSystemPowerStatusEx( _
           ByRef lpSystemPowerStatus As SYSTEM_POWER_STATUS) As Integer
+        Return GetSystemPowerStatusExNative(lpSystemPowerStatus, 1)
     End Function
     ''' <summary>
     ''' iParam is the size of pvParam in bytes. The text comes back as Unicode, so decode it as
