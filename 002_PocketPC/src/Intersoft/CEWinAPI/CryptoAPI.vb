@@ -168,14 +168,14 @@ Public Class CryptoAPI
     Public Declare Function CryptGetUserKey Lib "coredll.dll" ( _
             ByVal hProv As Integer, _
             ByVal dwKeySpec As Integer, _
-            ByVal phUserKey As Integer) As Integer
+            ByRef phUserKey As Integer) As Integer
     Public Declare Function CryptSignHash Lib "coredll.dll" Alias "CryptSignHashA" ( _
             ByVal hHash As Integer, _
             ByVal dwKeySpec As Integer, _
             ByVal sDescription As String, _
             ByVal dwFlags As Integer, _
-            ByVal pbSignature As String, _
-            ByVal pdwSigLen As Integer) As Integer
+            ByVal pbSignature() As Byte, _
+            ByRef pdwSigLen As Integer) As Integer
     Public Declare Function CryptVerifySignature Lib "coredll.dll" Alias "CryptVerifySignatureA" ( _
             ByVal hHash As Integer, _
             ByVal pbSignature As String, _
