@@ -31,7 +31,8 @@ Public Class InterRAS
         ReDim szUsername_anyChar(szUsername.Length)
         ReDim szPassword_anyChar(szPassword.Length)
         ' The buffer holds the header followed by fixed fields of 21, 129, 49, 257, 257 and 16
-        ' characters. With a 4-byte header and 2-byte characters that is 4 + 2 * 729 = 1462 bytes.
+        ' characters. With a 4-byte header and 2-byte characters that is 4 + 2 * 729 = 1462 bytes,
+        ' rounded up to 1464 for the 4-byte packing of the native structure.
         nBytes = Marshal.SizeOf(dialParams)
         nBytes = nBytes + (Marshal.SystemDefaultCharSize * 21)
         nBytes = nBytes + (Marshal.SystemDefaultCharSize * 129)
@@ -44,7 +45,9 @@ Public Class InterRAS
         szUsername_anyChar = szUsername.ToCharArray()
         szPassword_anyChar = szPassword.ToCharArray()
         'Copy all structure on buffer
+        nBytes = (nBytes + 3) And Not 3
         buffer = CEWinAPI.MemoryManagement.AllocHLocal(nBytes)
+        Marshal.WriteInt32(buffer, nBytes)
         ' The first field begins directly after the header.
         newpos = New System.IntPtr(buffer.ToInt32 + Marshal.SizeOf(dialParams))
 
@@ -84,10 +87,14 @@ Public Class InterRAS
             retorno = True
         Else
             ' On failure the caller receives -1 as the handle rather than a native value.
+            If (dwReturnValue <> 0) Then
+                CEWinAPI.Networking.RasHangUp(dwReturnValue)
+            End If
             hRasConnection = -1
             retorno = False
         End If
 
+        Marshal.FreeHGlobal(buffer)
         Return retorno
 
     End Function
