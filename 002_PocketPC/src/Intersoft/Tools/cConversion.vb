@@ -29,7 +29,7 @@ Friend Class CConversion
         End If
     End Function
     Public Shared Function FromDoubleToString(ByVal val As Double, Optional ByVal NumDecimales As Long = 2) As String
-        FromDoubleToString = val.ToString
+        FromDoubleToString = val.ToString("F" & NumDecimales.ToString)
     End Function
     Public Shared Function FromStringToDouble(ByVal val As String) As Double
         Dim Decimalseparator As Char
