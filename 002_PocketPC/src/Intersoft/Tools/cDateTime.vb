@@ -71,9 +71,14 @@ Friend Class CDateTime
         ' ejecucion del codigo
         Try
             hfichero = CEWinAPI.FileIO.CreateFile(strFileDest, CEWinAPI.FileIO.ECreationFileDisposition.GENERIC_WRITE, 0, 0, CEWinAPI.FileIO.ECreationFileDisposition.OPEN_EXISTING, CEWinAPI.FileIO.EFileAttributes.FILE_ATTRIBUTE_NORMAL, 0)
+            If hfichero = -1 Then
+                Throw New System.IO.IOException("Cannot open file " & strFileDest)
+            End If
             hwnd = New System.IntPtr(hfichero)
             ' The same instant is written as the creation, access and write time.
-            CEWinAPI.Time.SetFileTime(hfichero, FechaHora.ToFileTime, FechaHora.ToFileTime, FechaHora.ToFileTime)
+            If Not CBool(CEWinAPI.Time.SetFileTime(hfichero, FechaHora.ToFileTime, FechaHora.ToFileTime, FechaHora.ToFileTime)) Then
+                Throw New System.IO.IOException("Cannot set file time of " & strFileDest)
+            End If
         Catch excp As Exception
             ErrSource.Publish(excp, strProcName)
         Finally
