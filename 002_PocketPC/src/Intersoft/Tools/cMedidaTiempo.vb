@@ -18,7 +18,7 @@ Public Class CMedidaTiempo
     ''' <returns>tiempo transcurrido.</returns>
     Public Function TiempoEmpleado() As Integer
         ' The result is in milliseconds, since TickCount counts milliseconds.
-        TiempoEmpleado = Math.Abs(System.Environment.TickCount - m_startTime)
+        TiempoEmpleado = CInt(Math.Min((CLng(System.Environment.TickCount) - CLng(m_startTime)) And &HFFFFFFFFL, CLng(Integer.MaxValue)))
     End Function
 
 End Class
