@@ -337,6 +337,7 @@ Namespace Intersoft.Controls
 
             objColorBrush = New SolidBrush(Me.m_Color)
             objGd.FillRectangle(objColorBrush, Me.m_X, Me.m_Y, Me.m_Ancho, Me.m_Alto)
+            objColorBrush.Dispose()
 
             'Primero pintamos el fondo de la botonera
             If Not m_BMPBotonera Is Nothing Then
@@ -368,7 +369,7 @@ Namespace Intersoft.Controls
 
             'Pintamos la cadena en color blanco si no tenemos submenu seleccionado,
             'si no, lo pintamos del color del texto del submenu seleccionado
-            If m_objSelHorzMenu.SubMenuSeleccionado Is Nothing Then
+            If m_objSelHorzMenu Is Nothing OrElse m_objSelHorzMenu.SubMenuSeleccionado Is Nothing Then
                 objColorBrush = New SolidBrush(Color.White)
             Else
                 objColorBrush = New SolidBrush(m_objSelHorzMenu.SubMenuSeleccionado.EnTextColor)
@@ -388,6 +389,9 @@ Namespace Intersoft.Controls
 
             font.Dispose()
             font = Nothing
+            objColorBrush.Dispose()
+            borde.Dispose()
+            text.Dispose()
 
 
             If PocketPC.Intersoft.Database.Tablas.Configuracion.CDatosConfigData.AppExclusiva Then
