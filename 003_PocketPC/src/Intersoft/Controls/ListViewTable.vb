@@ -362,6 +362,7 @@ Public Class ListViewTable
                                 Item.SubItems.Add(Texto.Trim)
                             End If
                         Else
+                            Texto = ""
                             'Buscar columna sin definir
                             RaiseEvent OnUnboundColumn(drr, Campo.Key, Texto)
                             If bFirstItem Then
