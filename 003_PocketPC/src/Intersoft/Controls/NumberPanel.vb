@@ -94,6 +94,10 @@ Public Class NumberPanel
             ' The outer right and bottom lines therefore lie one pixel past the grid, which is why
             ' the panel gets an extra pixel (4 × 20 + 1 = 81).
             graph.DrawRectangle(oPen, btnRect)
+            oPen.Dispose()
+            oSolidBrush.Dispose()
+            oBackGroundBrush.Dispose()
+            newFont.Dispose()
         End Sub
 
         ''' <summary>
@@ -279,10 +283,13 @@ Public Class NumberPanel
     ''' </summary>
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         Dim pBtn As CRectInfo
+        m_btnPressed = Nothing
         For Each pBtn In m_btnArray
             If pBtn.Contains(e.X, e.Y) Then
                 m_btnPressed = pBtn
-                pBtn.Paint(Me.CreateGraphics, Font, True)
+                Dim g As Graphics = Me.CreateGraphics
+                pBtn.Paint(g, Font, True)
+                g.Dispose()
             End If
         Next
         MyBase.OnMouseDown(e)
@@ -293,7 +300,9 @@ Public Class NumberPanel
     ''' </summary>
     Protected Overrides Sub OnMouseUp(ByVal e As MouseEventArgs)
         If Not m_btnPressed Is Nothing Then
-            m_btnPressed.Paint(Me.CreateGraphics, Font, False)
+            Dim g As Graphics = Me.CreateGraphics
+            m_btnPressed.Paint(g, Font, False)
+            g.Dispose()
             If m_btnPressed.EsOK Then
                 RaiseEvent OnOkPressed()
                 MyBase.OnMouseUp(e)
