@@ -192,7 +192,7 @@ Public Class TextBoxController
       Else
         ValorPrevio = 0
       End If
-      If ValorPrevio < mValorMinimo Or ValorPrevio > mValorMaximo Then
+      If (ValorPrevio > mValorMaximo And ValorPrevio >= 0) Or (ValorPrevio < mValorMinimo And ValorPrevio < 0) Then
         values = ""
       End If
     End If
@@ -393,7 +393,7 @@ Public Class TextBoxController
 
         For Longitud = 0 To Datos.Length - 1
           If Datos(Longitud) = "." Then
-            Datos(Longitud) = ","
+            Datos(Longitud) = m_DecimalDigit
           End If
           resultado += Datos(Longitud).ToString
         Next
