@@ -182,7 +182,7 @@ Public Class TextBoxEX
             Else
                 NewValNum = 0
             End If
-            If NewValNum < mValorMinimo Or NewValNum > mValorMaximo Then values = ""
+            If (NewValNum >= 0 And NewValNum > mValorMaximo) Or (NewValNum < 0 And NewValNum < mValorMinimo) Then values = ""
         End If
     End Sub
 
@@ -215,8 +215,9 @@ Public Class TextBoxEX
     ''' </summary>
     Private Function DecimalABase(ByVal num As Long, ByVal base As Integer) As String
         Dim Result As String
+        Dim Negativo As Boolean = num < 0
         Do
-            Dim curDigit As Integer = CInt(num Mod base)
+            Dim curDigit As Integer = Math.Abs(CInt(num Mod base))
             If curDigit < 10 Then
                 Result = curDigit.ToString & Result
             Else
@@ -224,6 +225,7 @@ Public Class TextBoxEX
             End If
             num \= base
         Loop While Not num = 0
+        If Negativo Then Result = "-" & Result
         Return Result
     End Function
 
@@ -460,10 +462,10 @@ Public Class TextBoxEX
                 Dim myArray() As Char = Me.Text.ToCharArray
                 Dim NewText As String = ""
                 For v = 0 To myArray.Length - 1
-                    If myArray(v) = "." Then myArray(v) = ","c
+                    If myArray(v) = m_DecimalDigit Then myArray(v) = "."c
                     NewText &= myArray(v).ToString
                 Next v
-                Return Double.Parse(NewText, System.Globalization.NumberStyles.Float)
+                Return Double.Parse(NewText, System.Globalization.NumberStyles.Float, CultureInfo.InvariantCulture)
         End Select
     End Function
 
