@@ -209,7 +209,7 @@ Namespace Intersoft.Database
         Public Shared Function DecimalToString(ByVal Val As Decimal) As String
             Dim strText As String
             ' The stored text always uses '.'. With a ',' separator, 12,5 is written as "12.5".
-            Dim chrDec As Char = CChar(System.Globalization.CultureInfo.CurrentUICulture.NumberFormat.CurrencyDecimalSeparator)
+            Dim chrDec As Char = CChar(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             'La salida en texto siempre la pasaremos a '.' (punto), 
             'que es el decimal separator como en el resto de los lenguajes. Por ejemplo para BD:
             If chrDec = "." Then
@@ -270,7 +270,7 @@ Namespace Intersoft.Database
         End Function
         Public Shared Function StringToDecimal(ByVal Val As String) As Decimal
             Dim dc As Decimal
-            Dim chrDec As Char = CChar(System.Globalization.CultureInfo.CurrentUICulture.NumberFormat.CurrencyDecimalSeparator)
+            Dim chrDec As Char = CChar(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             'La salida en texto siempre la pasaremos a '.' (punto), 
             'que es el decimal separator como en el resto de los lenguajes. Por ejemplo para BD:
             If chrDec = "." Then
