@@ -222,7 +222,7 @@ Public Class CRangeIndex
 
         Try
 
-            bIsOpen = EstaAbierto
+            bIsOpen = m_objFileDatos.EstaAbierto
 
             If bIsOpen = False Then
                 objError = m_objFileDatos.AbrirFichero(False, FileMode.Open)
