@@ -203,7 +203,7 @@ Namespace Database.Tablas.Configuracion
                 Return strTexto.Trim()
 
             Finally
-                g_objIdioma.CerrarFichero()
+                If (Not g_objIdioma Is Nothing) Then g_objIdioma.CerrarFichero()
             End Try
         End Function
 #End Region
