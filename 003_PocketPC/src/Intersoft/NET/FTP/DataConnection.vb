@@ -29,8 +29,10 @@ Public Class DataConnection
     Overloads Function Connect() As SocketError
         Dim objSocketEx As New SocketError
         Try
+            If Not m_clientSocket Is Nothing Then m_clientSocket.Close()
             m_clientSocket = Nothing
-            If Not m_listeningSocket Is Nothing Then m_listeningSocket = Nothing
+            If Not m_listeningSocket Is Nothing Then m_listeningSocket.Close()
+            m_listeningSocket = Nothing
             m_listeningSocket = New Socket(AddressFamily.Unspecified, SocketType.Stream, ProtocolType.Tcp)
             ' Esta pelea estaba generando un error que era la muerte sobre el UserControl Update. Es el servidor de origen el que debe de generar el port sino no hay manera de hacer trabajar este cliente FTP.
             m_strHost = Dns.GetHostName()
@@ -211,11 +213,11 @@ Public Class DataConnection
                 If aftp.Length = 9 Then
                     ReDim Preserve objItems(iPosition)
                     Dim strYear As String
-                    ' A time in place of a year means the listing gave no year, so a fixed year is
-                    ' used; a year means the time is set to 00:00.
+                    ' A time in place of a year means the listing gave no year, so the latest year
+                    ' that does not put the date in the future is used; a year means the time is set to 00:00.
                     If aftp(7).IndexOf(":") >= 0 Then
                         strDate = aftp(7).Split(":")
-                        strYear = "2001"
+                        strYear = YearForListing(MonthToNumber(aftp(5)), Integer.Parse(aftp(6)))
                     Else
                         ReDim strDate(1)
                         strDate(0) = "0"
@@ -236,7 +238,7 @@ Public Class DataConnection
                     Dim strYear As String
                     If aftp(6).IndexOf(":") >= 0 Then
                         strDate = aftp(6).Split(":")
-                        strYear = "2001"
+                        strYear = YearForListing(MonthToNumber(aftp(4)), Integer.Parse(aftp(5)))
                     Else
                         ReDim strDate(1)
                         strDate(0) = "0"
@@ -249,8 +251,8 @@ Public Class DataConnection
                     RaiseEvent ListadoFichero(objItems(iPosition))
                     iPosition = iPosition + 1
                 End If
-                ' DOS-style line: "MM-DD-YY HH:MMxx <DIR>|size name". The two-digit year gets the
-                ' "20" prefix.
+                ' DOS-style line: "MM-DD-YY HH:MMxx <DIR>|size name". The two-digit year is
+                ' expanded to four digits by the calendar.
                 If aftp.Length = 4 Then
                     ReDim Preserve objItems(iPosition)
                     Dim strFecha As DateTime
@@ -259,19 +261,23 @@ Public Class DataConnection
                     Dim strYear As String
                     Dim strNameDay As String
                     strV = aftp(0).Split("-")
-                    strYear = "20" & strV(2)
+                    strYear = CStr(System.Globalization.CultureInfo.InvariantCulture.Calendar.ToFourDigitYear(Integer.Parse(strV(2))))
                     'Errata modificada
                     strDate = aftp(1).Split(":")
-                    ' Keeps the first two minute digits and drops the AM/PM suffix; the hour is
-                    ' used as given.
+                    ' Keeps the first two minute digits; an AM/PM suffix converts the hour to
+                    ' 24-hour form.
+                    Dim strAmPm As String = strDate(1).Substring(2).ToUpper()
                     strDate(1) = strDate(1).Substring(0, 2)
+                    Dim iHour As Integer = Integer.Parse(strDate(0))
+                    If strAmPm = "PM" Then iHour = (iHour Mod 12) + 12
+                    If strAmPm = "AM" Then iHour = iHour Mod 12
                     strNameDay = strV(1)
-                    Dim IndexfileDate As DateTime = New DateTime(Integer.Parse(strYear), Integer.Parse(strV(0)), Integer.Parse(strNameDay), Integer.Parse(strDate(0)), Integer.Parse(strDate(1)), 0)
+                    Dim IndexfileDate As DateTime = New DateTime(Integer.Parse(strYear), Integer.Parse(strV(0)), Integer.Parse(strNameDay), iHour, Integer.Parse(strDate(1)), 0)
                     ' create the item
                     If aftp(2).ToUpper = "<DIR>" Then
                         objItems(iPosition) = New FTPFile(aftp(3), 0, aftp(2), "", "", IndexfileDate, True, CurrentFTPDirectory)
                     Else
-                        objItems(iPosition) = New FTPFile(aftp(3), 0, CStr(0), "", "", IndexfileDate, False, CurrentFTPDirectory)
+                        objItems(iPosition) = New FTPFile(aftp(3), Long.Parse(aftp(2)), CStr(0), "", "", IndexfileDate, False, CurrentFTPDirectory)
                     End If
                     RaiseEvent ListadoFichero(objItems(iPosition))
                     iPosition = iPosition + 1
@@ -287,6 +293,13 @@ Public Class DataConnection
             objSocketEx.Publish(ex, Nothing)
         End Try
         Return objSocketEx
+    End Function
+    Private Function YearForListing(ByVal Month As Integer, ByVal Day As Integer) As String
+        Dim dtNow As DateTime = DateTime.Now
+        If Month > dtNow.Month OrElse (Month = dtNow.Month AndAlso Day > dtNow.Day) Then
+            Return CStr(dtNow.Year - 1)
+        End If
+        Return CStr(dtNow.Year)
     End Function
     Private Function MonthToNumber(ByVal Input As String) As Integer
         ' Takes English and Spanish month abbreviations; anything else must be numeric or
@@ -342,5 +355,10 @@ Public Class DataConnection
         m_clientSocket.Close()
         Return Nothing
     End Function
+
+    Public Overrides Sub Dispose()
+        If Not m_listeningSocket Is Nothing Then m_listeningSocket.Close()
+        MyBase.Dispose()
+    End Sub
 End Class
 End Namespace
