@@ -104,6 +104,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
         Catch FTPExcp As Exception
             l_Error = New SocketError
             l_Error.Publish(FTPExcp, "DisconnectWithEvent")
+            Me.m_objFTPIPRebex.Dispose()
             RaiseEvent FTPError(l_Error)
         End Try
     End Sub
@@ -118,6 +119,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
         Catch FTPExcp As Exception
             l_Error = New SocketError
             l_Error.Publish(FTPExcp, "EndDisconnect")
+            Me.m_objFTPIPRebex.Dispose()
             RaiseEvent FTPError(l_Error)
         End Try
     End Sub
@@ -247,7 +249,7 @@ Public Class FTPConnectionRebex : Implements IFTPConnection
 
     Public Sub Dispose() Implements IFTPConnection.Dispose
         ' Only starts the disconnect. The connection is closed and the Ftp object disposed later,
-        ' in EndDisconnect.
+        ' in EndDisconnect, or at once if the disconnect cannot be started.
         Me.DisconnectWithEvent()
     End Sub
 End Class
