@@ -1,5 +1,7 @@
 Namespace Intersoft.Tools.PocketPC
     Public Class CLaunchProcess
+        Private Declare Function CloseHandle Lib "coredll.dll" (ByVal hObject As IntPtr) As Integer
+
         'Permite lanzar aplicaciones ejecutables desde esta
         Public Shared Function RunApp(ByVal strProgram As String, ByVal strCmd As String) As Intersoft.Errors.IErrorDesc
             Dim err As New Intersoft.Errors.CErrorDesc
@@ -16,6 +18,8 @@ Namespace Intersoft.Tools.PocketPC
                     String.Format("Failed to launch process. Code {0}", CEWinAPI.Errors.GetLastError))
                 End If
                 CEWinAPI.Synchronization.WaitForSingleObject(ProcessInfo.hProcess, -1)
+                CloseHandle(ProcessInfo.hThread)
+                CloseHandle(ProcessInfo.hProcess)
             Catch ex As Exception
                 err.Publish(ex, Nothing)
             End Try
