@@ -85,6 +85,8 @@ Namespace Intersoft.Tools.PocketPC
             If bMostrar And Not bExisteMenu Then
                 MainMenu.MenuItems.Add(Item)
             End If
+
+            Return True
         End Function
 
         ''' <summary>
