@@ -13,6 +13,7 @@ Partial Public Class frmBase
 
     Protected m_bExitForm As Boolean
     Protected m_frmParent As Form
+    Protected m_eResultado As DialogResult
 
     Public Property frmParent() As Form
         Get
@@ -31,6 +32,7 @@ Partial Public Class frmBase
 
         ' Informar del formulario padre
         m_bExitForm = False
+        m_eResultado = DialogResult.None
 
         Me.Visible = True
         m_frmParent = frmParent
@@ -60,6 +62,8 @@ Partial Public Class frmBase
             Loop While Not m_bExitForm
         End If
 
+        Return m_eResultado
+
     End Function
 
     ''' <summary>
@@ -71,6 +75,7 @@ Partial Public Class frmBase
             m_frmParent.Visible = True
         End If
         Me.Visible = False
+        m_eResultado = result
         m_bExitForm = True
 
         'Fuerza la ocultación del teclado al cerrar el form
