@@ -31,6 +31,7 @@ Partial Class frmPassword
         '
         Me.txtPassword.Bounds = New System.Drawing.Rectangle(8, 32, 224, 20)
         Me.txtPassword.Text = ""
+        Me.txtPassword.PasswordChar = "*"c
         '
         'cmdAceptar
         '
