@@ -184,7 +184,7 @@ Public Class frmSelEmpresa
             Else
                 ' With one record or fewer, record 0 is taken directly and no dialog is shown.
                 m_Error = cData.LeerAleatorio(0, CEmpresaData.Empresa)
-                If m_Error.IsError Then
+                If m_Error.IsError OrElse CEmpresaData.Empresa Is Nothing Then
                     CEmpresaData.Empresa = Nothing
                     bOk = False
                     Return m_Error
