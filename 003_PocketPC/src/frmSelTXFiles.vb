@@ -85,6 +85,7 @@ Public Class frmSelTXFiles
         If Not bMostrarImportacion Then
             Me.cmbDireccion.Enabled = False
             Me.cmbDireccion.SelectedIndex = lItemExportacion
+            dir = Intersoft.Preventa.FTP.eTXDirection.e_Exportacion
         End If
 
         '       Inicializar el List View
@@ -95,7 +96,7 @@ Public Class frmSelTXFiles
         Me.lvwFiles.Clear()
         Me.lvwFiles.Columns.Add(Traducir("Nombre"), 221, HorizontalAlignment.Left)
 
-        obje = Me.ActualizarListaFicheros(Intersoft.Preventa.FTP.eTXDirection.e_Sincronizacion)
+        obje = Me.ActualizarListaFicheros(dir)
         If obje.MsgBoxError Then
             Inicializar = False
         Else
