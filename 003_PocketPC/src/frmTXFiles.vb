@@ -209,7 +209,6 @@ Public Class frmTXFiles
                                 If m_lvwDir = eTXDirection.e_Exportacion Then
                                     objItem.ImageIndex = 1
                                 End If
-                                objItem.ImageIndex = 1
                             Case eTipoIcono.eUpdFile
                                 objItem.ImageIndex = 3
                             Case eTipoIcono.eZipFile
@@ -272,6 +271,7 @@ Public Class frmTXFiles
                     Application.DoEvents()
                     Intersoft.CEWinAPI.SystemInformation.SystemIdleTimerReset()
                 Loop While Not m_bExitForm
+                result = Me.DialogResult
             End If
         End If
         Return result
@@ -1485,6 +1485,7 @@ Public Class frmTXFiles
                                 strExt = System.IO.Path.GetExtension(m_objZippedFile.Name)
                                 strFileDest = m_objZippedFile.Name
                                 strFileDest = strFileDest.Substring(0, 5) + strFileDest.Substring(8)
+                                strDirDest = Nothing
                                 Select Case strExt.Substring(1).ToUpper
                                     Case CConfigExtension.GetExtension(CConfigExtension.eCodExtension.c_DIR_DATOS)
                                         strDirDest = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_DATOS)
@@ -1516,7 +1517,10 @@ Public Class frmTXFiles
                                             strDirDest = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_IMAGES)
                                         End If
                                 End Select
-                                DescomprimirFichero(strDirDest, strFileDest)
+                                If Not strDirDest Is Nothing Then
+                                    Dim objErrFich As CErrorDesc = DescomprimirFichero(strDirDest, strFileDest)
+                                    If objErrFich.IsError() Then Throw objErrFich.InnerException
+                                End If
                             End If
                         End If
                     End If
