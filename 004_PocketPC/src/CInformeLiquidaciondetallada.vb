@@ -123,8 +123,8 @@ Public Class CInformeLiquidaciondetallada
             'añadido 22/05/2006
             j = 0
 
-            ' Reads payment methods by record number until LeerAleatorio returns no row; that
-            ' empty row is the only way out of the loop.
+            ' Reads payment methods by record number over every record in the file; empty rows
+            ' are skipped.
             Do
                 Err = FPA.LeerAleatorio(j, drFPA)
 
@@ -143,15 +143,15 @@ Public Class CInformeLiquidaciondetallada
                     ' these methods add up to ENTREGAR.
                     m_EsCobrado(CInt(sErr)) = (CType(drFPA.Value(3), String).Trim = "1")
 
-                    ' Holds the code of the last record read, not the largest one. LeerResumen
-                    ' lists payment methods 1 up to this value only.
-                    m_MaxCodFPago = CInt(sErr)
+                    ' Holds the largest code read. LeerResumen lists payment methods 1 up to this
+                    ' value only.
+                    If CInt(sErr) > m_MaxCodFPago Then m_MaxCodFPago = CInt(sErr)
                 End If
 
                 ' Tenemos que o bien es el último registro o es una forma de pago.
-                ' Seguimos el bucle hasta que drFPA valga nothing.
+                ' Seguimos el bucle hasta el último registro del fichero.
                 j += 1
-            Loop While Not (drFPA Is Nothing)
+            Loop While j < FPA.NumRegs
 
             ' The template must be loaded before the Leer calls below, which lay out their lines
             ' from its sections. Those calls also fix the order of the detail sections: notes,
@@ -209,14 +209,14 @@ Public Class CInformeLiquidaciondetallada
 
     ''' <summary>
     ''' Turns a stored code into an array index. Blank gives 0. A first character above "@",
-    ''' lowercase included, gives its character code minus 65, so "A" gives 0 and "B" gives 1.
+    ''' lowercase included, gives its character code minus 64, so "A" gives 1 and "B" gives 2.
     ''' Anything else goes through Val, so "12" gives 12 and " 3" gives 3.
     ''' </summary>
     Private Function Convertir(ByVal Codigo As String) As Integer
         If Codigo.Trim.Length = 0 Then
             Convertir = 0
         ElseIf Asc(Codigo) > 64 Then
-            Convertir = Asc(Codigo) - 65
+            Convertir = Asc(Codigo) - 64
         Else
             Convertir = CInt(Val(Codigo))
         End If
@@ -567,11 +567,8 @@ Public Class CInformeLiquidaciondetallada
                         ' type's first note prints its header again.
                         m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.PIE_NOTAS)
 
-                        If m_objConfig.objXMLSeccion Is Nothing Then
-                            ' A missing footer section ends LeerNotas, so later note types are
-                            ' neither totalled nor printed.
-                            Exit Sub
-                        End If
+                        ' A missing footer section only leaves this type without its footer line.
+                        If Not m_objConfig.objXMLSeccion Is Nothing Then
 
                         sbLineaNota.Length = 0
 
@@ -609,6 +606,7 @@ Public Class CInformeLiquidaciondetallada
                         Next elemRaiz
                         'grabamos la línea de cabecera
                         Call WriteLine(sbLineaNota.ToString)
+                        End If
 
                     End If
                 End If
