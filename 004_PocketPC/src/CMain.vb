@@ -99,7 +99,7 @@ Public Class CMain
     ''' </summary>
     Public Shared Function GenerarInforme(ByVal objCol() As Object) As Integer
         Dim Err As New CErrorDesc
-        Dim Listener As PocketPC.Intersoft.Errors.FileListener
+        Dim Listener As PocketPC.Intersoft.Errors.FileListener = Nothing
 
         Try
             Listener = New PocketPC.Intersoft.Errors.FileListener("\My Documents\dbg_inf.txt")
@@ -135,6 +135,11 @@ Public Class CMain
         Catch ex As Exception
             Err.Publish(ex, CType(Nothing, System.Collections.Specialized.NameValueCollection))
             Return -1
+        Finally
+            If Listener IsNot Nothing Then
+                System.Diagnostics.Debug.Listeners.Remove(Listener)
+                Listener.Close()
+            End If
         End Try
     End Function
 End Class
