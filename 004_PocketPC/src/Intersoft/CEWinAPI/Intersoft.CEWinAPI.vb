@@ -69,9 +69,9 @@ Namespace Intersoft.CEWinAPI
 
             Public Function ToDBString() As String
                 Dim Pat0 As String = "{0:D4}-{1:D2}-{2:D2} {3:D2}:{4:D2}:{5:D2}.{6:D3}"
-                Return String.Format(Pat0, m_uYear.ToString, m_uMonth.ToString, m_uDay.ToString, _
-                              m_uHour.ToString, m_uMinute.ToString, m_uSecond.ToString, _
-                              m_uMilliseconds.ToString)
+                Return String.Format(Pat0, m_uYear, m_uMonth, m_uDay, _
+                              m_uHour, m_uMinute, m_uSecond, _
+                              m_uMilliseconds)
             End Function
 
             Public Function ToDateString() As String
