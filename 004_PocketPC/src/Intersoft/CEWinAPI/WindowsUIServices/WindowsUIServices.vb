@@ -234,9 +234,9 @@ Namespace Intersoft.CEWinAPI.WindowsUIServices
 
             Public Function ToDBString() As String
                 Dim Pat0 As String = "{0:D4}-{1:D2}-{2:D2} {3:D2}:{4:D2}:{5:D2}.{6:D3}"
-                Return String.Format(Pat0, Year.ToString, Month.ToString, Day.ToString, _
-                              Hour.ToString, Minute.ToString, Second.ToString, _
-                              MilliSecond.ToString)
+                Return String.Format(Pat0, Year, Month, Day, _
+                              Hour, Minute, Second, _
+                              MilliSecond)
             End Function
 
             Public Function ToDateString() As String
