@@ -45,7 +45,7 @@ Public Class frmConfig
     End Sub
     Private Sub mnuCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCancelar.Click
         ' Closes without calling GrabarDatos, so nothing is written.
-        CerrarForm(Windows.Forms.DialogResult.OK)
+        CerrarForm(Windows.Forms.DialogResult.Cancel)
     End Sub
     Public Function Inicializar() As Boolean
         Dim objError As Intersoft.Errors.CErrorDesc
@@ -182,7 +182,7 @@ Public Class frmConfig
         End Try
         errHandler.MsgBoxError()
     End Sub
-    Private Sub Control_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles cbCompilacion.KeyPress, chkActivarBoton1.KeyPress, chkActivarBoton4.KeyPress, chkActivarBoton3.KeyPress, chkActivarBoton2.KeyPress, chkActivarBoton5.KeyPress
+    Private Sub Control_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles cbCompilacion.KeyPress, chkActivarBoton1.KeyPress, chkActivarBoton4.KeyPress, chkActivarBoton3.KeyPress, chkActivarBoton2.KeyPress, chkActivarBoton5.KeyPress, chkExclusivo.KeyPress, chkActivarMonocromo.KeyPress
         If e.KeyChar = ChrW(Windows.Forms.Keys.Enter) Then
             ' Marking the key as handled keeps the control from acting on Enter itself; focus
             ' moves on instead.
