@@ -81,6 +81,8 @@ Public Class frmVerRecibos
 
         Catch ex As Exception
             objError.Publish(ex)
+            objError.MsgBoxError()
+            Return False
         Finally
             CWaitCursor.ShowWaitCursor(False)
         End Try
