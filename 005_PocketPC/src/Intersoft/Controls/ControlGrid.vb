@@ -154,9 +154,8 @@ Public Class ControlGrid
 
         Try
 
-            ' If the array is not really a String(), this cast throws and the Catch swallows it,
-            ' so no rows are added.
-            Dim Auxdato() As String = CType(Values, String())
+            ' The values are taken as given, so any object array can be added as a row.
+            Dim Auxdato() As Object = Values
             If (Auxdato Is Nothing) Then
                 ' Nothing means one default value per column.
                 Auxdato = ArrayRowDefecto()
@@ -168,6 +167,7 @@ Public Class ControlGrid
             Next
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
@@ -280,7 +280,6 @@ Public Class ControlGrid
         dgRect = Me.GetCellBounds(Me.CurrentCell.RowNumber, Me.CurrentCell.ColumnNumber)
 
         Me.m_txtEdit.Bounds = Me.RectangleToClient(Me.RectangleToScreen(dgRect))
-        Me.m_txtEdit.Focus()
         Me.m_txtEdit.Text = ""
         ' Value must not be Nothing because Trim is called on it. The short overload passes "".
         m_TxtControl.InsertText(Value.Trim)
@@ -293,6 +292,7 @@ Public Class ControlGrid
         End If
 
         Me.m_txtEdit.Visible = True
+        Me.m_txtEdit.Focus()
     End Sub
 
     Public Overloads Sub StartEdit(ByVal col As Integer, ByVal row As Integer)
