@@ -262,6 +262,7 @@ Friend Module DT_Picker
             ' for a window whose text equals the panel text, and that window becomes the picker's
             ' parent.
             parentMainWindow_hwnd = Windows.FindWindow(Nothing, parentForm.ToCharArray())
+            Dim findWindowError As Integer = Marshal.GetLastWin32Error()
             parentwindow_hwnd = creeper(Windows.GetWindow(parentMainWindow_hwnd, GW_CHILD), parentForm)
             nullhWnd = IntPtr.Zero
             ' Only the top-level lookup is tested here. Returning Nothing from an IntPtr function
@@ -269,7 +270,7 @@ Friend Module DT_Picker
             If nullhWnd.Equals(parentMainWindow_hwnd) Then
                 ' The message string, and with it the error number, is evaluated before MsgBox
                 ' runs.
-                MsgBox("Can't find parent Form Handle." & "The error no. returned is: " & CStr(Marshal.GetLastWin32Error()), MsgBoxStyle.Critical, "WinAPI Error")
+                MsgBox("Can't find parent Form Handle." & "The error no. returned is: " & CStr(findWindowError), MsgBoxStyle.Critical, "WinAPI Error")
                 Return Nothing
             End If
 
@@ -579,9 +580,9 @@ Public Class CDTPicker
             Dim nullHWnd As IntPtr = IntPtr.Zero
 
             If Not nullHWnd.Equals(m_ptrHwnd) Then
-                ' In this format "hh" is the 12-hour clock and no AM/PM field is shown. For
-                ' example, 14:05 displays as 02:05.
-                setFormat("dd/MM/yyyy hh:mm")
+                ' In this format "HH" is the 24-hour clock, so no AM/PM field is needed. For
+                ' example, 14:05 displays as 14:05.
+                setFormat("dd/MM/yyyy HH:mm")
                 'Other settings such as colors can be applied here
 
                 'Default Today's Date
