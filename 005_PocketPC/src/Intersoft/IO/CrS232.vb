@@ -351,6 +351,7 @@ Public Class CRs232
         Try
             ' The port is opened exclusively and must already exist. On failure m_hRS stays -1 and
             ' every step below is skipped.
+            Me.Close()
             m_hRS = CreateFile(objParams.GetPuertoString(), GENERIC_READ Or GENERIC_WRITE, CEWinAPI.FileIO.FILE_SHARE.FILE_SHARE_NONE, Nothing, CEWinAPI.FileIO.OPEN_STATE.OPEN_EXISTING, 0, Nothing)
             If m_hRS <> -1 Then
                 ' Obtenemos y purgamos su estado
@@ -443,7 +444,7 @@ Public Class CRs232
 
             ' If the port is closed, the throw in Write(Byte()) is caught here and published, so
             ' this overload reports the error rather than throwing it.
-            Write(rsArray)
+            Return Write(rsArray)
         Catch ex As Exception
             rcErr.Publish(ex, procName)
         End Try
