@@ -208,13 +208,13 @@ Namespace Intersoft.NET.SMTP
       Dim objError As New SocketError
       Try
         NotificarProgreso(0, 5, "Indicando origen...")
-        objError = SendCommand(String.Format("MAIL FROM: {0}", m_strFrom))
+        objError = SendCommand(String.Format("MAIL FROM:<{0}>", m_strFrom))
         If objError.IsError Then Return objError
         objError = WaitForOKResponse("Al especificar el remitente")
         If objError.IsError Then Return objError
 
         NotificarProgreso(1, 5, "Indicando destino...")
-        objError = SendCommand(String.Format("RCPT TO: {0}", m_strTo))
+        objError = SendCommand(String.Format("RCPT TO:<{0}>", m_strTo))
         If objError.IsError Then Return objError
         '* Espera que lo agregrue
         objError = WaitForOKResponse("Al especificar el destinatario")
@@ -229,7 +229,7 @@ Namespace Intersoft.NET.SMTP
         If objError.IsError Then Return objError
 
         ' Each header goes out as its own line; SendCommand appends CRLF to every command.
-        objError = SendCommand(String.Format("Date: {0}", System.DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss")))
+        objError = SendCommand(String.Format("Date: {0}", System.DateTime.UtcNow.ToString("r", System.Globalization.CultureInfo.InvariantCulture)))
         If objError.IsError Then Return objError
 
         objError = SendCommand(String.Format("To: {0}", m_strTo))
@@ -239,8 +239,10 @@ Namespace Intersoft.NET.SMTP
 
         objError = SendCommand(String.Format("Subject: {0}", m_strSubject))
         If objError.IsError Then Return objError
+        objError = SendCommand("")
+        If objError.IsError Then Return objError
 
-        objError = SendCommand(m_strBody)
+        objError = SendCommand(DotStuff(m_strBody))
         If objError.IsError Then Return objError
 
         NotificarProgreso(3, 5, "Finalizando envio de datos...")
@@ -259,6 +261,13 @@ Namespace Intersoft.NET.SMTP
       Return objError
     End Function
 
+
+    Private Shared Function DotStuff(ByVal strText As String) As String
+      If strText Is Nothing Then Return strText
+      strText = strText.Replace(vbLf & ".", vbLf & "..")
+      If strText.StartsWith(".") Then strText = "." & strText
+      Return strText
+    End Function
 
     '**
     '* Sends a specific command to the SMTP server
