@@ -555,12 +555,12 @@ Public Class CCalculoPrecio
 
             ClientePrecio = CType(m_drCliente.Value(eClientesCampos.idTauxArt), Integer)
 
+            If lstLista Is Nothing Then Return objError
+
             ' Enseñar el puntero del Mouse de WaitCursor:
             Tools.PocketPC.CWaitCursor.ShowWaitCursor(True)
 
             lstLista.Items.Clear()
-
-            If lstLista Is Nothing Then Return objError
 
             ' Ordenadas de menor a mayor:
             For i = 1 To 10
@@ -805,6 +805,7 @@ Public Class CCalculoPrecio
                     End If
                 End If
 
+                frmTarifa.Dispose()
                 frmTarifa = Nothing
 
             Else
