@@ -318,13 +318,13 @@ Namespace Intersoft.Preventa
 							Throw New System.Exception("Valor de Exclusividad del cliente no valido '" & strExclCliente & "'")
 					End Select
 
-					' Only m_drExcl2 is consulted here. Code 3 behaves as 0 and 5 always allows,
+					' Only m_drExcl2 is consulted here. Code 3 behaves as 0, 4 and 5 always allow,
 					' while 1 needs an Exclusividad2 row and 2 needs none.
 					Select Case strValorExclCliente
 						Case "0", "3"    'Tienda
 							bOk = True
 							Return objError
-						Case "5"    'Libre
+						Case "4", "5"    'Mayorista / Libre sin stock de Muestras
 							bOk = True
 							Return objError
 						Case "1"	'Mayorista. Encontrado (que haya stock)
