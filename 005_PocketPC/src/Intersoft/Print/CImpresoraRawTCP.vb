@@ -44,7 +44,7 @@ Namespace Intersoft.Print
             Try
                 m_iPort = Convert.ToInt32(strInf(1)) 'Puesto de la impresora
             Catch ex As Exception
-                Throw New Exception(String.Format("Configuracion del numero de puerto de la impresora incorrecto. (Puerto: '{0}')", strInf(1)))
+                Throw New Exception(String.Format("Configuracion del numero de puerto de la impresora incorrecto. (Puerto: '{0}')", String.Join(":", strInf, 1, strInf.Length - 1)))
             End Try
 
         End Sub
