@@ -99,6 +99,11 @@ Namespace Intersoft.Print
                     Return objErrDesc
                 End If
 
+                If iTamano < bytes.Length Then
+                    Dim bloque(iTamano - 1) As Byte
+                    Array.Copy(bytes, bloque, iTamano)
+                    bytes = bloque
+                End If
                 m_CommPort.Write(bytes)
 
             Catch ex As Exception
@@ -128,6 +133,7 @@ Namespace Intersoft.Print
                 End If
 
             Catch ex As Exception
+                m_CommPort = Nothing
                 objErrDesc.Publish(ex, strSubRutine)
             End Try
             Return objErrDesc
