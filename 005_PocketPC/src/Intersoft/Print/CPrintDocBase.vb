@@ -261,7 +261,7 @@ Namespace Intersoft.Print
             Dim lastPos As Integer = 0
 
             x = strRes.IndexOf(vbLf, lastPos)
-            Do While x > 0
+            Do While x >= 0
                 iNumLineas += 1
                 lastPos = x + 1
                 x = strRes.IndexOf(vbLf, lastPos)
