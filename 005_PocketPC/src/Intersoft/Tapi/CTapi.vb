@@ -261,7 +261,7 @@ Namespace Intersoft.Tapi
 		End Function
 
 
-		Public Sub GetLineStatus(ByRef dwLineState As LineEquipementStates, ByVal dwRadioState As LineRadioSupportStates)
+		Public Sub GetLineStatus(ByRef dwLineState As LineEquipementStates, ByRef dwRadioState As LineRadioSupportStates)
 
 			Dim hResult As Integer
 
@@ -295,7 +295,7 @@ Namespace Intersoft.Tapi
 			Dim lStatus As Integer = lineGetGeneralInfo(m_hLine, bytes)
 
 			If lStatus <> 0 Then
-				Throw New Win32Exception(Marshal.GetLastWin32Error(), "TAPI Error: " + Marshal.GetLastWin32Error().ToString("X"))
+				Throw New Win32Exception(lStatus, "TAPI Error: " + lStatus.ToString("X"))
 			End If
 
 			' Each string is described by a size and byte-offset pair in the header, with offsets
