@@ -18,7 +18,7 @@ Namespace Intersoft.Tools
 		''' </summary>
 		Public Function TiempoEmpleado() As Int32
 
-			Return (Math.Abs(Environment.TickCount() - m_startTime))
+			Return (CInt(Math.Min((CLng(Environment.TickCount()) - m_startTime) And &HFFFFFFFFL, CLng(Int32.MaxValue))))
 
 		End Function
 
