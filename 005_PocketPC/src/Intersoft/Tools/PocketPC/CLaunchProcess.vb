@@ -7,6 +7,7 @@ Public Class CLaunchProcess
 #End Region
 
 #Region "Funciones"
+    Private Declare Function CloseHandle Lib "coredll.dll" (ByVal hObject As System.IntPtr) As Integer
     ''' <summary>
     ''' Starts strProgram with strCmd and blocks until the process exits, because -1 means no
     ''' timeout. A call from the UI thread freezes the forms meanwhile. A zero CreateProcess result
@@ -31,6 +32,8 @@ Public Class CLaunchProcess
 
             ' we don't want to exit unitl the process finishes
             CEWinAPI.Synchronization.WaitForSingleObject(pi.hProcess, -1)
+            CloseHandle(pi.hThread)
+            CloseHandle(pi.hProcess)
 
         Catch ex As Exception
             objError.Publish(ex)
