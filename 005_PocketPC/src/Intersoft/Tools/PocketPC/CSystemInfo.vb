@@ -104,7 +104,7 @@ Public Class CSystemInfo
 
         Dim i As Integer
 
-        For i = dwOffsetPresetIDBytes To CInt(i < dwOffsetPresetIDBytes + dwSizePresetIDBytes)
+        For i = dwOffsetPresetIDBytes To dwOffsetPresetIDBytes + dwSizePresetIDBytes - 1
             sbResult.Append(String.Format("{0:X2}", buff(i)))
         Next
 
