@@ -25,7 +25,7 @@ Public Class InputPanel
         Dim sipi As New CEWinAPI.InputPanel.SIPINFO
 
         CEWinAPI.InputPanel.SipGetInfo(sipi)
-        Return CBool((sipi.fdwFlags And 1) = sipi.fdwFlags)
+        Return CBool((sipi.fdwFlags And 1) = 1)
     End Function
 
 End Class
