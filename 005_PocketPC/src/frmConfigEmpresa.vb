@@ -42,9 +42,8 @@ Partial Public Class frmConfigEmpresa
 
     Private Sub mnuAceptar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAceptar.Click
 
-        ' The returned error is not checked. The form closes with OK whether or not the save
-        ' succeeded.
-        GrabarDatos()
+        ' The form stays open when the save reports an error; otherwise it closes with OK.
+        If Not GrabarDatos() Is Nothing Then Exit Sub
         MsgBox(Traducir("Salga de la aplicacion para que todos los") & " " & Traducir("cambios surtan efecto"), MsgBoxStyle.Information, "Informacion")
         CerrarForm(DialogResult.OK)
 
@@ -53,7 +52,7 @@ Partial Public Class frmConfigEmpresa
     Private Sub mnuCancelar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuCancelar.Click
 
         ' Closes without saving anything.
-        CerrarForm(DialogResult.OK)
+        CerrarForm(DialogResult.Cancel)
 
     End Sub
 
