@@ -96,11 +96,16 @@ Public Class frmConsumo
         '*
         '* Llenar combo familias
         '*
-        LlenarComboFamilias()
+        Dim err As New Errors.CErrorDesc
+        err = LlenarComboFamilias()
         '*
         '* Ocultar cursor de espera
         '*
         Intersoft.Tools.PocketPC.CWaitCursor.ShowWaitCursor(False)
+        If err.IsError Then
+            err.MsgBoxError()
+            Return False
+        End If
         '*
         '* Retornar resultado
         '*
@@ -288,7 +293,7 @@ Public Class frmConsumo
         '*
         Me.lvwConsumo.Focus()
 
-        MyBase.MostrarForm(frmParent, bWaitLoop)
+        Return MyBase.MostrarForm(frmParent, bWaitLoop)
     End Function
 
 #End Region
