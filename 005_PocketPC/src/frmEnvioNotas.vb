@@ -25,7 +25,10 @@ Public Class frmEnvioNotas
 
         strResource = CMenuArea.g_NamespaceName & ".brivilia.gif"
 
-        bmp = New Bitmap(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strResource))
+        Dim stmResource As System.IO.Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strResource)
+        bmp = New Bitmap(stmResource)
+        bmp.Dispose()
+        stmResource.Dispose()
 
         'Add any initialization after the InitializeComponent() call
 
@@ -229,6 +232,7 @@ Public Class frmEnvioNotas
                     Else
                         rasConn = New CRas()
                         Me.m_objConexiones = New Collection
+                        Me.m_iNumConexiones = 0
                         AddHandler rasConn.evEnumConnection, AddressOf Me.evEnumConnection
                         rasConn.EnumerarConexiones()
                         RemoveHandler rasConn.evEnumConnection, AddressOf Me.evEnumConnection
@@ -371,7 +375,7 @@ Continuar:
                 Dim objItem As CListViewItem
                 For Each objItem In Me.lvwNotas.Items
                     If strNumero = CType(objItem.ItemData, CFileRow).Value(1) And _
-                    strSerie = objRowFind.Value(2) Then
+                    strSerie = CType(objItem.ItemData, CFileRow).Value(2) Then
                         objItem.ImageIndex = 1
                     End If
                 Next
