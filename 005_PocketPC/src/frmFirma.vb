@@ -53,8 +53,11 @@ Partial Public Class frmFirma
             ' An existing signature is reloaded so it can be extended or cleared. No separator is
             ' added between Dir and the name, so the configured directory must end with one.
             If System.IO.File.Exists(Dir & m_NombreImagen) Then
-                m_bmp = New Bitmap(Dir & m_NombreImagen)
-                m_gphDraw = Graphics.FromImage(m_bmp)
+                Using bmpFichero As New Bitmap(Dir & m_NombreImagen)
+                    m_bmp = New Bitmap(bmpFichero.Width, bmpFichero.Height)
+                    m_gphDraw = Graphics.FromImage(m_bmp)
+                    m_gphDraw.DrawImage(bmpFichero, 0, 0)
+                End Using
 
             Else
                 m_bmp = New Bitmap(Me.PictureBox1.Width, Me.PictureBox1.Height)
@@ -91,7 +94,9 @@ Partial Public Class frmFirma
     End Sub
 
     Private Sub PictureBox1_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PictureBox1.MouseMove
-        m_gphDraw.DrawLine(New Pen(Color.Black), m_oldX, m_oldY, e.X, e.Y)
+        Using penTrazo As New Pen(Color.Black)
+            m_gphDraw.DrawLine(penTrazo, m_oldX, m_oldY, e.X, e.Y)
+        End Using
         m_oldX = e.X
         m_oldY = e.Y
         PictureBox1.Image = m_bmp
@@ -108,10 +113,12 @@ Partial Public Class frmFirma
         PocketPC.Intersoft.Tools.PocketPC.CWaitCursor.ShowWaitCursor(True)
         Me.ProgressBar1.Visible = True
 
-        WriteBMP(Dir & m_NombreImagen, m_bmp)
-
-        Me.ProgressBar1.Visible = False
-        PocketPC.Intersoft.Tools.PocketPC.CWaitCursor.ShowWaitCursor(False)
+        Try
+            WriteBMP(Dir & m_NombreImagen, m_bmp)
+        Finally
+            Me.ProgressBar1.Visible = False
+            PocketPC.Intersoft.Tools.PocketPC.CWaitCursor.ShowWaitCursor(False)
+        End Try
 
         ' Callers read ExitSeleccion, not DialogResult, to know whether the file was written; both
         ' menu paths close with OK.
@@ -152,6 +159,8 @@ Partial Public Class frmFirma
 
         'Crear File Stream para construir la imagen binaria
         'y asignarle un Binary Writer
+        Dim completo As Boolean = False
+        Try
         fsStream = New FileStream(FileName, FileMode.CreateNew, FileAccess.Write)
         bwStream = New BinaryWriter(fsStream)
 
@@ -228,6 +237,12 @@ Partial Public Class frmFirma
         bwStream.Flush()
         bwStream.Close()
         fsStream.Close()
+        completo = True
+        Finally
+            If bwStream IsNot Nothing Then bwStream.Close()
+            If fsStream IsNot Nothing Then fsStream.Close()
+            If Not completo AndAlso File.Exists(FileName) Then File.Delete(FileName)
+        End Try
 
         Return True
 
