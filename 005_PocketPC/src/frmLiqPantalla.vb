@@ -72,6 +72,7 @@ Partial Public Class frmLiqPantalla
                 Return False
             End If
 
+            m_MaxCodFPago = 0
             If dbFPago.NumRegistros > 0 Then
                 For i = 0 To dbFPago.NumRegistros - 1
                     Error_ = dbFPago.LeerAleatorio(i, drTmp)
@@ -83,9 +84,9 @@ Partial Public Class frmLiqPantalla
                         ' Column 3 equal to "1" marks the method as collected money. Any other
                         ' value counts the amount as pending.
                         EsCobrado(iFormaPago) = (CStr(drTmp.Value(3)).Trim = "1")
-                        ' This holds the code of the last record read, not a maximum.
+                        ' This holds the highest code read.
                         ' ActualizarPantalla lists payment methods only from 1 up to it.
-                        m_MaxCodFPago = iFormaPago
+                        m_MaxCodFPago = Math.Max(m_MaxCodFPago, iFormaPago)
                     End If
                 Next
             End If
@@ -156,6 +157,7 @@ Partial Public Class frmLiqPantalla
 
             Error_ = m_dbCabecera.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If Error_.IsError Then
+                Error_.MsgBoxError()
                 Return Error_
             End If
 
@@ -175,7 +177,7 @@ Partial Public Class frmLiqPantalla
             ProgressBar1.Maximum = m_dbCabecera.NumRegistros
 
             ' lo recorremos
-            For iRecor As Integer = 0 To m_dbCabecera.NumRegistros
+            For iRecor As Integer = 0 To m_dbCabecera.NumRegistros - 1
                 ' actualizamos el progress bar
                 ProgressBar1.Value = iRecor
 
@@ -271,6 +273,7 @@ Partial Public Class frmLiqPantalla
 
             Error_ = dbCobro.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If Error_.IsError Then
+                Error_.MsgBoxError()
                 Return Error_
             End If
 
@@ -289,7 +292,7 @@ Partial Public Class frmLiqPantalla
             ProgressBar1.Value = 0
 
             ' lo recorremos
-            For irecor As Integer = 0 To dbCobro.NumRegistros
+            For irecor As Integer = 0 To dbCobro.NumRegistros - 1
                 ' actualizamos el progress bar
                 ProgressBar1.Value = irecor
 
@@ -346,6 +349,7 @@ Partial Public Class frmLiqPantalla
 
             Error_ = dbGastos.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
             If Error_.IsError Then
+                Error_.MsgBoxError()
                 Return Error_
             End If
 
@@ -364,7 +368,7 @@ Partial Public Class frmLiqPantalla
             ProgressBar1.Value = 0
 
             ' lo recorremos
-            For iRecor As Integer = 0 To dbGastos.NumRegistros
+            For iRecor As Integer = 0 To dbGastos.NumRegistros - 1
                 ' actualizamos el progress bar
                 ProgressBar1.Value = iRecor
 
