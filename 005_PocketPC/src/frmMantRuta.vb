@@ -265,7 +265,10 @@ Public Class frmMantRuta
                 ' day-client record holds the day number in Value(1) and the client code in
                 ' Value(2).
                 Do While CodCliente <= CInt(drRuta.Value(2))
-                    TablaDia_Cliente.LeerAleatorio(CodCliente, drDia_Cliente)
+                    Err = TablaDia_Cliente.LeerAleatorio(CodCliente, drDia_Cliente)
+                    If Err.IsError Then
+                        Return Err
+                    End If
                     If Not drDia_Cliente Is Nothing Then
                         'Revisar si el dia elegido es valido
                         If drDia_Cliente.Value(1) = iDia Then
@@ -387,7 +390,11 @@ Public Class frmMantRuta
 
             'Borrar la ruta
             Err = BorrarDiaRuta()
-            Err.MsgBoxError()
+            If Err.IsError Then
+                Call CWaitCursor.ShowWaitCursor(False)
+                Err.MsgBoxError()
+                Exit Try
+            End If
 
             'Grabar los datos.
             Err = GrabarDiaRuta()
@@ -1094,6 +1101,7 @@ Public Class frmMantRuta
             End If
 
             Err = AddNuevaRuta(txtRuta.Text.Trim)
+            If Err.MsgBoxError() Then Exit Try
 
             For i = 0 To Me.Controls.Count - 1
                 Me.Controls(i).Enabled = True
