@@ -125,17 +125,19 @@ Public Class frmMantTCPRaw
     End Sub
 
     ''' <summary>
-    ''' True only when the first four dot-separated parts each parse as Int32; fewer than four
-    ''' parts, or an empty or non-numeric part, makes the index or the conversion throw and gives
-    ''' False. For example "10.0.0" returns False.
+    ''' True only when there are exactly four dot-separated parts and each parses as Int32 from 0
+    ''' to 255; any other number of parts, a part out of range, or an empty or non-numeric part
+    ''' gives False. For example "10.0.0" returns False.
     ''' </summary>
     Private Function EsIPEnFormatoCorrecto(ByVal strIP As String) As Boolean
         Dim i, j As Int32
         Dim arrCadena() As String
         Try
             arrCadena = strIP.Split("."c)
+            If arrCadena.Length <> 4 Then Return False
             For i = 0 To 3
                 j = Convert.ToInt32(arrCadena(i))
+                If j < 0 OrElse j > 255 Then Return False
             Next
             Return True
         Catch ex As Exception
