@@ -122,7 +122,8 @@ Public Class frmRegistro
     Protected Function MostrarControlesRegistro()
         'Borrar controles antiguos
         Dim oCtrl As Control
-        For Each oCtrl In Me.Controls
+        For iCtrl As Integer = Me.Controls.Count - 1 To 0 Step -1
+            oCtrl = Me.Controls(iCtrl)
             oCtrl.Dispose()
             oCtrl = Nothing
         Next
@@ -246,6 +247,7 @@ Public Class frmRegistro
         AddHandler oRas.evEnumEntries, AddressOf Me.evEnumEntries
         oRas.EnumerarEntries()
         RemoveHandler oRas.evEnumEntries, AddressOf Me.evEnumEntries
+        oRas.Dispose()
 
     End Sub
 
@@ -344,6 +346,7 @@ Public Class frmRegistro
                 ' A new collection per attempt keeps names from an earlier attempt out of the
                 ' comparison below.
                 m_objConexiones = New Collection
+                m_iNumConexiones = 0
                 AddHandler oRas.evEnumConnection, AddressOf Me.evEnumConnection
                 oRas.EnumerarConexiones()
                 RemoveHandler oRas.evEnumConnection, AddressOf Me.evEnumConnection
