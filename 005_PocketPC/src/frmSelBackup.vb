@@ -91,6 +91,9 @@ Public Class frmSelBackup
             CerrarForm(System.Windows.Forms.DialogResult.OK)
         End If
     End Sub
+    Private Sub lstBackup_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lstBackup.SelectedIndexChanged
+        Me.cmdAceptar.Enabled = (Me.lstBackup.SelectedIndex >= 0)
+    End Sub
     Private Sub cmdCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancelar.Click
         m_Directorio = ""
         m_ExitSeleccion = eExitSeleccion.c_ES_CANCEL
