@@ -166,7 +166,7 @@ Public Class frmSelEmpresa
                 End If
             Else
                 Err = Empresa.LeerAleatorio(0, CEmpresaData.Empresa)
-                If Err.IsError Then
+                If Err.IsError OrElse CEmpresaData.Empresa Is Nothing Then
                     CEmpresaData.Empresa = Nothing
                     bOk = False
                     Return Err
