@@ -43,7 +43,8 @@ Public Class frmSplash
 
         ' A missing resource yields Nothing from GetManifestResourceStream, and the Bitmap
         ' constructor then throws.
-        bm = New Bitmap(ass.GetManifestResourceStream(pathname))
+        Dim resStream As System.IO.Stream = ass.GetManifestResourceStream(pathname)
+        bm = New Bitmap(resStream)
 
         fntGrande = New Font("Arial", 16, FontStyle.Bold)
 
@@ -80,6 +81,11 @@ Public Class frmSplash
         g.DrawString(Intersoft.Database.Tablas.Configuracion.CIdiomaData.TRANS("Cargando..."), fntGrande, FontFill, 110, 210)
         fntGrande.Dispose()
         fntGrande = Nothing
+
+        bm.Dispose()
+        resStream.Close()
+        FontFill.Dispose()
+        FontFillRed.Dispose()
 
         MyBase.OnPaint(e)
 
