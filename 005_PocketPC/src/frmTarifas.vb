@@ -132,6 +132,16 @@ Public Class frmTarifas
     End Sub
 
     ''' <summary>
+    ''' Gestor del cambio de seleccion de la lista
+    ''' </summary>
+    ''' <remarks>Vuelve a habilitar Aceptar al seleccionar una tarifa</remarks>
+    Private Sub lvwTarifa_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lvwTarifa.SelectedIndexChanged
+        If Me.lvwTarifa.SelectedIndices.Count > 0 Then
+            Me.cmdAceptar.Enabled = True
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Gestor del boton cancelar
     ''' </summary>
     ''' <remarks>Cierra el formulario y devuelve el resultado a la llamada</remarks>
