@@ -124,6 +124,7 @@ Partial Public Class frmVenta
             End If
 
         Catch ex As System.Exception
+            PocketPC.Intersoft.Tools.PocketPC.CWaitCursor.ShowWaitCursor(False)
             Err.Publish(ex)
             Err.MsgBoxError()
             Return False
