@@ -43,6 +43,9 @@ Partial Public Class frmVenta
 
     Private m_ControlFocus As Intersoft.Controls.cControlFocus 'Control que tiene el foco
 
+    'Streams de recursos de los iconos, abiertos mientras vivan los bitmaps
+    Private m_imgStreams(3) As System.IO.Stream
+
     Friend WithEvents mnuNota As System.Windows.Forms.MenuItem
     Friend WithEvents mnuVerDatosExtra As System.Windows.Forms.MenuItem
     Friend WithEvents mnuTotales As System.Windows.Forms.MenuItem
@@ -146,7 +149,8 @@ Partial Public Class frmVenta
         ' match the embedded resource name exactly. If no resource matches,
         ' GetManifestResourceStream returns Nothing and the Bitmap constructor throws, which
         ' aborts construction of the form.
-        bitBuscarArticulo = New Bitmap(Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName))
+        m_imgStreams(0) = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName)
+        bitBuscarArticulo = New Bitmap(m_imgStreams(0))
         Me.picBuscarArticulo.Image = bitBuscarArticulo
 
         Dim bitRegalo As Bitmap
@@ -155,7 +159,8 @@ Partial Public Class frmVenta
         Else
             strImgName = Intersoft.Controls.CMenuArea.g_NamespaceName & ".btnbn_regalo.gif"
         End If
-        bitRegalo = New Bitmap(Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName))
+        m_imgStreams(1) = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName)
+        bitRegalo = New Bitmap(m_imgStreams(1))
         Me.picRegalo.Image = bitRegalo
 
         Dim bitHistorico As Bitmap
@@ -164,7 +169,8 @@ Partial Public Class frmVenta
         Else
             strImgName = Intersoft.Controls.CMenuArea.g_NamespaceName & ".btnbn_historico.gif"
         End If
-        bitHistorico = New Bitmap(Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName))
+        m_imgStreams(2) = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName)
+        bitHistorico = New Bitmap(m_imgStreams(2))
         Me.picHistorico.Image = bitHistorico
 
         Dim bitConsumo As Bitmap
@@ -173,7 +179,8 @@ Partial Public Class frmVenta
         Else
             strImgName = Intersoft.Controls.CMenuArea.g_NamespaceName & ".btnbn_consumo.gif"
         End If
-        bitConsumo = New Bitmap(Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName))
+        m_imgStreams(3) = Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(strImgName)
+        bitConsumo = New Bitmap(m_imgStreams(3))
         Me.picConsumos.Image = bitConsumo
 
         'Configurar text_boxes
@@ -217,8 +224,23 @@ Partial Public Class frmVenta
 
     'Descartar invalidaciones de clase base para limpiar los componentes
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
-        ' Only base-class cleanup runs here. The bitmaps assigned in the constructor are owned by
-        ' their picture boxes from then on.
+        ' The bitmaps assigned in the constructor and their resource streams are released here,
+        ' before base-class cleanup.
+        If disposing Then
+            For Each pic As System.Windows.Forms.PictureBox In New System.Windows.Forms.PictureBox() {picBuscarArticulo, picRegalo, picHistorico, picConsumos}
+                If pic IsNot Nothing AndAlso pic.Image IsNot Nothing Then
+                    Dim img As Image = pic.Image
+                    pic.Image = Nothing
+                    img.Dispose()
+                End If
+            Next
+            For i As Integer = 0 To m_imgStreams.Length - 1
+                If m_imgStreams(i) IsNot Nothing Then
+                    m_imgStreams(i).Dispose()
+                    m_imgStreams(i) = Nothing
+                End If
+            Next
+        End If
         MyBase.Dispose(disposing)
     End Sub
 
