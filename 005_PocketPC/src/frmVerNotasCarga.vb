@@ -73,12 +73,13 @@ Public Class frmVerNotasCarga
             mnuAceptar.Text = Traducir("Ver Lineas")
             error_desc = ActualizarCabecera()
             If error_desc.IsError Then
-                error_desc.MsgBoxError()
                 Inicializar = False
                 Exit Function
             End If
         Catch ex As Exception
             error_desc.Publish(ex)
+            error_desc.MsgBoxError()
+            Return False
         Finally
             If dbCabecera IsNot Nothing Then
                 dbCabecera.Dispose() : dbCabecera = Nothing
@@ -484,10 +485,11 @@ Public Class frmVerNotasCarga
     Private Function AgregarLineaCarga(ByVal drExportacion As Database.CFileRow, ByVal dbTemporal As Database.Tablas.Temporales.CCargaLineaData) As Errors.CErrorDesc
         Dim drImportacion As Database.CFileRow
         Dim error_desc As New Errors.CErrorDesc
+        Dim dbImportacion As Database.Tablas.Importacion.CArticuloData
 
         Try
             Dim sCodArticulo As String = drExportacion.Value(2)
-            Dim dbImportacion As New Database.Tablas.Importacion.CArticuloData
+            dbImportacion = New Database.Tablas.Importacion.CArticuloData
             dbImportacion.BuscarPorCodigo(sCodArticulo, drImportacion, True)
             ' An article not found in the import table is skipped without error, so the new load
             ' can have fewer lines than the order.
@@ -510,6 +512,10 @@ Public Class frmVerNotasCarga
         Catch ex As Exception
             error_desc.Publish(ex)
             Return error_desc
+        Finally
+            If dbImportacion IsNot Nothing Then
+                dbImportacion.Dispose() : dbImportacion = Nothing
+            End If
         End Try
 
         Return error_desc
