@@ -964,11 +964,12 @@ static void read_supply(const char *supply, const char *name, char *buf, size_t 
 }
 
 /* GetSystemPowerStatusEx: SystemInformation.GetSystemPowerStatusEx (CEWinAPI.vb), the battery
- * screen ("Bateria"). The VB declaration has no fUpdate argument. From the supplies Linux reports
+ * screen ("Bateria"). fUpdate is ignored: the status is read fresh each time. From the supplies Linux reports
  * in /sys/class/power_supply (a device's own battery, scope "Device", is not this machine's);
  * with none, "AC power, no battery". There is no backup battery. */
-EXPORT int32_t GetSystemPowerStatusEx(SYSTEM_POWER_STATUS_EX *p)
+EXPORT int32_t GetSystemPowerStatusEx(SYSTEM_POWER_STATUS_EX *p, int32_t fUpdate)
 {
+    (void)fUpdate;
     if (p == NULL) {
         set_last_error(ERROR_INVALID_PARAMETER);
         return FALSE;

@@ -170,14 +170,14 @@ Namespace CEWinAPI
         '    *** CryptGetUserKey
         '    +*************************************************************
         Public Declare Function CryptGetUserKey Lib "coredll.dll" (ByVal hProv As Integer, _
-        ByVal dwKeySpec As Integer, ByVal phUserKey As Integer) As Integer
+        ByVal dwKeySpec As Integer, ByRef phUserKey As Integer) As Integer
 
         '    +*************************************************************
         '    *** CryptSignHash
         '    +*************************************************************
         Public Declare Function CryptSignHash Lib "coredll.dll" Alias "CryptSignHashA" ( _
         ByVal hHash As Integer, ByVal dwKeySpec As Integer, ByVal sDescription As String, _
-        ByVal dwFlags As Integer, ByVal pbSignature As String, ByVal pdwSigLen As Integer) As Integer
+        ByVal dwFlags As Integer, ByVal pbSignature() As Byte, ByRef pdwSigLen As Integer) As Integer
 
 
         '    ' DWORD WINAPI CryptVerifySignature(HCRYPTHASH hHash, // Handle of the signature hash object
@@ -217,12 +217,15 @@ Namespace CEWinAPI
         ''' Fields follow the native order. dwOSVersionInfoSize must be set to the marshaled size
         ''' before GetVersionExCE is called.
         ''' </summary>
+        <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Unicode)> _
         Public Structure OSVERSIONINFO
             Dim dwOSVersionInfoSize As Integer
             Dim dwMajorVersion As Integer
             Dim dwMinorVersion As Integer
             Dim dwBuildNumber As Integer
             Dim dwPlatformId As UInteger
+            <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=128)> _
+            Dim szCSDVersion As String
         End Structure
 
         ''' <summary>
@@ -275,7 +278,7 @@ Namespace CEWinAPI
             ARM = 5
             IA64 = 6
             Alpha64 = 7
-            Unknown = &H8FFF
+            Unknown = &HFFFF
         End Enum
 
         Public Enum SystemParametersInfoOptions
@@ -322,11 +325,17 @@ Namespace CEWinAPI
             Dim BackupBatteryFullTime As Integer
 
         End Structure
-        <DllImport("coredll.dll")> _
+        <DllImport("coredll.dll", EntryPoint:="GetSystemPowerStatusEx")> _
+        Private Shared Function GetSystemPowerStatusExNative( _
+                        ByRef lpSystemPowerStatus As SYSTEM_POWER_STATUS, _
+                        ByVal fUpdate As Integer) As Integer
+        End Function
+
         Public Shared Function GetSystemPowerStatusEx( _
                         ByRef lpSystemPowerStatus As _
                         SYSTEM_POWER_STATUS _
                                                 ) As Integer
+            Return GetSystemPowerStatusExNative(lpSystemPowerStatus, 1)
         End Function
 #End Region
 
