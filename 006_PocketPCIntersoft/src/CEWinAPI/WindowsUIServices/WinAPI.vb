@@ -28,8 +28,8 @@ Namespace CEWinAPI.WindowsUIServices
             Public Function ToDBString() As String
                 Dim sResult As String
                 sResult = [String].Format("{0:D4}-{1:D2}-{2:D2} {3:D2}:{4:D2}:{5:D2}.{6:D3}", _
-                    Me.Year.ToString(), Me.Month.ToString(), Me.Day.ToString(), _
-                    Me.Hour.ToString(), Me.Minute.ToString(), Me.Second.ToString(), Me.MilliSecond.ToString())
+                    Me.Year, Me.Month, Me.Day, _
+                    Me.Hour, Me.Minute, Me.Second, Me.MilliSecond)
                 Return sResult
             End Function
             ''' <summary>
@@ -76,7 +76,7 @@ Namespace CEWinAPI.WindowsUIServices
 
         'SendMessage
         Public Declare Ansi Function SendMessage Lib "coredll.dll" Alias "SendMessageW" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-        Public Declare Ansi Function SendMessageSTR Lib "Coredll" Alias "SendMessageW" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Char()) As Integer
+        Public Declare Unicode Function SendMessageSTR Lib "Coredll" Alias "SendMessageW" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Char()) As Integer
         Public Declare Ansi Function SendMessageLNG Lib "Coredll" Alias "SendMessageW" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
         Public Declare Ansi Function SendMessageSystemTime Lib "Coredll" Alias "SendMessageW" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As SystemTime) As Integer
     End Class
@@ -148,8 +148,8 @@ Namespace CEWinAPI
             Public Function ToDBString() As String
                 Dim sResult As String
                 sResult = [String].Format("{0:D4}-{1:D2}-{2:D2} {3:D2}:{4:D2}:{5:D2}.{6:D3}", _
-                    Me.m_uYear.ToString(), Me.m_uMonth.ToString(), Me.m_uDay.ToString(), _
-                    Me.m_uHour.ToString(), Me.m_uMinute.ToString(), Me.m_uSecond.ToString(), Me.m_uMilliseconds.ToString())
+                    Me.m_uYear, Me.m_uMonth, Me.m_uDay, _
+                    Me.m_uHour, Me.m_uMinute, Me.m_uSecond, Me.m_uMilliseconds)
                 Return sResult
             End Function
             Public Function ToDateString() As String
@@ -238,7 +238,7 @@ Namespace CEWinAPI
         Public Shared Function GetLastError() As Integer
         End Function
         'COREDLL.dll.FormatMessage
-        <DllImport("coredll.dll", EntryPoint:="FormatMessageA")> _
+        <DllImport("coredll.dll", EntryPoint:="FormatMessageW", CharSet:=CharSet.Unicode)> _
         Public Shared Function FormatMessage(ByVal dwFlags As Integer, ByVal lpSource As Integer, ByVal dwMessageId As Integer, ByVal dwLanguageId As Integer, ByVal lpBuffer As StringBuilder, ByVal nSize As Integer, ByVal Arguments As Integer) As Integer
         End Function
     End Class
@@ -370,11 +370,11 @@ Namespace CEWinAPI
         'Win32 API structures
         Public Class WIN32_FIND_DATA
             ''' <summary>
-            ''' The upper bound is 512, so the buffer holds 513 bytes. The offsets read below start
+            ''' The upper bound is 559, so the buffer holds 560 bytes. The offsets read below start
             ''' at 0 (attributes), 4, 12 and 20 (the three FILETIMEs), 28 and 32 (size) and 40
             ''' (name).
             ''' </summary>
-            Private data(512) As Byte
+            Private data(559) As Byte
 
             ''' <summary>
             ''' Returns the internal array itself rather than a copy, so a native call given this
@@ -424,7 +424,7 @@ Namespace CEWinAPI
                 Get
                     ' The two DWORDs at offsets 28 and 32 together cover the eight bytes between
                     ' the last FILETIME and the name.
-                    Return CInt(System.BitConverter.ToInt32(data, 28)) + (CInt(System.BitConverter.ToInt32(data, 32)) << 0)
+                    Return (CLng(System.BitConverter.ToUInt32(data, 28)) << 32) + CLng(System.BitConverter.ToUInt32(data, 32))
                 End Get
 
             End Property
@@ -436,7 +436,7 @@ Namespace CEWinAPI
                     ' this buffer will hold a single byte read from the win32 stream
                     Dim myChar As String
                     ' returns the conversion from byte Array to string .. this might have some extra blank spaces between char elements
-                    Dim value As String = System.Text.Encoding.Unicode.GetString(data, 40, MAX_PATH)
+                    Dim value As String = System.Text.Encoding.Unicode.GetString(data, 40, MAX_PATH * 2)
                     ' this is to get rid of any extraa blank spaces that's already padded on the string by default
                     Dim newVal As String = value.TrimEnd(New [Char]() {Chr(0)})
                     ' traverse the file name array
