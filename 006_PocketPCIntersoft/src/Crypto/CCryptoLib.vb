@@ -108,7 +108,12 @@ Public Class CCryptoLib
         Dim lngTemp As Integer
         '-- Get the strlen of InputBuffer
         lngTemp = InputBuffer.Length * 2
-        OutputString = m_objEncoding.GetString(OutputBytes, 0, lngTemp)
+        Dim chrOutput(InputBuffer.Length - 1) As Char
+        Dim i As Integer
+        For i = 0 To InputBuffer.Length - 1
+            chrOutput(i) = ChrW(CInt(OutputBytes(2 * i)) Or (CInt(OutputBytes(2 * i + 1)) << 8))
+        Next
+        OutputString = New String(chrOutput)
 
         Encrypt = bResult
     End Function
@@ -134,7 +139,12 @@ Public Class CCryptoLib
 
         Dim bResult As Boolean
         Dim OutputBytes() As Byte
-        OutputBytes = m_objEncoding.GetBytes(InputBuffer)
+        ReDim OutputBytes(InputBuffer.Length * 2 - 1)
+        Dim i As Integer
+        For i = 0 To InputBuffer.Length - 1
+            OutputBytes(2 * i) = CByte(AscW(InputBuffer.Chars(i)) And &HFF)
+            OutputBytes(2 * i + 1) = CByte((AscW(InputBuffer.Chars(i)) >> 8) And &HFF)
+        Next
         bResult = Me.Decrypt(OutputBytes)
 
         Dim lngTemp As Integer
