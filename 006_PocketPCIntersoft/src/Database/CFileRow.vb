@@ -144,7 +144,7 @@ Namespace Database
         End Function
 
         Public Function StringToFormat(ByVal Value As String, Optional ByVal ChequearRequerido As Boolean = True) As Object
-            If Value.Length > 0 Then
+            If Value.Length > 0 AndAlso (m_Tipo = DbType.String OrElse Value.Trim().Length > 0) Then
                 Select Case m_Tipo
                     Case DbType.DateTime
                         ' A DateTime column 10 wide holds only the date, so no time is parsed. A
@@ -337,7 +337,7 @@ Namespace Database
 
                 ' The runtime type must match the column's Type exactly. An Integer given to a
                 ' Decimal column is rejected rather than widened.
-                If m_Columnas(index).Type Is Value.GetType Then
+                If Value Is Nothing OrElse m_Columnas(index).Type Is Value.GetType Then
                     str = m_Columnas(index).FormatToString(Value)
                     ' The text from FormatToString is padded to Ancho but never cut. A longer
                     ' value stays longer and is rejected here, so the row is left unchanged.
@@ -348,8 +348,8 @@ Namespace Database
                             m_strRow.Chars(m_Columnas(index).Posicion + pos) = str.Chars(pos)
                         Next
                     Else
-                        str = "TABLA: " & m_DefTabla & ControlChars.CrLf
-                        str = str & "Se ha intentado establecer el valor: " & str & ControlChars.CrLf & "Pero el valor del campo: " & index & " permite un ancho maximo de: " & m_Columnas(index).Ancho
+                        str = "Se ha intentado establecer el valor: " & str & ControlChars.CrLf & "Pero el valor del campo: " & index & " permite un ancho maximo de: " & m_Columnas(index).Ancho
+                        str = "TABLA: " & m_DefTabla & ControlChars.CrLf & str
                         Throw New Exception(str)
 
                     End If
