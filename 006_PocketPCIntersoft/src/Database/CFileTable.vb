@@ -148,7 +148,6 @@ Namespace Database
                 FileRow = New CFileRow(Nombre, m_Columnas)
 
             Catch ex As System.Exception
-                m_FileStream = Nothing
                 eDesc.Publish(ex, NOM_FUNC)
             End Try
 
