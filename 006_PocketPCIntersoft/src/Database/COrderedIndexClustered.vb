@@ -343,7 +343,9 @@ Namespace Database
 
 			Try
 				'Buscar por la clave de búsqueda
-				Err = BuscarTodos(Me.ObjetoBusquedaDicotomica, drs)
+				m_BusquedaCodigo.Valor = dr.ToString().Substring(m_objCampoIndexado.Posicion, _
+				m_objCampoIndexado.Ancho).Trim
+				Err = m_DBIndex(0).BuscarTodos(Me.ObjetoBusquedaDicotomica, drs)
 				If Err.IsError Then Return Err
 
 				'Buscar registro en el fichero original para comparar
@@ -484,7 +486,7 @@ Namespace Database
 
 			Try
 				'Acceso a la clase padre
-				bAbierto = Me.EstaAbierto
+				bAbierto = m_objFileDatos.EstaAbierto
 				If Not bAbierto Then
 					Err = m_objFileDatos.AbrirFichero(False)
 					If Err.IsError Then Return Err
@@ -687,7 +689,7 @@ Namespace Database
 			Dim Err As New CErrorDesc
 			Const nomFuncion As String = "COrderedIndexClustered.BuscarTodos"
 
-			Dim bAbierto As Boolean
+			Dim bAbierto As Boolean = True
 			Try
 				'Acceso a la clase padre
 				Dim drIndex As CFileRow
@@ -767,7 +769,7 @@ Namespace Database
 			Dim Err As New CErrorDesc
 			Dim regReg As CFileRow
 			Const nomFuncion As String = "COrderedIndex:Regenerar"
-			Dim bAbierto As Boolean
+			Dim bAbierto As Boolean = True
 
 			Try
 				'Buscamos todo el fichero y pasamos los datos a un nuevo fichero COrderedIndexRegs
@@ -1007,9 +1009,10 @@ Namespace Database
 
 			Catch ex As Exception
 				Err.Publish(ex)
-				' Errors are shown to the user and not returned. Regenerar goes on and stamps the
-				' date even after a failed sort.
+				' Errors are shown to the user and then passed on, so Regenerar does not stamp
+				' the date after a failed sort.
 				Err.MsgBoxError()
+				Throw
 
 			Finally
 				' Vaciamos la PILA
