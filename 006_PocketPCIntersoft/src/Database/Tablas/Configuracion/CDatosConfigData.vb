@@ -989,7 +989,7 @@ Public Class CDatosConfigData
 
 
             ' An out-of-range position restarts from record 0 rather than failing the read.
-            If PosRutaUsada < 0 Or PosRutaUsada > datosRuta.NumRegistros Then PosRutaUsada = 0
+            If PosRutaUsada < 0 Or PosRutaUsada >= datosRuta.NumRegistros Then PosRutaUsada = 0
 
             cError = datosRuta.LeerAleatorio(PosRutaUsada, cRowRuta)
             If cError.IsError Then Return cError
