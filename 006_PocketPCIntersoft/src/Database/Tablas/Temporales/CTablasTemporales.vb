@@ -133,6 +133,8 @@ Public Class CRutaTempData : Inherits CFileTable
         Dim intRepartPos As Integer
         Dim dteFecha As Date
         Dim blnModificar As Boolean
+        Dim blnAbierto As Boolean
+        Dim blnAbiertoR As Boolean
         Dim ex As Exception
         Try
             If System.IO.File.Exists(objRutaData.Ruta) = False Then
@@ -150,8 +152,10 @@ Public Class CRutaTempData : Inherits CFileTable
             If blnModificar Then
                 errReturn = AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If errReturn.IsError Then Return errReturn
+                blnAbierto = True
                 errReturn = objRutaData.AbrirFichero(True, System.IO.FileMode.OpenOrCreate)
                 If errReturn.IsError Then Return errReturn
+                blnAbiertoR = True
 
                 intRepartPos = 0
                 intPosR = 0
@@ -167,6 +171,7 @@ Public Class CRutaTempData : Inherits CFileTable
                                 ' code A at positions 0-2 and B at 3, A ends at 3 - 1 = 2.
                                 reg.Value(CampoIndex.c_POS_FIN) = intRepartPos - 1
                                 errReturn = Modificar(reg)
+                                If errReturn.IsError Then Return errReturn
                                 reg = New CFileRow(Me.NombreFichero, Columnas)
                                 reg.Value(CampoIndex.c_CODIGO) = regR.Value(CRutaData.CampoIndex.c_CODIGO)
                                 reg.Value(CampoIndex.c_POS_INICIO) = regR.Posicion
@@ -175,6 +180,7 @@ Public Class CRutaTempData : Inherits CFileTable
                                 reg.Value(CampoIndex.c_POS_FIN) = 0
                                 m_BusquedaCodigo.Valor = regR.Value(CRutaData.CampoIndex.c_CODIGO)
                                 errReturn = InsertarOrdenado(reg, m_BusquedaCodigo, False)
+                                If errReturn.IsError Then Return errReturn
                             End If
                         Else
                             reg = New CFileRow(Me.NombreFichero, Columnas)
@@ -183,6 +189,7 @@ Public Class CRutaTempData : Inherits CFileTable
                             reg.Value(CampoIndex.c_POS_FIN) = 0
                             m_BusquedaCodigo.Valor = regR.Value(CRutaData.CampoIndex.c_CODIGO)
                             errReturn = InsertarOrdenado(reg, m_BusquedaCodigo, False)
+                            If errReturn.IsError Then Return errReturn
                         End If
                         regRAnterior = regR
 
@@ -193,10 +200,13 @@ Public Class CRutaTempData : Inherits CFileTable
                 If reg Is Nothing = False Then
                     reg.Value(CampoIndex.c_POS_FIN) = intRepartPos - 1
                     errReturn = Modificar(reg)
+                    If errReturn.IsError Then Return errReturn
                 End If
                 errReturn = objRutaData.CerrarFichero()
+                blnAbiertoR = False
                 If errReturn.IsError Then Return errReturn
                 errReturn = CerrarFichero()
+                blnAbierto = False
                 If errReturn.MsgBoxError Then Return errReturn
 
                 dteFecha = System.IO.File.GetLastWriteTime(objRutaData.Ruta)
@@ -207,6 +217,12 @@ Public Class CRutaTempData : Inherits CFileTable
             End If
         Catch ex
             errReturn.Publish(ex, strFuncion)
+        Finally
+            If blnAbiertoR Then objRutaData.CerrarFichero()
+            If blnAbierto Then
+                CerrarFichero()
+                BorrarFichero()
+            End If
         End Try
         Return errReturn
     End Function
