@@ -418,7 +418,7 @@ Namespace Database
 
         Public Overloads Function AbrirFichero(Optional ByVal ModoApertura As FileMode = FileMode.OpenOrCreate) As IErrorDesc Implements IFileIndexBase.AbrirFichero
             Dim dbError As New CErrorDesc()
-            dbError = CType(AbrirFichero(CBool(ModoApertura), FileMode.OpenOrCreate), CErrorDesc)
+            dbError = CType(AbrirFichero(CBool(ModoApertura), ModoApertura), CErrorDesc)
             Return dbError
         End Function
 
@@ -478,8 +478,8 @@ Namespace Database
 
             Try
                 Dim strCodigo As String = CType(dr.Value(m_objCampoIndexado.Index), String)
-                m_BusquedaCodigo.Valor = strCodigo
                 strCodigo = strCodigo.Trim()
+                m_BusquedaCodigo.Valor = strCodigo
 
                 Err = CType(BuscarPrimero(m_BusquedaCodigo, regBuscar), CErrorDesc)
                 If Err.IsError Then
@@ -567,7 +567,7 @@ Namespace Database
             Dim regDatos As CFileRow
             Dim nReg As Integer
             Dim strDescError As String = "COrderedIndex:Regenerar"
-            Dim bDatosAbiertos As Boolean
+            Dim bDatosAbiertos As Boolean = True
 
             Dim d As Date
 
