@@ -108,7 +108,7 @@ Public Class CErrorDesc
 
             Dim e As New ArgumentException("CerrorDesc::NotAssert(" & TestedString & ", " & AdditionalInfo & ")")
             ' Publishing the ArgumentException makes IsError true and writes the report.
-            Publish(e)
+            Publish(e, m_AdditionalInfo)
 
             ' True means the condition failed, so callers can test the result directly and return.
             Return True
@@ -242,9 +242,9 @@ Public Class CErrorDesc
     Private Sub WriteToLog(ByVal Text As String)
         ' True appends to the file, and StreamWriter creates it if it is missing. Exceptions from
         ' writing reach the caller of Publish.
-        Dim sw2 As StreamWriter = New StreamWriter(m_DestPathFile, True)
-        sw2.WriteLine(Text)
-        sw2.Close()
+        Using sw2 As StreamWriter = New StreamWriter(m_DestPathFile, True)
+            sw2.WriteLine(Text)
+        End Using
     End Sub
 
     Private Function VerifyValidSource() As Boolean
@@ -257,6 +257,7 @@ Public Class CErrorDesc
 
         If File.Exists(ed.m_DestPathFile) Then
             File.Delete(ed.m_DestPathFile)
+            Return True
         End If
     End Function
 End Class
