@@ -92,7 +92,7 @@ Public Class cConfig
                 If m_objXMLDocumento Is Nothing Then Return "N"
                 Return m_objXMLDocumento.Attributes("AgruparPorTipoLinea").Value
             Catch ex As Exception
-                Return 0
+                Return "N"
             End Try
         End Get
     End Property
