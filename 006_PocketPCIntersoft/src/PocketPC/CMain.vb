@@ -105,6 +105,7 @@ Public Class CMain
         Dim err As New CErrorDesc
         Dim CodEmpresa, NF, codigo As String
         Dim informe As CInformeNotas
+        Dim DebugTraceListener As PocketPC.Intersoft.Errors.FileListener
 
         Try
 
@@ -118,7 +119,7 @@ Public Class CMain
             If err.MsgBoxError Then Return -1
 
             'Para el fichero de errores
-            Dim DebugTraceListener As New PocketPC.Intersoft.Errors.FileListener("\My Documents\debug_dll.txt")
+            DebugTraceListener = New PocketPC.Intersoft.Errors.FileListener("\My Documents\debug_dll.txt")
             Debug.Listeners.Add(DebugTraceListener)
             '-----------------------------------------------------------------------
 
@@ -148,6 +149,11 @@ Public Class CMain
             If Not informe Is Nothing Then
                 informe.Dispose()
                 informe = Nothing
+            End If
+            If Not DebugTraceListener Is Nothing Then
+                Debug.Listeners.Remove(DebugTraceListener)
+                DebugTraceListener.Close()
+                DebugTraceListener = Nothing
             End If
         End Try
     End Function
