@@ -234,36 +234,52 @@ Public Class CInformeNotas
                             RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, dFecha))
 
                         Case "NOMBRE"
-                            sValor = CStr(Me.m_drCliente.Value(1)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(1)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "RAZON"
-                            sValor = CStr(Me.m_drCliente.Value(2)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(2)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "DIRECCION"
-                            sValor = CStr(Me.m_drCliente.Value(3)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(3)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "POBLACION"
-                            sValor = CStr(Me.m_drCliente.Value(4)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(4)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "CIF"
-                            sValor = CStr(Me.m_drCliente.Value(5)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(5)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "TELEFONO"
-                            sValor = CStr(Me.m_drCliente.Value(6)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(6)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "CONTACTO"
-                            sValor = CStr(Me.m_drCliente.Value(7)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(7)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "GRUPO"
-                            sValor = CStr(Me.m_drCliente.Value(15)).Trim
-                            RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            If Not (Me.m_drCliente Is Nothing) Then
+                                sValor = CStr(Me.m_drCliente.Value(15)).Trim
+                                RV.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, sValor))
+                            End If
 
                         Case "CODIGO"
                             sValor = CStr(Me.m_drCabecera.Value(1)).Trim
@@ -423,13 +439,13 @@ Public Class CInformeNotas
             'IMPRESION 1: ASPECTO DEL PRODUCTO
 
             Try
-                ' A zero price first tries the Linea_SinPrecio section. With a positive price, or
+                ' A zero price first tries the Linea_SinPrecio section. With a non-zero price, or
                 ' when that section is missing, Linea_VENTA is used.
                 If dNumero = 0 Then
                     'PARA 0 UNIDADES BUSCAMOS SU SECCIÓN...
                     Me.m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.Linea_SinPrecio)
                 End If
-                If dNumero > 0 OrElse Me.m_objConfig.objXMLSeccion Is Nothing Then
+                If dNumero <> 0 OrElse Me.m_objConfig.objXMLSeccion Is Nothing Then
                     Me.m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.Linea_VENTA)
                 End If
                 If Me.m_objConfig.objXMLSeccion Is Nothing Then
@@ -460,7 +476,7 @@ Public Class CInformeNotas
                                             sbLinea.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, "DEFECTUOSO"))
                                         Case "3"
                                             sbLinea.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, "CADUCADO"))
-                                        Case 4
+                                        Case "4"
                                             sbLinea.Append(m_objConfig.ProcesarElementoDato(objXMLSeccion, "ABONO"))
                                     End Select
                                 End If
@@ -631,7 +647,7 @@ Public Class CInformeNotas
                     If dPrecio = 0 Then
                         Me.m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.Linea_SinPrecio)
                     End If
-                    If dPrecio > 0 OrElse Me.m_objConfig.objXMLSeccion Is Nothing Then
+                    If dPrecio <> 0 OrElse Me.m_objConfig.objXMLSeccion Is Nothing Then
                         Me.m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.Linea_VENTA)
                     End If
 
@@ -966,6 +982,7 @@ NoCalculaDto:
             MsgBox(ex.ToString)
         End Try
 
+        oIva.Dispose()
         Return sbLinea.ToString
     End Function
     ''' <summary>
