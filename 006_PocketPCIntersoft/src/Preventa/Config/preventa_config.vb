@@ -97,7 +97,7 @@ Namespace Preventa.Config
 
       index = strFileName.LastIndexOfAny(".")
       strExt = strFileName.Substring(index + 1)
-      If strExt.Substring(0, 1).ToUpper = "I" And Char.IsDigit(strExt.Substring(1, 1)) = True And Char.IsDigit(strExt.Substring(2, 1)) = True Then
+      If strExt.Length >= 3 AndAlso strExt.Substring(0, 1).ToUpper = "I" AndAlso Char.IsDigit(strExt.Substring(1, 1)) = True AndAlso Char.IsDigit(strExt.Substring(2, 1)) = True Then
         IsIndex = True
       Else
         IsIndex = False
