@@ -260,7 +260,7 @@ Namespace Print
             Dim string1 As Integer = 0
             Dim nextstring As Integer = strRes.IndexOf(vbLf, string1)
 
-            Do While nextstring > 0
+            Do While nextstring >= 0
                 iNumLineas += 1
                 string1 = nextstring + 1
                 nextstring = strRes.IndexOf(vbLf, string1)
