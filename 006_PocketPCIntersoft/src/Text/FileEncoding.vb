@@ -31,10 +31,10 @@ Public Class FileEncoding
         Dim posChar As Integer
 
         posChar = 0
-        For i As Integer = charIndex To charCount - 1
+        For i As Integer = charIndex To charIndex + charCount - 1
             ' Asc gives the code in the system ANSI code page. CByte throws OverflowException for
             ' values above 255.
-            bytes(i) = CByte(Asc(chars(posChar)))
+            bytes(byteIndex + posChar) = CByte(Asc(chars(i)))
             posChar += 1
         Next
 
@@ -54,7 +54,7 @@ Public Class FileEncoding
         Dim posChar As Integer
 
         posChar = charIndex
-        For i As Integer = byteIndex To byteCount - 1
+        For i As Integer = byteIndex To byteIndex + byteCount - 1
             ' Chr maps each byte back through the same code page that Asc used.
             chars(posChar) = Chr(bytes(i))
             posChar += 1
