@@ -31,8 +31,8 @@ Public Class StarEncoding
         Dim rtdo As Integer
         Dim posChar As Integer
 
-        posChar = 0
-        For i As Integer = charIndex To charCount - 1
+        posChar = charIndex
+        For i As Integer = byteIndex To byteIndex + charCount - 1
             Select Case chars(posChar)
                 Case ChrW(241)
                     bytes(i) = &HA4
@@ -89,7 +89,7 @@ Public Class StarEncoding
         Dim posChar As Integer
 
         posChar = charIndex
-        For i As Integer = byteIndex To byteCount - 1
+        For i As Integer = byteIndex To byteIndex + byteCount - 1
             ' Inverse of the GetBytes table, but only for the nine characters it maps back.
             Select Case bytes(i)
                 Case &HA4
