@@ -46,8 +46,8 @@ Public Class CConversion
         ' SOLO PARA "CAMUFLAR" 
         Dim sepDecimales As Char = CChar(System.Globalization.CultureInfo.CurrentUICulture.NumberFormat.CurrencyDecimalSeparator)
 
-        val.Replace(".", sepDecimales)
-        val.Replace(",", sepDecimales)
+        val = val.Replace(".", sepDecimales)
+        val = val.Replace(",", sepDecimales)
 
         ' Parsing follows the current culture, and text that is not a number throws
         ' FormatException.
