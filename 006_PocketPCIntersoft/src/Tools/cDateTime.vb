@@ -70,6 +70,7 @@ Public Class CDateTime
 
             hFile = CEWinAPI.FileIO.CreateFile(strFileDest, &H40000000, 0, 0, _
             3, 128, 0)
+            If hFile = -1 Then Throw New System.IO.IOException("Cannot open file " & strFileDest)
 
             FilePointer = New System.IntPtr(hFile)
 
@@ -79,7 +80,9 @@ Public Class CDateTime
             CreationTime = FechaHora.ToFileTime
             SystemTime = FechaHora.ToFileTime
 
-            Time.SetFileTime(hFile, LastWriteTime, CreationTime, SystemTime)
+            If Not CBool(Time.SetFileTime(hFile, LastWriteTime, CreationTime, SystemTime)) Then
+                Throw New System.IO.IOException("Cannot set file time on " & strFileDest)
+            End If
 
         Catch ex As Exception
             ' Failures are recorded in objErr rather than rethrown, so callers must inspect the
