@@ -17,7 +17,7 @@ Public Class CMedidaTiempo
     ''' Milliseconds since construction or the last Reset, measured with Environment.TickCount.
     ''' </summary>
     Function TiempoEmpleado() As Integer
-        Return System.Math.Abs(Environment.TickCount - m_startTime)
+        Return CInt(System.Math.Min((CLng(Environment.TickCount) - m_startTime) And &HFFFFFFFFL, CLng(Integer.MaxValue)))
     End Function
 
 End Class
