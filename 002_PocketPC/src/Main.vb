@@ -130,6 +130,7 @@ Public Class CMain
         Dim InformeNotaCarga As CInformeNotaCarga
         Dim InformeProveedor As CInformeProveedor
         Dim InformeStock As CInformeStock
+        Dim audit As PocketPC.Intersoft.Errors.FileListener
 
         Try
             FilePath = CStr(objCol(1))
@@ -142,7 +143,7 @@ Public Class CMain
             ' Inicializar.
             If Err.MsgBoxError Then Return -1
 
-            Dim audit As New PocketPC.Intersoft.Errors.FileListener("\My Documents\debug_dll.txt")
+            audit = New PocketPC.Intersoft.Errors.FileListener("\My Documents\debug_dll.txt")
             Debug.Listeners.Add(audit)
 
             ' En funcion del tipo de informe creamos el informe
@@ -229,6 +230,10 @@ Public Class CMain
             If Not (InformeNotaCarga Is Nothing) Then
                 InformeNotaCarga.Dispose()
                 InformeNotaCarga = Nothing
+            End If
+            If Not (audit Is Nothing) Then
+                Debug.Listeners.Remove(audit)
+                audit.Close()
             End If
         End Try
 
