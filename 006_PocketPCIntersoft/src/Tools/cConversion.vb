@@ -34,11 +34,7 @@ Public Class CConversion
     End Function
 
     Public Shared Function FromDoubleToString(ByVal val As Double, Optional ByVal NumDecimales As Long = 2) As String
-
-        ' Bajo .Net Framework 2.0 no existe una forma sencilla de limitar un Double a unos decimales
-        ' en vez de usar toda la cadena de bytes disponible.
-
-        Return val.ToString
+        Return val.ToString("F" & NumDecimales.ToString)
     End Function
 
     Public Shared Function FromStringToDouble(ByVal val As String) As Double
