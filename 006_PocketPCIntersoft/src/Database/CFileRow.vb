@@ -212,7 +212,7 @@ Namespace Database
         Public Shared Function DecimalToString(ByVal Val As Decimal) As String
             ' The stored text always uses "." as the decimal mark. For example, 12,5 under a comma
             ' culture is written as 12.5.
-            Dim sep As Char = CType(Globalization.CultureInfo.CurrentUICulture.NumberFormat.CurrencyDecimalSeparator, Char)
+            Dim sep As Char = CType(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, Char)
 
             If sep = "." Then
                 DecimalToString = Val.ToString()
@@ -262,7 +262,7 @@ Namespace Database
         End Function
 
         Public Shared Function StringToDecimal(ByVal Val As String) As Decimal
-            Dim sep As Char = CType(Globalization.CultureInfo.CurrentUICulture.NumberFormat.CurrencyDecimalSeparator, Char)
+            Dim sep As Char = CType(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, Char)
             If sep = "." Then
                 StringToDecimal = Convert.ToDecimal(Val)
             Else
