@@ -137,7 +137,7 @@ Namespace Intersoft.Database
         Public Function StringToFormat(ByVal Value As String, Optional ByVal ChequearRequerido As Boolean = True) As Object
             Dim Val As Object
             ' Value must not be Nothing. The empty string is what marks a missing field.
-            If Value.Length > 0 Then
+            If Value.Length > 0 AndAlso (m_Tipo = DbType.String OrElse Value.Trim().Length > 0) Then
                 Select Case m_Tipo
                     Case DbType.DateTime
                         ' A DateTime column of width 10 holds only a date. Widths 16 and 19 carry
