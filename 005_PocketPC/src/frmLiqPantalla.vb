@@ -121,21 +121,20 @@ Partial Public Class frmLiqPantalla
 
     ''' <summary>
     ''' Turns a code into an array index. Empty gives 0. A code starting with a character above
-    ''' ASCII 64 gives its ASCII value minus 65, so "A" gives 0 and "C" gives 2. Anything else goes
-    ''' through Val, so "3" gives 3. The index must fit the 0..40 arrays, and "A" shares slot 0 with
-    ''' an empty code.
+    ''' ASCII 64 gives its ASCII value minus 64, so "A" gives 1 and "C" gives 3. Anything else goes
+    ''' through Val, so "3" gives 3. The index must fit the 0..40 arrays.
     ''' </summary>
     Private Function Convertir(ByVal Codigo As String) As Integer
         ' Esta funcion la he diservado para indexar 
         ' con enteros las maticez de facturación 
-        ' en realidad se indexa por el valor ASCII -65
+        ' en realidad se indexa por el valor ASCII -64
         ' para calcular con precisión sin necesidad de declarar un array haciendo calculos en el indice
         Dim nIndice As Integer
 
         If Codigo.Length = 0 Then
             nIndice = 0
         ElseIf Microsoft.VisualBasic.Asc(Codigo) > 64 Then
-            nIndice = Microsoft.VisualBasic.Asc(Codigo) - 65
+            nIndice = Microsoft.VisualBasic.Asc(Codigo) - 64
         Else
             nIndice = CInt(Microsoft.VisualBasic.Val(Codigo))
         End If

@@ -185,14 +185,14 @@ Public Class frmVerNotas
         Inicializar = True
     End Function
     Private Function Convertir(ByVal Codigo As String) As Integer
-        ' Empty code maps to 0. A first character at or above "A" maps to its offset from "A", so
-        ' "C" gives 2. Otherwise Val reads the leading digits, so "12" gives 12 and "3X" gives 3.
-        ' Only the first character counts for letters, and a letter and a digit can share a slot
-        ' ("A" and "0" both give 0).
+        ' Empty code maps to 0. A first character at or above "A" maps to its offset from "A" plus
+        ' one, so "C" gives 3. Otherwise Val reads the leading digits, so "12" gives 12 and "3X"
+        ' gives 3. Only the first character counts for letters, and a letter and a digit can share
+        ' a slot ("A" and "1" both give 1).
         If Codigo.Length = 0 Then
             Convertir = 0
         ElseIf Asc(Codigo) >= Asc("A") Then
-            Convertir = Asc(Codigo) - Asc("A")
+            Convertir = Asc(Codigo) - Asc("A") + 1
         Else
             Convertir = CInt(Val(Codigo))
         End If
