@@ -81,7 +81,7 @@ Namespace Intersoft.Print
                 If m_CommPort Is Nothing Then
                     Return objErrDesc
                 End If
-                m_CommPort.Write(strLine)
+                objErrDesc = CType(m_CommPort.Write(strLine), Intersoft.Errors.CErrorDesc)
 
             Catch ex As Exception
                 objErrDesc.Publish(ex, strSubRutine)
@@ -104,7 +104,7 @@ Namespace Intersoft.Print
                     Array.Copy(bytes, bloque, iTamano)
                     bytes = bloque
                 End If
-                m_CommPort.Write(bytes)
+                objErrDesc = CType(m_CommPort.Write(bytes), Intersoft.Errors.CErrorDesc)
 
             Catch ex As Exception
                 objErrDesc.Publish(ex, strSubRutine)
