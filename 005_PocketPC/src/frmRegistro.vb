@@ -52,7 +52,8 @@ Public Class frmRegistro
     Protected Function MostrarControlesAviso()
         'Borrar controles antiguos
         Dim oCtrl As Control
-        For Each oCtrl In Me.Controls
+        For iCtrl As Integer = Me.Controls.Count - 1 To 0 Step -1
+            oCtrl = Me.Controls(iCtrl)
             oCtrl.Dispose()
             oCtrl = Nothing
         Next
