@@ -85,6 +85,8 @@ Public Class PocketPCElements
         If bMostrar And Not bEncontrado Then
             MainMenu.MenuItems.Add(Item)
         End If
+
+        Return True
     End Function
 
     Public Shared Function RunPrevInstance(ByVal WindowCaption As String) As Boolean
