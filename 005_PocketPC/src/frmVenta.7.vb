@@ -48,6 +48,7 @@ Partial Public Class frmVenta
                 Application.DoEvents()
             Loop While Not m_bExitForm
         End If
+        Return m_eResultado
     End Function
 
 #End Region
