@@ -306,7 +306,7 @@ Public Class CInformePendiente
 
                 Dim sb As New Text.StringBuilder(500)
 
-                For Each ElemXML As XmlElement In m_objConfig.objXMLSeccion
+                For Each ElemXML As XmlElement In m_objConfig.objXMLSeccion.SelectNodes("*")
 
                     If ElemXML.NodeType = XmlNodeType.Element Then
                         Select Case ElemXML.Name
@@ -379,7 +379,7 @@ Public Class CInformePendiente
         Try
 
             Dim sb As New Text.StringBuilder(1000)
-            For Each ElemXML As XmlElement In m_objConfig.objXMLSeccion
+            For Each ElemXML As XmlElement In m_objConfig.objXMLSeccion.SelectNodes("*")
 
                 If ElemXML.NodeType = XmlNodeType.Element Then
                     Select Case ElemXML.Name
@@ -417,7 +417,7 @@ Public Class CInformePendiente
         Try
 
             Dim sb As New Text.StringBuilder(200)
-            For Each ElemXML As XmlElement In m_objConfig.objXMLSeccion
+            For Each ElemXML As XmlElement In m_objConfig.objXMLSeccion.SelectNodes("*")
 
                 If ElemXML.NodeType = XmlNodeType.Element Then
                     Select Case ElemXML.Name

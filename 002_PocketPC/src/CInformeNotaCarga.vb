@@ -209,7 +209,7 @@ Public Class CInformeNotaCarga
             Dim xmlElemento As System.Xml.XmlElement
             ' Columns come out in the order of the section's elements, and element names not
             ' listed below are ignored.
-            For Each xmlElemento In m_objConfig.objXMLSeccion
+            For Each xmlElemento In m_objConfig.objXMLSeccion.SelectNodes("*")
                 If xmlElemento.NodeType = XmlNodeType.Element Then
                     Select Case xmlElemento.Name
                         Case "ITEM"
@@ -294,7 +294,7 @@ Public Class CInformeNotaCarga
 
         Try
 
-            For Each xmlElemento In m_objConfig.objXMLSeccion
+            For Each xmlElemento In m_objConfig.objXMLSeccion.SelectNodes("*")
                 If xmlElemento.NodeType = XmlNodeType.Element Then
 
                     Select Case xmlElemento.Name
@@ -333,7 +333,7 @@ Public Class CInformeNotaCarga
 
         Try
 
-            For Each xmlElemento In m_objConfig.objXMLSeccion
+            For Each xmlElemento In m_objConfig.objXMLSeccion.SelectNodes("*")
                 If xmlElemento.NodeType = XmlNodeType.Element Then
 
                     Select Case xmlElemento.Name

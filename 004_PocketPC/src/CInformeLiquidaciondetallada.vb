@@ -256,7 +256,7 @@ Public Class CInformeLiquidaciondetallada
                 Exit Function
             End If
 
-            For Each elemRaiz In m_objConfig.objXMLSeccion
+            For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                 If elemRaiz.NodeType = XmlNodeType.Element Then
                     Select Case elemRaiz.Name
                         Case "ITEM"
@@ -498,7 +498,7 @@ Public Class CInformeLiquidaciondetallada
                             drCliente = Nothing
 
                             ' IMPRIMIMOS lineas de nota
-                            For Each elemRaiz In m_objConfig.objXMLSeccion
+                            For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                                 If elemRaiz.NodeType = XmlNodeType.Element Then
                                     Select Case elemRaiz.Name
 
@@ -573,7 +573,7 @@ Public Class CInformeLiquidaciondetallada
                         sbLineaNota.Length = 0
 
                         ' CONTADOR DE NOTAS 
-                        For Each elemRaiz In m_objConfig.objXMLSeccion
+                        For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
 
                             If elemRaiz.NodeType = XmlNodeType.Element Then
                                 Select Case elemRaiz.Name
@@ -703,7 +703,7 @@ Public Class CInformeLiquidaciondetallada
                     drCliente = Nothing
 
                     ' IMPRIMIMOS lineas de nota
-                    For Each elemRaiz In m_objConfig.objXMLSeccion
+                    For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                         If elemRaiz.NodeType = XmlNodeType.Element Then
                             Select Case elemRaiz.Name
 
@@ -776,7 +776,7 @@ Public Class CInformeLiquidaciondetallada
                     sbLineaCobro.Length = 0
 
                     ' CONTADOR DE cobros 
-                    For Each elemRaiz In m_objConfig.objXMLSeccion
+                    For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                         If elemRaiz.NodeType = XmlNodeType.Element Then
                             Select Case elemRaiz.Name
                                 Case "ITEM"
@@ -882,7 +882,7 @@ Public Class CInformeLiquidaciondetallada
                         sbLineaGasto.Length = 0
 
                         ' IMPRIMIMOS lineas de nota
-                        For Each elemRaiz In m_objConfig.objXMLSeccion
+                        For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                             If elemRaiz.NodeType = XmlNodeType.Element Then
                                 Select Case elemRaiz.Name
 
@@ -934,7 +934,7 @@ Public Class CInformeLiquidaciondetallada
                     sbLineaGasto.Length = 0
 
                     ' CONTADOR DE gastos 
-                    For Each elemRaiz In m_objConfig.objXMLSeccion
+                    For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                         If elemRaiz.NodeType = XmlNodeType.Element Then
                             Select Case elemRaiz.Name
                                 Case "ITEM"
@@ -1045,7 +1045,7 @@ Public Class CInformeLiquidaciondetallada
                         sbLineaIncidencia.Length = 0
                         drCliente = Nothing
 
-                        For Each elemRaiz In m_objConfig.objXMLSeccion
+                        For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                             If elemRaiz.NodeType = XmlNodeType.Element Then
                                 Select Case elemRaiz.Name
                                     Case "ITEM"
@@ -1100,7 +1100,7 @@ Public Class CInformeLiquidaciondetallada
                     sbLineaIncidencia.Length = 0
 
                     ' CONTADOR DE incidencias 
-                    For Each elemRaiz In m_objConfig.objXMLSeccion
+                    For Each elemRaiz In m_objConfig.objXMLSeccion.SelectNodes("*")
                         If elemRaiz.NodeType = XmlNodeType.Element Then
                             Select Case elemRaiz.Name
                                 Case "ITEM"
@@ -1194,7 +1194,7 @@ Public Class CInformeLiquidaciondetallada
 
                     sbLineaRes.Length = 0
 
-                    For Each elemRaiz In re.objXMLSeccion
+                    For Each elemRaiz In re.objXMLSeccion.SelectNodes("*")
                         If elemRaiz.NodeType = XmlNodeType.Element Then
                             strNomEtiq = elemRaiz.Name
                             Select Case strNomEtiq
@@ -1233,7 +1233,7 @@ Public Class CInformeLiquidaciondetallada
             'hacemos los COBROS
             If Me.m_NumCobros > 0 Then
                 sbLineaRes.Length = 0
-                For Each elemRaiz In re.objXMLSeccion
+                For Each elemRaiz In re.objXMLSeccion.SelectNodes("*")
 
                     If elemRaiz.NodeType = XmlNodeType.Element Then
                         strNomEtiq = elemRaiz.Name
@@ -1271,7 +1271,7 @@ Public Class CInformeLiquidaciondetallada
             'hacemos los GASTOS
             If Me.m_NumGastos > 0 Then
                 sbLineaRes.Length = 0
-                For Each elemRaiz In re.objXMLSeccion
+                For Each elemRaiz In re.objXMLSeccion.SelectNodes("*")
                     If elemRaiz.NodeType = XmlNodeType.Element Then
                         strNomEtiq = elemRaiz.Name
                         Select Case strNomEtiq
@@ -1308,7 +1308,7 @@ Public Class CInformeLiquidaciondetallada
             re.BuscarSeccion(cConfig.eTipoSeccion.CAB_FPAGO_RESUMEN)
             If re.objXMLSeccion Is Nothing Then Exit Sub
             sbLineaRes.Length = 0
-            For Each elemCabe In re.objXMLSeccion
+            For Each elemCabe In re.objXMLSeccion.SelectNodes("*")
                 If elemCabe.NodeType = XmlNodeType.Element Then
                     strNomEtiq = elemCabe.Name
                     If strNomEtiq = "ITEM" Then
@@ -1338,7 +1338,7 @@ Public Class CInformeLiquidaciondetallada
                 If m_NombreFPago(Lindex) Is Nothing Then
                 Else
                     sbLineaRes.Length = 0
-                    For Each elemFpago In re.objXMLSeccion
+                    For Each elemFpago In re.objXMLSeccion.SelectNodes("*")
                         If elemFpago.NodeType = XmlNodeType.Element Then
                             strNomEtiq = elemFpago.Name
                             Select Case strNomEtiq
@@ -1375,7 +1375,7 @@ Public Class CInformeLiquidaciondetallada
             re.BuscarSeccion(cConfig.eTipoSeccion.PIE_RESUMEN)
             If re.objXMLSeccion Is Nothing Then Exit Sub
             sbLineaRes.Length = 0
-            For Each elemTotal In re.objXMLSeccion
+            For Each elemTotal In re.objXMLSeccion.SelectNodes("*")
                 If elemTotal.NodeType = XmlNodeType.Element Then
                     strNomEtiq = elemTotal.Name
                     Select Case strNomEtiq
@@ -1419,7 +1419,7 @@ Public Class CInformeLiquidaciondetallada
             m_objConfig.BuscarSeccion(TipoSeccionCabecera)
             If m_objConfig.objXMLSeccion Is Nothing Then Exit Sub
 
-            For Each newCabe In m_objConfig.objXMLSeccion
+            For Each newCabe In m_objConfig.objXMLSeccion.SelectNodes("*")
                 If newCabe.NodeType = XmlNodeType.Element Then
                     If newCabe.Name = "ITEM" Then
                         'grabamos la linea de cabecera

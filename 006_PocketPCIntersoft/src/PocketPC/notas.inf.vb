@@ -188,7 +188,7 @@ Public Class CInformeNotas
             Me.m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.Cabecera_Empresa)
             If Not (Me.m_objConfig.objXMLSeccion Is Nothing) Then
                 Dim objXMLSeccion As Xml.XmlElement
-                For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+                For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                     If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
                         If objXMLSeccion.Name = "ITEM" Then
                             RV.Append(m_objConfig.ProcesarElementoItem(objXMLSeccion))
@@ -212,7 +212,7 @@ Public Class CInformeNotas
             End If
 
             Dim objXMLSeccion As Xml.XmlElement
-            For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+            For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                 If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
 
                     Select Case objXMLSeccion.Name
@@ -457,7 +457,7 @@ Public Class CInformeNotas
                 End If
 
                 Dim objXMLSeccion As Xml.XmlElement
-                For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+                For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                     If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
 
                         Select Case objXMLSeccion.Name
@@ -588,7 +588,7 @@ Public Class CInformeNotas
                     If dUnidadesReg <> 0 Then
 
                         Dim objXMLSeccion As Xml.XmlElement
-                        For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+                        For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                             If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
 
                                 Select Case objXMLSeccion.Name
@@ -653,7 +653,7 @@ Public Class CInformeNotas
 
 
                     Dim objXMLSeccion As Xml.XmlElement
-                    For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+                    For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                         If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
 
                             Select Case objXMLSeccion.Name
@@ -802,7 +802,7 @@ NoCalculaDto:
             Me.m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.Pie1)
 
             Dim objXMLSeccion As Xml.XmlElement
-            For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+            For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                 If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
 
                     Select Case objXMLSeccion.Name
@@ -882,7 +882,7 @@ NoCalculaDto:
                 dAuxIva = Me.m_drCabecera.Value(20 + NumRow)
                 If dAuxIva <> 0 Then
                     Dim objXMLSeccion As Xml.XmlElement
-                    For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+                    For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                         If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
 
                             Select Case objXMLSeccion.Name
@@ -932,7 +932,7 @@ NoCalculaDto:
             Me.m_objConfig.BuscarSeccion(cConfig.eTipoSeccion.Pie3)
 
             Dim objXMLSeccion As Xml.XmlElement
-            For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.ChildNodes
+            For Each objXMLSeccion In Me.m_objConfig.objXMLSeccion.SelectNodes("*")
                 If objXMLSeccion.NodeType = Xml.XmlNodeType.Element Then
 
                     Select Case objXMLSeccion.Name
