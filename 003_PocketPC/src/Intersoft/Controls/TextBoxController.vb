@@ -224,11 +224,12 @@ Public Class TextBoxController
   Private Function DecimalABase(ByVal num As Int64, ByVal base As Int32) As String
     Dim resto As Int32
     Dim cad As String = ""
+    Dim Negativo As Boolean = num < 0
 
     ' Runs at least once so 0 yields "0"; Chr(55 + r) maps 10..15 to 'A'..'F', so 31 in base 16
     ' gives "1F".
     Do
-      resto = num Mod base
+      resto = Math.Abs(CInt(num Mod base))
       If (resto < 10) Then
         cad = resto.ToString & cad
       Else
@@ -236,6 +237,7 @@ Public Class TextBoxController
       End If
       num \= base
     Loop While num <> 0
+    If Negativo Then cad = "-" & cad
 
     DecimalABase = cad
   End Function
