@@ -100,7 +100,11 @@ Namespace Intersoft.Crypto
             'cadena para almacenarlo
 
             nLen = InputBuffer.Length * 2 '//Caracteres de dos bytes minimo
-            OutputString = Me.m_objEncoding.GetString(byt, 0, nLen)
+            Dim chrOutput(InputBuffer.Length - 1) As Char
+            For i As Integer = 0 To InputBuffer.Length - 1
+                chrOutput(i) = ChrW(CInt(byt(2 * i)) Or (CInt(byt(2 * i + 1)) << 8))
+            Next
+            OutputString = New String(chrOutput)
 
 
             Encrypt = bEncrypted
@@ -139,7 +143,11 @@ Namespace Intersoft.Crypto
             '//
             Dim byt() As Byte
 
-            byt = Me.m_objEncoding.GetBytes(InputBuffer)
+            ReDim byt(InputBuffer.Length * 2 - 1)
+            For i As Integer = 0 To InputBuffer.Length - 1
+                byt(2 * i) = CByte(AscW(InputBuffer.Chars(i)) And &HFF)
+                byt(2 * i + 1) = CByte((AscW(InputBuffer.Chars(i)) >> 8) And &HFF)
+            Next
 
             bDecrypted = Decrypt(byt)
 
