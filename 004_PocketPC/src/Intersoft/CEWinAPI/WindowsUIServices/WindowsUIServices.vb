@@ -272,7 +272,7 @@ Namespace Intersoft.CEWinAPI.WindowsUIServices
         End Class
 
 
-        Declare Function SendMessageSTR Lib "Coredll" Alias "SendMessageW" ( _
+        Declare Unicode Function SendMessageSTR Lib "Coredll" Alias "SendMessageW" ( _
             ByVal hwnd As IntPtr, _
             ByVal wMsg As Integer, _
             ByVal wParam As Integer, _
