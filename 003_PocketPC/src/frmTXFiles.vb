@@ -1708,7 +1708,8 @@ Public Class frmTXFiles
                 For Each m_objZippedFile In m_objZippedFiles
                     strFileDest = m_objZippedFile.Name
                     strDirDest = CConfigDir.GetDirectorio(CConfigDir.eCodDir.c_DIR_VARIOS)
-                    DescomprimirFichero(strDirDest, strFileDest)
+                    Dim objErrFich As CErrorDesc = DescomprimirFichero(strDirDest, strFileDest)
+                    If objErrFich.IsError() Then Throw objErrFich.InnerException
 
                     m_iCurrentFile = m_iCurrentFile + 1
                     If m_bUseThread Then
