@@ -15,15 +15,16 @@ Public Class LiquidacionTests
     Private Shared ReadOnly Hoy As Date = Date.Today
 
     ''' <summary>
-    ''' Payment methods 1 cash and 3 card count as collected, 2 credit as pending. Note N-1 (invoice,
+    ''' Payment methods 1 cash and 3 card count as collected, 2 credit as pending; they are filed
+    ''' 1, 3, 2, so the last record is not the highest code. Note N-1 (invoice,
     ''' yesterday): 100, 60 in cash and the rest on credit; N-2 (delivery note, today): 50, 20 on
     ''' credit and the rest by card.
     ''' </summary>
     Private Sub Datos()
         Empresa01()
         ImpresionTests.Alta(New CFormaPagoData, 0, "1", 1, "CONTADO", 3, "1")
-        ImpresionTests.Alta(New CFormaPagoData, 0, "2", 1, "CREDITO", 3, "0")
         ImpresionTests.Alta(New CFormaPagoData, 0, "3", 1, "TARJETA", 3, "1")
+        ImpresionTests.Alta(New CFormaPagoData, 0, "2", 1, "CREDITO", 3, "0")
         Nota("C1", "N-1", "1", 100.0R, 60.0R, "1", "2", Hoy.AddDays(-1).AddHours(9))
         Nota("C2", "N-2", "2", 50.0R, 20.0R, "2", "3", Hoy.AddHours(10))
     End Sub
@@ -139,5 +140,6 @@ Public Class LiquidacionTests
         Dim Periodo As String = "Del " & Hoy.AddDays(-1).ToString("dd/MM/yyyy") & " al " & Hoy.ToString("dd/MM/yyyy")
         Assert.Equal(New String() {"LIQUIDACION DETALLADA", Periodo}, Detallada.Take(2).ToArray)
         Assert.Equal(New String() {"LIQUIDACION RESUMEN", Periodo}, Resumen.Take(2).ToArray)
+        Assert.Contains(Resumen, Function(l) l.StartsWith("TARJETA"))
     End Sub
 End Class
