@@ -387,15 +387,19 @@ Public Class ComunicacionesTests
         Directory.CreateDirectory(Backup)
         File.Move(Dir(CConfigDir.eCodDir.c_DIR_VENTA) & "NOC01.DES", Backup & "NOC01.DES")
         File.Move(Dir(CConfigDir.eCodDir.c_DIR_FIRMA) & "01N1.BMP", Backup & "01N1.BMP")
-        Dim Listado As String = Nothing
+        Dim Listado As String = Nothing, Habilitado As Boolean
         Pantallas.AlAbrirse(Of frmSelBackup)(Sub(frm)
                                                  Listado = frm.lstBackup.Items(0).ToString
-                                                 frm.lstBackup.SelectedIndex = 0
+                                                 ' Aceptar before choosing: the button stays off until a backup is chosen.
                                                  frm.cmdAceptar.PerformClick()
+                                                 frm.lstBackup.SelectedIndex = 0
+                                                 Habilitado = frm.cmdAceptar.Enabled
+                                                 If Habilitado Then frm.cmdAceptar.PerformClick() Else frm.cmdCancelar.PerformClick()
                                              End Sub)
 
         Transferido(eTXDirection.e_Exportacion, True)
 
+        Assert.True(Habilitado)
         Assert.Equal("09-03-2024 10:15:00", Listado)
         Assert.Equal(Notas, File.ReadAllBytes(Servidor & "NOC01001.DES"))
         Assert.True(File.Exists(Servidor & "01N1001.BMP"))
