@@ -24,7 +24,7 @@ Public Class InterRAS
         Dim nBytes As Integer
         Dim newpos As System.IntPtr
         Dim ret As Integer
-        Dim dwReturnValue As Integer
+        Dim hRasDial As Integer
         Dim retorno As Boolean
 
         ReDim szRasConn_anyChar(szRasConnection.Length)
@@ -79,16 +79,16 @@ Public Class InterRAS
 
         ' Nothing becomes 0 for the Integer arguments, so no phone book and no notifier are used
         ' and the call waits for the dial to finish.
-        ret = CEWinAPI.Networking.RasDial(Nothing, Nothing, buffer, Nothing, Nothing, dwReturnValue)
+        ret = CEWinAPI.Networking.RasDial(Nothing, Nothing, buffer, Nothing, Nothing, hRasDial)
 
         If (ret = 0) Then
             'exitoso
-            hRasConnection = dwReturnValue
+            hRasConnection = hRasDial
             retorno = True
         Else
             ' On failure the caller receives -1 as the handle rather than a native value.
-            If (dwReturnValue <> 0) Then
-                CEWinAPI.Networking.RasHangUp(dwReturnValue)
+            If (hRasDial <> 0) Then
+                CEWinAPI.Networking.RasHangUp(hRasDial)
             End If
             hRasConnection = -1
             retorno = False
