@@ -70,7 +70,7 @@ Public Class CDateTime
 
             hFile = CEWinAPI.FileIO.CreateFile(strFileDest, &H40000000, 0, 0, _
             3, 128, 0)
-            If hFile = -1 Then Throw New System.IO.IOException("Cannot open file " & strFileDest)
+            If hFile = CEWinAPI.FileIO.INVALID_HANDLE_VALUE Then Throw New System.IO.IOException("Cannot open file " & strFileDest)
 
             FilePointer = New System.IntPtr(hFile)
 

@@ -71,7 +71,7 @@ Friend Class CDateTime
         ' ejecucion del codigo
         Try
             hfichero = CEWinAPI.FileIO.CreateFile(strFileDest, CEWinAPI.FileIO.ECreationFileDisposition.GENERIC_WRITE, 0, 0, CEWinAPI.FileIO.ECreationFileDisposition.OPEN_EXISTING, CEWinAPI.FileIO.EFileAttributes.FILE_ATTRIBUTE_NORMAL, 0)
-            If hfichero = -1 Then
+            If hfichero = CEWinAPI.FileIO.INVALID_HANDLE_VALUE Then
                 Throw New System.IO.IOException("Cannot open file " & strFileDest)
             End If
             hwnd = New System.IntPtr(hfichero)
