@@ -146,11 +146,10 @@ Public Class CInformeRecibo
             m_Cobrado = m_Cobrado + Importe
 
 
-            ' Children of the section that are not elements, and element names not listed below,
-            ' are skipped.
-            For Each xmlNodo As Xml.XmlNode In m_objConfig.objXMLSeccion
-                If xmlNodo.NodeType = Xml.XmlNodeType.Element Then
-                    Dim xmlElemento As Xml.XmlElement = CType(xmlNodo, Xml.XmlElement)
+            ' Only the element children of the section are walked, so a comment or text node among
+            ' them is skipped. Element names not listed below are skipped too.
+            For Each xmlElemento As Xml.XmlElement In m_objConfig.objXMLSeccion.SelectNodes("*")
+                If xmlElemento.NodeType = Xml.XmlNodeType.Element Then
                     Select Case xmlElemento.Name
                         Case "ITEM"
                             strLinea.Append(m_objConfig.ProcesarElementoItem(xmlElemento))
@@ -221,9 +220,8 @@ Public Class CInformeRecibo
                 objError.MsgBoxError()
             End If
 
-            For Each xmlNodo As Xml.XmlNode In m_objConfig.objXMLSeccion
-                If xmlNodo.NodeType = Xml.XmlNodeType.Element Then
-                    Dim xmlElemento As Xml.XmlElement = CType(xmlNodo, Xml.XmlElement)
+            For Each xmlElemento As Xml.XmlElement In m_objConfig.objXMLSeccion.SelectNodes("*")
+                If xmlElemento.NodeType = Xml.XmlNodeType.Element Then
                     Select Case xmlElemento.Name
                         Case "ITEM"
                             strCab.Append(m_objConfig.ProcesarElementoItem(xmlElemento))
@@ -282,9 +280,8 @@ Public Class CInformeRecibo
 
         Dim strPie As New System.Text.StringBuilder(200)
         Try
-            For Each xmlNodo As Xml.XmlNode In m_objConfig.objXMLSeccion
-                If xmlNodo.NodeType = Xml.XmlNodeType.Element Then
-                    Dim xmlElemento As Xml.XmlElement = CType(xmlNodo, Xml.XmlElement)
+            For Each xmlElemento As Xml.XmlElement In m_objConfig.objXMLSeccion.SelectNodes("*")
+                If xmlElemento.NodeType = Xml.XmlNodeType.Element Then
                     Select Case xmlElemento.Name
                         Case "ITEM"
                             strPie.Append(m_objConfig.ProcesarElementoItem(xmlElemento))

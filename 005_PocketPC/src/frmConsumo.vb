@@ -96,8 +96,7 @@ Public Class frmConsumo
         '*
         '* Llenar combo familias
         '*
-        Dim err As New Errors.CErrorDesc
-        err = LlenarComboFamilias()
+        Dim err As Errors.IErrorDesc = LlenarComboFamilias()
         '*
         '* Ocultar cursor de espera
         '*

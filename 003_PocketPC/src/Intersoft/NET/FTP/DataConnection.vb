@@ -32,7 +32,6 @@ Public Class DataConnection
             If Not m_clientSocket Is Nothing Then m_clientSocket.Close()
             m_clientSocket = Nothing
             If Not m_listeningSocket Is Nothing Then m_listeningSocket.Close()
-            m_listeningSocket = Nothing
             m_listeningSocket = New Socket(AddressFamily.Unspecified, SocketType.Stream, ProtocolType.Tcp)
             ' Esta pelea estaba generando un error que era la muerte sobre el UserControl Update. Es el servidor de origen el que debe de generar el port sino no hay manera de hacer trabajar este cliente FTP.
             m_strHost = Dns.GetHostName()
