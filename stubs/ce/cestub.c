@@ -1050,6 +1050,7 @@ EXPORT int32_t GetSystemPowerStatusEx(SYSTEM_POWER_STATUS_EX *p, int32_t fUpdate
 #define RAS_ENTRY "Red local"
 #define ERROR_BUFFER_TOO_SMALL 603
 #define ERROR_CANNOT_FIND_PHONEBOOK_ENTRY 623
+#define ERROR_INVALID_SIZE 632
 
 static volatile int32_t ras_conn; /* handle of the dialed connection, 0 while none */
 
@@ -1082,6 +1083,10 @@ EXPORT int32_t RasEnumEntries(const char *strReserved, const char *lpszPhoneBook
         *lpcb = 48;
         return ERROR_BUFFER_TOO_SMALL;
     }
+    int32_t size; /* the first record's dwSize names the structure version */
+    memcpy(&size, lprasentryname, 4);
+    if (size != 48)
+        return ERROR_INVALID_SIZE;
     memset(lprasentryname, 0, 48);
     put32(lprasentryname, 48);
     put_name16(lprasentryname + 4, RAS_ENTRY);
@@ -1133,11 +1138,14 @@ EXPORT int32_t RasGetEntryProperties(const char *lpszPhoneBook, const char *szEn
     return 0;
 }
 
-/* Synchronous dial (no notifier, as CRas.Llamar calls it): this machine's network is up. */
+/* Synchronous dial (no notifier, as CRas.Llamar calls it): this machine's network is up. The
+ * handle variable must come in NULL: a handle there would name a paused dial to resume, and none is. */
 EXPORT int32_t RasDial(void *dialExtensions, void *phoneBookPath, const uint8_t *rasDialParam, int32_t NotifierType,
                        void *notifier, int32_t *hRasConn)
 {
     (void)dialExtensions; (void)phoneBookPath; (void)NotifierType; (void)notifier;
+    if (hRasConn == NULL || *hRasConn != 0)
+        return ERROR_INVALID_HANDLE;
     if (rasDialParam == NULL || !is_entry16(rasDialParam + 4))
         return ERROR_CANNOT_FIND_PHONEBOOK_ENTRY;
     ras_conn = 1;

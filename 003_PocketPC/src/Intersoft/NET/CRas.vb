@@ -757,8 +757,8 @@ Namespace Intersoft.NET
         Private Declare Function RasGetEntryProperties Lib "coredll.dll" (ByVal lpszPhoneBook As IntPtr, ByVal szEntry As String, ByVal lpbEntry() As Byte, ByRef lpdwEntrySize As Integer, ByRef lpbByte() As Byte, ByRef lpdwSize As Integer) As Integer
 
         ''' <summary>
-        ''' -1 means no connection has been dialed. It is reset before each dial attempt and after
-        ''' hanging up.
+        ''' -1 means no connection has been dialed, and it is reset to -1 after hanging up. Each dial
+        ''' attempt starts it at 0 (NULL), as RasDial requires.
         ''' </summary>
         Protected m_hRasConn As Integer = -1
 
@@ -794,6 +794,8 @@ Namespace Intersoft.NET
             bufSize = 20 * RASENTRYNAME.Sizeof
 
             Dim ptrEnum As IntPtr = PocketPC.Intersoft.Runtime.InteropServices.Memory.AllocHGlobal(bufSize)
+            ' The first record's dwSize tells RAS which structure version the buffer holds.
+            System.Runtime.InteropServices.Marshal.WriteInt32(ptrEnum, RASENTRYNAME.Sizeof)
 
             ' bufSize and nEntries are ByRef, so the call may overwrite bufSize; the record stride
             ' below uses Sizeof, not bufSize.
@@ -836,10 +838,6 @@ Namespace Intersoft.NET
                 If Not lpRasEntry Is Nothing Then
                     lpRasEntry = Nothing
                 End If
-                ' Clears the stored handle, so hRasConn reads -1 after this call even if a
-                ' connection was dialed earlier.
-                m_hRasConn = -1
-
                 rasDialParams = New CRas.RASDIALPARAMS()
                 ' dwSize must be set before the call; RAS checks it against the structure version
                 ' it expects.
@@ -876,8 +874,8 @@ Namespace Intersoft.NET
                     Throw New CRasException("RasGetEntryProperties", ret)
                 End If
 
-                ' Raised after only reading the entry. No connection is made, and m_hRasConn stays
-                ' -1.
+                ' Raised after only reading the entry. No connection is made, and m_hRasConn keeps
+                ' the handle of any connection dialed earlier.
                 RaiseEvent evConectado(strConexion)
 
             Finally
@@ -947,7 +945,7 @@ Namespace Intersoft.NET
             Try
                 Cursor.Current = Cursors.WaitCursor
 
-                m_hRasConn = -1
+                m_hRasConn = 0
                 dialParams.dwSize = RASDIALPARAMS.Sizeof
                 dialParams.szEntryName = strConexion
                 bDialParams = dialParams.GetBytes()
@@ -999,7 +997,7 @@ Namespace Intersoft.NET
         End Sub
 
         ''' <summary>
-        ''' -1 when this instance holds no dialed connection.
+        ''' -1 before any dial and after Colgar; after Llamar, the handle RasDial gave (0 for none).
         ''' </summary>
         Public ReadOnly Property hRasConn() As Integer
             Get
