@@ -377,6 +377,28 @@ Public Class ComunicacionesTests
     End Sub
 
     ''' <summary>
+    ''' A backup that cannot be made (a file stands where the backup folder goes) shows its error,
+    ''' leaves the sales where they are and does not report the process as done.
+    ''' </summary>
+    <Fact>
+    Public Sub UnBorradoDeVentasSinBackupNoSeDaPorConcluido()
+        Ventas()
+        Dim Backups As String = Dir(CConfigDir.eCodDir.c_DIR_VentaBackup)
+        If Directory.Exists(Backups) Then Directory.Delete(Backups, True)
+        File.WriteAllText(Backups.TrimEnd("/"c, "\"c), "")
+        Pantallas.AlAbrirse(Of frmCierre)(Sub(frm)
+                                              frm.btnBorrar.PerformClick()
+                                              frm.btnSalir.PerformClick()
+                                          End Sub)
+
+        Assert.False(CMain.ComunicacionBorradoVentas(Nothing).IsError)
+
+        Assert.Equal(2, Mensajes.Count)
+        Assert.DoesNotContain("Proceso concluido con exito", Mensajes)
+        Assert.True(File.Exists(Dir(CConfigDir.eCodDir.c_DIR_VENTA) & "NOC01.DES"))
+    End Sub
+
+    ''' <summary>
     ''' Export. Backup lists the backups in frmSelBackup by their date and sends what the one chosen
     ''' holds, not what the sales folders hold.
     ''' </summary>

@@ -276,6 +276,7 @@ Partial Public Class frmCierre
             MsgBox(ex.Message)
             Return Err
         End Try
+        Return Err
     End Function
 
     Function ActualizarStock(ByVal Tipo As TipoActualizaStock) As IErrorDesc
@@ -437,8 +438,12 @@ Partial Public Class frmCierre
                 Return Err
             End If
             CWaitCursor.ShowWaitCursor(True)
-            ' The result is discarded, so the stock step below runs even if the backup failed.
-            Call CopiarVentas()
+            ' CopiarVentas has shown its error; the stock is not touched after a failed backup.
+            Err = CopiarVentas()
+            If Err.IsError Then
+                CWaitCursor.ShowWaitCursor(False)
+                Return Err
+            End If
         Else
             If MsgBox(Traducir("¿Seguro que quieres actualizar el Stock?"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, _
             Traducir("Confirmacion")) = MsgBoxResult.No Then
