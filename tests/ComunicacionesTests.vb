@@ -447,6 +447,9 @@ Public Class ComunicacionesTests
                                                          b.mnuAceptar.PerformClick()
                                                      End Sub)
                 VentaAyudasTests.Pulsar(frm.picBusqueda)
+                ' Saved with no port: the error is shown and the server stays as it was.
+                frm.txtPuerto.Text = ""
+                frm.mnuAceptar.PerformClick()
                 frm.txtPuerto.Text = "2122"
                 frm.mnuAceptar.PerformClick()
 
@@ -466,7 +469,7 @@ Public Class ComunicacionesTests
 
         Assert.False(CMain.ComunicacionConfiguracion(Nothing).IsError)
 
-        Assert.Empty(Mensajes)
+        Assert.Equal(1, Mensajes.Count)
         Assert.Equal("Servidor 01", Anterior)
         Dim Drs As CFileRows = Nothing
         Assert.False(CServidorFTPData.BuscarServidores(Drs).IsError)

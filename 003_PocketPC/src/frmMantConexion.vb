@@ -339,7 +339,8 @@ Partial Public Class frmMantConexion
             Me.dr(0) = Me.txtCodigo.Text.PadLeft(2, "0"c)
             Me.dr(1) = Me.txtNombre.Text
             Me.dr(2) = ""
-            ' The port must be numeric text. Empty text makes CInt throw.
+            ' The port must be numeric text. Empty text makes CInt throw, and the caller shows the
+            ' error.
             Me.dr(3) = CInt(Me.txtPuerto.Text)
             Me.dr(4) = ""
             Me.dr(5) = Me.txtContraseña.Text
@@ -443,6 +444,12 @@ Partial Public Class frmMantConexion
     End Sub
 
     Private Sub mnuAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAceptar.Click
-        GrabarLinea()
+        Dim ce As New CErrorDesc
+        Try
+            GrabarLinea()
+        Catch ex As Exception
+            ce.Publish(ex, "frmMantConexion::mnuAceptar_Click")
+        End Try
+        ce.MsgBoxError()
     End Sub
 End Class
