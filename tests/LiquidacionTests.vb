@@ -61,6 +61,8 @@ Public Class LiquidacionTests
         Linea("N-1", "1", "A2", 10.0R, 4D)
         Linea("N-1", "1", "A1", 2.5R, 24D)
         Linea("N-2", "2", "A1", 2.5R, 20D)
+        ' A note whose type is not among the note types shows no type name.
+        Nota("C3", "N-3", "7", 10.0R, 10.0R, "1", "", Hoy.AddHours(11))
         Assert.False(CDocImprimirData.GrabarDocumento(CDocImprimirData.eTipoDocumento.c_Factura, "Factura", "01", "NOTAS.INF").IsError)
         ' The print file of N-1 (invoice) as the sale left it: "NV" + company + number digits + type.
         Dim Impreso As Byte() = {&H46, &H41, &H43, &H54, &H55, &H52, &H41, &H20, &H4E, &H2D, &H31, &HD, &HA}
@@ -87,9 +89,10 @@ Public Class LiquidacionTests
             Assert.Equal(Impreso, System.IO.File.ReadAllBytes(Salida.Fichero("BSP2")))
         End Using
         Assert.Equal(New String() {"C1|N-1|Fac|" & Hoy.AddDays(-1).ToString("dd-MM") & "|100.00|60.00|40.00", _
-                                   "C2|N-2|Alb|" & Hoy.ToString("dd-MM") & "|50.00|30.00|20.00"}, Cabeceras)
+                                   "C2|N-2|Alb|" & Hoy.ToString("dd-MM") & "|50.00|30.00|20.00", _
+                                   "C3|N-3||" & Hoy.ToString("dd-MM") & "|10.00|10.00|0.00"}, Cabeceras)
         Assert.Equal(New String() {"A2|TUERCA|10|4", "A1|TORNILLO|2.5|24"}, Lineas)
-        Assert.Equal(New Boolean() {True, False}, Marcadas.ToArray)
+        Assert.Equal(New Boolean() {True, False, False}, Marcadas.ToArray)
     End Sub
 
     ''' <summary>

@@ -433,8 +433,8 @@ Public Class frmVerNotas
                 strTipoNota = CStr(Row(2)).Trim
                 CTipoNotaData.NombreTipoNota(strTipoNota, Texto)
                 ' The Tip column is 30 wide, so only the first three characters of the name are
-                ' shown; the name must have at least three.
-                Texto = Texto.Substring(0, 3)
+                ' shown; a shorter or missing name shows as it is.
+                If Texto.Length > 3 Then Texto = Texto.Substring(0, 3)
 
             Case "HistFecha"
                 dtFecha = CDate(Row(36))
