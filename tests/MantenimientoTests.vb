@@ -261,6 +261,18 @@ Public Class MantenimientoTests
         Nota.Dispose()
         Assert.Equal(New String() {"B41"}, Filas(New CNotaCabeceraData, CNotaCabeceraData.CampoIndex.c_NUM_NOTA))
         Assert.Equal(New String() {"01|B|41", "02||0", "03||0", "04||0", "09||0", "99||0"}, Filas(New CContadorData, 0, 2, 3))
+
+        ' An empty counters file opens an empty list.
+        Using Tabla As New CContadorData
+            System.IO.File.WriteAllBytes(Tabla.Ruta.Replace("\", "/"), New Byte() {})
+        End Using
+        Dim Vacia As Integer = -1
+        Pantallas.AlAbrirse(Of frmContadores)(Sub(frm)
+                                                  Vacia = frm.lstTipoContador.Items.Count
+                                                  frm.mnuSalir.PerformClick()
+                                              End Sub)
+        Assert.Empty(ImpresionTests.Avisos(Sub() Assert.False(CMain.MantenimientoContador(Nothing).IsError)))
+        Assert.Equal(0, Vacia)
     End Sub
 
     ''' <summary>The date screen takes the picker's date and time and sets the clock without a word.</summary>

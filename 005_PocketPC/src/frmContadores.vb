@@ -122,8 +122,8 @@ Partial Public Class frmContadores
             ' Cleared here so the current row only ever comes from the selection handler.
             m_drContador = Nothing
             ' Selecting index 0 with the flag already cleared raises SelectedIndexChanged, which
-            ' fills the text boxes from the first row.
-            lstTipoContador.SelectedIndex = 0
+            ' fills the text boxes from the first row. An empty list selects nothing.
+            If lstTipoContador.Items.Count > 0 Then lstTipoContador.SelectedIndex = 0
 
             m_ControlFocus = New cControlFocus
             m_ControlFocus.Agregar(txtContador)
