@@ -642,20 +642,10 @@ Namespace CEWinAPI
         Public Structure DCB
             Public DCBlength As Integer
             Public BaudRate As Integer
-            Public fBinary As Integer
-            Public fParity As Integer
-            Public fOutxCtsFlow As Integer
-            Public fOutxDsrFlow As Integer
-            Public fDtrControl As Integer
-            Public fDsrSensitivity As Integer
-            Public fTXContinueOnXoff As Integer
-            Public fOutX As Integer
-            Public fInX As Integer
-            Public fErrorChar As Integer
-            Public fNull As Integer
-            Public fRtsControl As Integer
-            Public fAbortOnError As Integer
-            Public fDummy As Integer
+            ' fBinary, fParity, fOutxCtsFlow, fOutxDsrFlow, fDtrControl, fDsrSensitivity,
+            ' fTXContinueOnXoff, fOutX, fInX, fErrorChar, fNull, fRtsControl, fAbortOnError and
+            ' fDummy are bit fields that share this one DWORD, so the structure is 28 bytes.
+            Public fBitFields As Integer
             Public wReserved As Short
             Public XonLim As Short
             Public XoffLim As Short
