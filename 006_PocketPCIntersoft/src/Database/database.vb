@@ -481,7 +481,18 @@ Namespace Database
                 strCodigo = strCodigo.Trim()
                 m_BusquedaCodigo.Valor = strCodigo
 
-                Err = CType(BuscarPrimero(m_BusquedaCodigo, regBuscar), CErrorDesc)
+                ' The data row is already gone; the value stays while another row still holds it.
+                Dim regDatos As CFileRow
+                Dim nReg As Integer = 0
+                Do
+                    Err = CType(m_objFileDatos.LeerAleatorio(nReg, regDatos), CErrorDesc)
+                    If Err.IsError Or regDatos Is Nothing Then Exit Do
+                    If CType(regDatos.Value(m_objCampoIndexado.Index), String).Trim() = strCodigo Then Return Err
+                    nReg += 1
+                Loop
+                If Err.IsError Then Return Err
+
+                Err = CType(BuscarPorCodigo(strCodigo, regBuscar), CErrorDesc)
                 If Err.IsError Then
                     Return Err
                 End If

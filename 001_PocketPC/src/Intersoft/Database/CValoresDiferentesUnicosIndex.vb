@@ -259,8 +259,19 @@ Namespace Intersoft.Database
                 m_BusquedaCodigo.Valor = strValor.Trim
 
                 strValor = strValor.Trim
+                ' The data row is already gone; the value stays while another row still holds it.
+                Dim objRegDatos As CFileRow
+                Dim nReg As Integer = 0
+                Do
+                    objErrDesc = m_objFileDatos.LeerAleatorio(nReg, objRegDatos)
+                    If objErrDesc.IsError() Or objRegDatos Is Nothing Then Exit Do
+                    If CType(objRegDatos.ItemValor(m_objCampoIndexado.Index), String).Trim = strValor Then Return objErrDesc
+                    nReg += 1
+                Loop
+                If objErrDesc.IsError() Then Return objErrDesc
+
                 '"Buscamos los que tengan ese código.
-                objErrDesc = Me.BuscarPrimero(Me.m_BusquedaCodigo, objReg)
+                objErrDesc = BuscarPorCodigo(strValor, objReg)
                 If objErrDesc.IsError() Then Return objErrDesc
 
                 objErrDesc = MyBase.Borrar(objReg)
