@@ -148,7 +148,8 @@ Namespace Crypto
     Implements ICrypto
 
     Public Function Decrypt(ByVal InputBuffer As String, ByRef OutputString As String) As Boolean Implements ICrypto.Decrypt
-      Dim ascii As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
+      ' The code page of Asc and Chr, so that characters above 127 keep their byte.
+      Dim ascii As System.Text.Encoding = System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
       Dim ByteArray() As Byte
       ByteArray = Convert.FromBase64String(InputBuffer)
       Dim i As Integer
@@ -162,7 +163,8 @@ Namespace Crypto
     End Function
 
     Public Function Encrypt(ByVal InputBuffer As String, ByRef OutputString As String) As Boolean Implements ICrypto.Encrypt
-      Dim ascii As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
+      ' The code page of Asc and Chr, so that characters above 127 keep their byte.
+      Dim ascii As System.Text.Encoding = System.Text.Encoding.GetEncoding(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage)
       Dim ByteArray() As Byte
       Dim i As Integer
       Dim larg As Integer
