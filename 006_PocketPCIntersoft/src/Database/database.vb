@@ -482,15 +482,11 @@ Namespace Database
                 m_BusquedaCodigo.Valor = strCodigo
 
                 ' The data row is already gone; the value stays while another row still holds it.
-                Dim regDatos As CFileRow
-                Dim nReg As Integer = 0
-                Do
-                    Err = CType(m_objFileDatos.LeerAleatorio(nReg, regDatos), CErrorDesc)
-                    If Err.IsError Or regDatos Is Nothing Then Exit Do
-                    If CType(regDatos.Value(m_objCampoIndexado.Index), String).Trim() = strCodigo Then Return Err
-                    nReg += 1
-                Loop
-                If Err.IsError Then Return Err
+                Dim busDatos As New CBusquedaCampo(m_objCampoIndexado)
+                Dim regDatos As CFileRow = Nothing
+                busDatos.Valor = strCodigo
+                Err = CType(m_objFileDatos.BusquedaSecuencial(busDatos, regDatos), CErrorDesc)
+                If Err.IsError Or Not regDatos Is Nothing Then Return Err
 
                 Err = CType(BuscarPorCodigo(strCodigo, regBuscar), CErrorDesc)
                 If Err.IsError Then

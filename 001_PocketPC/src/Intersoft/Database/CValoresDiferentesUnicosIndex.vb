@@ -260,15 +260,11 @@ Namespace Intersoft.Database
 
                 strValor = strValor.Trim
                 ' The data row is already gone; the value stays while another row still holds it.
-                Dim objRegDatos As CFileRow
-                Dim nReg As Integer = 0
-                Do
-                    objErrDesc = m_objFileDatos.LeerAleatorio(nReg, objRegDatos)
-                    If objErrDesc.IsError() Or objRegDatos Is Nothing Then Exit Do
-                    If CType(objRegDatos.ItemValor(m_objCampoIndexado.Index), String).Trim = strValor Then Return objErrDesc
-                    nReg += 1
-                Loop
-                If objErrDesc.IsError() Then Return objErrDesc
+                Dim objBusqDatos As New CBusquedaCampo(m_objCampoIndexado)
+                Dim objRegDatos As CFileRow = Nothing
+                objBusqDatos.Valor = strValor
+                objErrDesc = m_objFileDatos.BusquedaSecuencial(objBusqDatos, objRegDatos)
+                If objErrDesc.IsError() Or Not objRegDatos Is Nothing Then Return objErrDesc
 
                 '"Buscamos los que tengan ese código.
                 objErrDesc = BuscarPorCodigo(strValor, objReg)
